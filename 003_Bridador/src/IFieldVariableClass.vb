@@ -1,0 +1,8 @@
+Friend Interface IFieldVariableClass
+  ''' <summary>
+  ''' All members are read-only; an implementation fixes its id and thing type.
+  ''' </summary>
+  ReadOnly Property MaxAndMin As MaxAndMinClass
+  ReadOnly Property FieldVariableId As FieldVariableType
+  ReadOnly Property ThingType As SolutionVariableCollection.FieldVariableThingType
+End Interface

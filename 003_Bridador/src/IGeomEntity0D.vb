@@ -1,0 +1,9 @@
+Friend Interface IGeomEntity0D
+  Inherits IGeomEntity
+
+  ''' <summary>
+  ''' A 0D entity has one position, so this takes no parameter.
+  ''' </summary>
+  Function GlobalCoordinates() As VectorDouble
+
+End Interface

@@ -1,0 +1,14 @@
+Friend Interface IGlobalVector
+
+  ''' <summary>
+  ''' Gives the vector a way to relate global dofs to nodes.
+  ''' </summary>
+  Sub SetDofMeaningProvider(value As IDofKnower)
+
+  Sub AddValue(value As Double)
+
+  Function Norm2() As Double
+
+  ReadOnly Property ValueByGlobalDof(globalDof As Integer) As Double
+
+End Interface

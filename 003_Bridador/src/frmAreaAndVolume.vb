@@ -1,0 +1,3 @@
+Partial Class frmAreaAndVolume
+
+End Class

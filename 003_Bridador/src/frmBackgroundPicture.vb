@@ -1,0 +1,3 @@
+Partial Class frmBackgroundPicture
+
+End Class

@@ -1,0 +1,89 @@
+Option Explicit On
+Imports System.Windows.Forms
+
+Public Class frmChangeUnits
+
+    Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
+        ' Saved before ChangeUnits so that undo restores the old unit system and values together.
+        CommonCode.Project.SaveForUndo()
+        ' The five system buttons share grpUnitSystem, so only one of these calls runs. True
+        ' converts values; False keeps the numbers.
+        If rdoSI.Checked Then _
+            CommonCode.Project.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), _
+            rdoConvertValues.Checked)
+        If rdoMMGS.Checked Then _
+            CommonCode.Project.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Mmgs, True), _
+            rdoConvertValues.Checked)
+        If rdoIPSR.Checked Then _
+            CommonCode.Project.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Ips, True), _
+            rdoConvertValues.Checked)
+        If rdoIpsMass.Checked Then _
+            CommonCode.Project.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.IpsMass, True), _
+            rdoConvertValues.Checked)
+        If rdoFpsr.Checked Then _
+            CommonCode.Project.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), _
+            rdoConvertValues.Checked)
+        ' Refresh after the change so all views show the new units.
+        CommonCode.WindowView.RefreshAll()
+    End Sub
+
+    ''' <summary>
+    ''' Builds the two examples from 1 of the current default length unit. Meter to MMGS shows 1000
+    ''' mm when converting and 1 mm when keeping.
+    ''' </summary>
+    Private Sub RefreshLabels()
+        Dim VwColt As New ValueWithUnit(CommonCode.Project.ModelerModel.DefaultUnitSystem(QuantityType.Length))
+        VwColt.UserValue = 1.0#
+        ' VwColt is never passed to ChangeUnits, so it stays the source on the left of each arrow.
+        Dim VwColt2 As ValueWithUnit = VwColt.DeepCopy
+        Dim VwColt3 As ValueWithUnit = VwColt.DeepCopy
+        If rdoSI.Checked Then
+            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), True)
+            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), False)
+        End If
+        If rdoMMGS.Checked Then
+            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Mmgs, True), True)
+            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Mmgs, True), False)
+        End If
+        If rdoIPSR.Checked Then
+            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Ips, True), True)
+            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Ips, True), False)
+        End If
+        If rdoIpsMass.Checked Then
+            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.IpsMass, True), True)
+            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.IpsMass, True), False)
+        End If
+        If rdoFpsr.Checked Then
+            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), True)
+            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), False)
+        End If
+        rdoConvertValues.Text = "Convert values. Eg. " & VwColt.ToString & " -> " & VwColt2.ToString
+        ' The unit is read from the model before any change, so it names the current length unit.
+        rdoKeepValues.Text = "Keep values unchanged. Eg. " & VwColt.ToString & " -> " & VwColt3.ToString & _
+            ". Node coordinates will be treated as having units of " & _
+            CommonCode.Project.ModelerModel.DefaultUnitSystem(QuantityType.Length).ToString & "."
+    End Sub
+
+    Private Sub frmChangeUnits_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        RefreshLabels()
+    End Sub
+
+    ''' <summary>
+    ''' The convert and keep buttons have no handler because both examples are always shown.
+    ''' </summary>
+    Private Sub rdo_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoSI.CheckedChanged, rdoIPSR.CheckedChanged
+        RefreshLabels()
+    End Sub
+
+    Private Sub rdoMMGS_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoMMGS.CheckedChanged
+        RefreshLabels()
+    End Sub
+
+    Private Sub rdoFpsr_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoFpsr.CheckedChanged
+        RefreshLabels()
+    End Sub
+
+    Private Sub rdoIpsMass_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rdoIpsMass.CheckedChanged
+        RefreshLabels()
+    End Sub
+End Class

@@ -1,0 +1,56 @@
+Partial Class frmModel
+    Inherits System.Windows.Forms.Form
+
+    Public WithEvents mnuSelectNodesByNumber As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CreateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents AddSingleNode As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents AddSingle As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EquationBasedCurveToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents QuickQuadToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents QuickHexToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents InvertSelectionToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SelectAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuSelectElementsByNumber As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SemiellipsoidalShellToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TorisphericalShellToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SphericalShellToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuSelectNodes As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSelectFaces As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSelectElements As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuSelectRectangle As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuSelectCircle As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents ZoomWind As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents PanMouse As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents RotateMouse As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuTapeMeasure As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents VolumeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnThickShells As System.Windows.Forms.ToolStripButton
+    Friend WithEvents CircularPlateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OctagonalPlateToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SquarePlateWithCircularHoleToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SquarePlateWithOctagonalHoleToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents graphTime As ZedGraph.ZedGraphControl
+    Friend WithEvents cmdTimeCursor As System.Windows.Forms.Button
+    Friend WithEvents OptionsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ColorsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ShowOriginToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents FlowLayoutPanel1 As System.Windows.Forms.FlowLayoutPanel
+    Friend WithEvents BottomToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents TopToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents RightToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents LeftToolStripPanel As System.Windows.Forms.ToolStripPanel
+    Friend WithEvents ContentPanel As System.Windows.Forms.ToolStripContentPanel
+    Friend WithEvents cmdPlayMenu As System.Windows.Forms.Button
+    Friend WithEvents btnShowLoads As System.Windows.Forms.ToolStripButton
+    Friend WithEvents SolveToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnQuickQuad As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnQuickHex As System.Windows.Forms.ToolStripButton
+    Friend WithEvents cmdExitOpenCracks As System.Windows.Forms.Button
+    Friend WithEvents SurfaceAreaToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteElementsAndRetainNodesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents BeginnersGuideToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ProductActivationToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class
