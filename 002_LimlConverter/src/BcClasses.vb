@@ -325,7 +325,7 @@ Class ElementFieldValue
 
     End Sub
 
-    Public Property Value(ByVal elemID As Integer, ByVal localNode As Integer) As Double
+    Default Public Property Value(ByVal elemID As Integer, ByVal localNode As Integer) As Double
         Get
             If elemID > MaxElemID Then
                 ' Ids above the highest id ever set return the no-value marker without touching
@@ -590,6 +590,14 @@ Friend Class ElementImplementation
     ''' link[j]=n means that global n was n-th element's node.
     ''' </summary>
     Public Property Links(ByVal LocalNode As Integer) As Integer
+        Get
+            Return _Links(LocalNode)
+        End Get
+        Set(ByVal Value As Integer)
+            _Links(LocalNode) = Value
+        End Set
+    End Property
+    Default Public Property Link(ByVal LocalNode As Integer) As Integer
         Get
             Return _Links(LocalNode)
         End Get

@@ -66,6 +66,11 @@ Class ElementWrapper
             Return actualElement.Links()
         End Get
     End Property
+    Default Public ReadOnly Property Node(ByVal LocalNode As Integer) As Integer
+        Get
+            Return actualElement.Links(LocalNode)
+        End Get
+    End Property
 
     Public Property ComponentId() As Integer
         Get
@@ -214,7 +219,7 @@ Class ElementWrapper
 
 #Region "Get nodal coordinates"
     Public Function GetX(ByVal LocalNode As Integer) As Double
-        Return model.X(Links(LocalNode), False)
+        Return model.XGlobal(Links(LocalNode), False)
     End Function
     Public Function GetY(ByVal LocalNode As Integer) As Double
         Return model.YGlobal(Links(LocalNode))
@@ -3114,7 +3119,7 @@ Class ElementWrapper
     End Function
     Public Function Volume3D(ByVal X() As Double, ByVal Y() As Double, ByVal Z() As Double) As Double
         Dim sixVol(4, 4) As Double
-        Dim Volume As Double, Volume1 As Double, Volume2 As Double
+        Dim Volume As Double, Volume1 As Double, Volume2 As Double, Area1 As Double, Area2 As Double
 
         Select Case Shape
             Case ShapeType.TET4, ShapeType.TET10
@@ -3353,12 +3358,12 @@ Class ElementWrapper
         Dim crossSectionArea As Double
         Dim wettedPerimeter As Double
         Dim edgeThickness As Double
-        If Shape = Elements.ShapeType.LINE2 Or Shape = Elements.ShapeType.LINE3 Then
+        If Shape = ShapeType.LINE2 Or Shape = ShapeType.LINE3 Then
             ' Cross-section and perimeter apply only to line elements. Edge thickness applies only
             ' to the edges of flat elements. Everything else passes zeros.
             crossSectionArea = Material.CalcArea1
             wettedPerimeter = Material.CalcPerimeter1
-        ElseIf FaceShape(faceId) = Elements.FaceShapeType.Line2 Or FaceShape(faceId) = Elements.FaceShapeType.Line3 Then
+        ElseIf FaceShape(faceId) = FaceShapeType.Line2 Or FaceShape(faceId) = FaceShapeType.Line3 Then
             edgeThickness = ThicknessOfEdge(faceId, isAxi)
         End If
         ' The model's 2D flag and any deformed coordinates are passed straight through.
@@ -3395,16 +3400,16 @@ Class ElementWrapper
         ' type that is not listed throws.
         Dim pointLoadTypeList As New List(Of PointLoad.PointLoadType)
         Select Case model.AnalysisType
-            Case Elements.AnalysisTypeType.Static2D, Elements.AnalysisTypeType.Eigen2D, Elements.AnalysisTypeType.Modal2D
+            Case AnalysisTypeType.Static2D, AnalysisTypeType.Eigen2D, AnalysisTypeType.Modal2D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
                 ' VB's And and Or evaluate every operand, so Material() is called for every
                 ' element here, whether it is a line or not.
                 If IsLine() And Not Truss And Not Material.MechanicalType = MechanicalPropertiesType.SpringDamper Then pointLoadTypeList.Add(PointLoad.PointLoadType.RotZ)
-            Case Elements.AnalysisTypeType.StaticAxi
+            Case AnalysisTypeType.StaticAxi
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
-            Case Elements.AnalysisTypeType.Static3D, Elements.AnalysisTypeType.Eigen3D, Elements.AnalysisTypeType.Modal3D
+            Case AnalysisTypeType.Static3D, AnalysisTypeType.Eigen3D, AnalysisTypeType.Modal3D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplZ)
@@ -3413,18 +3418,18 @@ Class ElementWrapper
                 If IsFlat() Or (IsLine() And Not Truss And Not Material.MechanicalType = MechanicalPropertiesType.SpringDamper) Then
                     pointLoadTypeList.Add(PointLoad.PointLoadType.RotX) : pointLoadTypeList.Add(PointLoad.PointLoadType.RotY) : pointLoadTypeList.Add(PointLoad.PointLoadType.RotZ)
                 End If
-            Case Elements.AnalysisTypeType.DynResp2D
+            Case AnalysisTypeType.DynResp2D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
-            Case Elements.AnalysisTypeType.BucklingBeam2D
+            Case AnalysisTypeType.BucklingBeam2D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.RotZ)
-            Case Elements.AnalysisTypeType.DynResp3D
+            Case AnalysisTypeType.DynResp3D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplZ)
-            Case Elements.AnalysisTypeType.Buckling3D
+            Case AnalysisTypeType.Buckling3D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplZ)
@@ -3433,28 +3438,28 @@ Class ElementWrapper
                 If IsFlat() Then
                     pointLoadTypeList.Add(PointLoad.PointLoadType.RotX) : pointLoadTypeList.Add(PointLoad.PointLoadType.RotY) : pointLoadTypeList.Add(PointLoad.PointLoadType.RotZ)
                 End If
-            Case Elements.AnalysisTypeType.HelmholtzAcoustic2D, Elements.AnalysisTypeType.HelmholtzAcoustic3D, Elements.AnalysisTypeType.AcousticModalResponse3D
+            Case AnalysisTypeType.HelmholtzAcoustic2D, AnalysisTypeType.HelmholtzAcoustic3D, AnalysisTypeType.AcousticModalResponse3D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.Pressure)
-            Case Elements.AnalysisTypeType.HelmholtzMembrane
+            Case AnalysisTypeType.HelmholtzMembrane
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplZ)
-            Case Elements.AnalysisTypeType.DynRespAxi
+            Case AnalysisTypeType.DynRespAxi
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
-            Case Elements.AnalysisTypeType.ThermalSteady3D, Elements.AnalysisTypeType.ThermalTransient3D
+            Case AnalysisTypeType.ThermalSteady3D, AnalysisTypeType.ThermalTransient3D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.Temperature)
-            Case Elements.AnalysisTypeType.PotentialFlow2D, Elements.AnalysisTypeType.PotentialFlow3D
+            Case AnalysisTypeType.PotentialFlow2D, AnalysisTypeType.PotentialFlow3D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.VelocityPotential)
-            Case Elements.AnalysisTypeType.NavierStokes2D, Elements.AnalysisTypeType.NavierStokesAxi
+            Case AnalysisTypeType.NavierStokes2D, AnalysisTypeType.NavierStokesAxi
                 pointLoadTypeList.Add(PointLoad.PointLoadType.VelX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.VelY)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.Pressure)
-            Case Elements.AnalysisTypeType.NonNewtonianVelocity
+            Case AnalysisTypeType.NonNewtonianVelocity
                 pointLoadTypeList.Add(PointLoad.PointLoadType.VelZ)
-            Case Elements.AnalysisTypeType.DCCurrent3D, Elements.AnalysisTypeType.ElectroStatic2D, Elements.AnalysisTypeType.ElectroStatic3D
+            Case AnalysisTypeType.DCCurrent3D, AnalysisTypeType.ElectroStatic2D, AnalysisTypeType.ElectroStatic3D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.Voltage)
-            Case Elements.AnalysisTypeType.MagnetoStatic2D
+            Case AnalysisTypeType.MagnetoStatic2D
                 pointLoadTypeList.Add(PointLoad.PointLoadType.MagneticPotential)
-            Case Elements.AnalysisTypeType.MaxCode
+            Case AnalysisTypeType.MaxCode
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplX)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplY)
                 pointLoadTypeList.Add(PointLoad.PointLoadType.DisplZ)
@@ -3474,10 +3479,10 @@ Class ElementWrapper
         deformedZ = GetAllZ()
         If displacements IsNot Nothing Then
             For i As Integer = 1 To EType
-                deformedX(i) += displacements.Displnt(Links(i), PointLoad.PointLoadType.DisplX)
-                deformedY(i) += displacements.Displnt(Links(i), PointLoad.PointLoadType.DisplY)
+                deformedX(i) += displacements.Value(Links(i), PointLoad.PointLoadType.DisplX)
+                deformedY(i) += displacements.Value(Links(i), PointLoad.PointLoadType.DisplY)
                 ' DisplZ is added even for 2D models.
-                deformedZ(i) += displacements.Displnt(Links(i), PointLoad.PointLoadType.DisplZ)
+                deformedZ(i) += displacements.Value(Links(i), PointLoad.PointLoadType.DisplZ)
             Next
         End If
     End Sub

@@ -136,22 +136,22 @@ Friend Class LoadCaseCollection
     ''' <summary>
     ''' True only when the mesh is flagged and the view is deformed. RebuiltMesh clears the flag.
     ''' </summary>
-    Public Function DoesItNeedToRebuildMesh(ByVal isDeformed As Boolean) As Boolean
+    Public Function DoesItNeedToRebuildMesh(ByVal isDeformed As Boolean) As Boolean Implements IFieldValueGroup.DoesItNeedToRebuildMesh
         Return ViewChanges.Mesh And isDeformed
     End Function
 
-    Public Sub RebuiltMesh()
+    Public Sub RebuiltMesh() Implements IFieldValueGroup.RebuiltMesh
         ViewChanges.Mesh = False
     End Sub
 
-    Public Function MaximumDisplacement(ByVal XFieldValue As FieldValueType, ByVal YFieldValue As FieldValueType, ByVal ZFieldValue As FieldValueType) As Double
+    Public Function MaximumDisplacement(ByVal XFieldValue As FieldValueType, ByVal YFieldValue As FieldValueType, ByVal ZFieldValue As FieldValueType) As Double Implements IFieldValueGroup.MaximumDisplacement
         If Items.ContainsKey(ActiveLCname) Then
             Return Items(ActiveLCname).MaximumDisplacement(XFieldValue, YFieldValue, ZFieldValue)
         Else
             Return 0
         End If
     End Function
-    Public Function ActiveFieldValueType() As FieldValueType
+    Public Function ActiveFieldValueType() As FieldValueType Implements IFieldValueGroup.ActiveFieldValueType
         If Items.ContainsKey(ActiveLCname) Then
             Return Items(ActiveLCname).ActiveFieldValueType()
         Else
@@ -160,17 +160,17 @@ Friend Class LoadCaseCollection
     End Function
 
 
-    Public Sub ChangeUnits(ByVal newSystem As UnitSystem, ByVal convertValues As Boolean) Implements IFieldValueGroup.ChangeUnits
+    Public Sub ChangeUnits(ByVal newSystem As UnitSystem, ByVal convertValues As Boolean)
         For Each lc As LoadCase In Items.Values
             lc.ChangeUnits(newSystem, convertValues)
         Next
     End Sub
-    Public Sub UpdateUnitSystem(ByVal system As UnitSystem) Implements IFieldValueGroup.UpdateUnitSystem
+    Public Sub UpdateUnitSystem(ByVal system As UnitSystem)
         For Each lc As LoadCase In Items.Values
             lc.UpdateUnitSystem(system)
         Next
     End Sub
-    Public Function DisplayUnit(ByVal fieldValueId As FieldValueType) As UnitClass
+    Public Function DisplayUnit(ByVal fieldValueId As FieldValueType) As UnitClass Implements IFieldValueGroup.DisplayUnit
         If Items.ContainsKey(ActiveLCname) Then
             Return Items(ActiveLCname).DisplayUnit(fieldValueId)
         Else

@@ -313,7 +313,7 @@ Friend Class spCharge
         If totalVolume = 0.0R Then
             'next, total the area
             For Each face As AFace In Model.NamedSelections.FacesInSelection(NamedSelection)
-                totalInModelAreaFaces += Model.Element(face.ElemID).AreaOfFace(face.FaceID)
+                totalInModelAreaFaces += Model.Element(face.ElemID).AreaOfFace(face.FaceID, Model.IsAxisymmetric)
             Next
 
             'then, apply the face loads -
@@ -671,7 +671,7 @@ Friend Class spCurrent
         Dim totalArea As Double = 0
 
         For Each face As AFace In Model.NamedSelections.FacesInSelection(NamedSelection)
-            totalArea += Model.Element(face.ElemID).AreaOfFace(face.FaceID)
+            totalArea += Model.Element(face.ElemID).AreaOfFace(face.FaceID, Model.IsAxisymmetric)
         Next
 
         For Each face As AFace In Model.NamedSelections.FacesInSelection(NamedSelection)

@@ -451,11 +451,11 @@ Friend Class FieldValueClass
     Public Sub UpdateSummary(ByVal fieldValuesSummary As FieldValueCollection)
         If (Not (NodeValues Is Nothing)) Then
             fieldValuesSummary(FieldValueId, FieldValueDataType.NodeMax) = NodeValues.MaxAndMin.AutoMax
-            fieldValuesSummary(FieldValueId, FieldValueDataType.NodeMax) = NodeValues.MaxAndMin.AutoMin
+            fieldValuesSummary(FieldValueId, FieldValueDataType.NodeMin) = NodeValues.MaxAndMin.AutoMin
         End If
         If (Not (ElementValues Is Nothing)) Then
             fieldValuesSummary.ElementValue(FieldValueId, FieldValueDataType.NodeMax, 1) = ElementValues.MaxAndMin.AutoMax
-            fieldValuesSummary.ElementValue(FieldValueId, FieldValueDataType.NodeMax, 1) = ElementValues.MaxAndMin.AutoMin
+            fieldValuesSummary.ElementValue(FieldValueId, FieldValueDataType.NodeMin, 1) = ElementValues.MaxAndMin.AutoMin
         End If
     End Sub
 

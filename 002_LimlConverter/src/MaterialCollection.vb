@@ -158,7 +158,7 @@ Friend Class MaterialCollection
                     ' Only flat elements are moved to the copy, and one copy serves every shell
                     ' element of the original material.
                     If model.Element(elemNum).IsFlat And model.Element(elemNum).Material.ActualMaterial Is mat Then
-                        model.Components.Item(model.Element(elemNum).ComponentId) = newMat
+                        model.Components(model.Element(elemNum).ComponentId) = newMat
                     End If
                 Next
             End If

@@ -54,10 +54,10 @@ Class MaxAndMinClass
     ' Stored limits are re-expressed only when values are not being converted. With convertValues
     ' True nothing changes.
     If Not convertValues Then
-      _AutoMax = newSystem.Quantity(quantityId).ConvertToNative(_AutoMax)
-      _AutoMin = newSystem.Quantity(quantityId).ConvertToNative(_AutoMin)
-      UserMax = newSystem.Quantity(quantityId).ConvertToNative(UserMax)
-      UserMin = newSystem.Quantity(quantityId).ConvertToNative(UserMin)
+      _AutoMax = newSystem.UnitOf(quantityId).ConvertToNative(_AutoMax)
+      _AutoMin = newSystem.UnitOf(quantityId).ConvertToNative(_AutoMin)
+      UserMax = newSystem.UnitOf(quantityId).ConvertToNative(UserMax)
+      UserMin = newSystem.UnitOf(quantityId).ConvertToNative(UserMin)
 
     End If
   End Sub

@@ -180,9 +180,9 @@ Class MeshClass
       For NodeId = 1 To NumberOfNodes
         ' Coordinates are read as user values in NodeCoordUnit and stored as native values of the
         ' new system's QuantityType.First quantity.
-        Node(NodeId).X = newSystem.Quantity(QuantityType.First).ConvertToNative(NodeCoordUnit.ConvertToUser(Node(NodeId).X))
-        Node(NodeId).Y = newSystem.Quantity(QuantityType.First).ConvertToNative(NodeCoordUnit.ConvertToUser(Node(NodeId).Y))
-        Node(NodeId).Z = newSystem.Quantity(QuantityType.First).ConvertToNative(NodeCoordUnit.ConvertToUser(Node(NodeId).Z))
+        Node(NodeId).X = newSystem.UnitOf(QuantityType.First).ConvertToNative(NodeCoordUnit.ConvertToUser(Node(NodeId).X))
+        Node(NodeId).Y = newSystem.UnitOf(QuantityType.First).ConvertToNative(NodeCoordUnit.ConvertToUser(Node(NodeId).Y))
+        Node(NodeId).Z = newSystem.UnitOf(QuantityType.First).ConvertToNative(NodeCoordUnit.ConvertToUser(Node(NodeId).Z))
       Next
       ViewChanges.MeshInterior = True
     End If

@@ -1453,7 +1453,7 @@ Friend Class ModelData
             ReDim dnodesZ(E.EType)
             For I = 1 To E.EType
 
-                Vector = Deformed(E(I))
+                Vector = Me.Deformed(E(I))
                 dnodesX(I) = Vector.X
                 dnodesY(I) = Vector.Y
                 dnodesZ(I) = Vector.Z

@@ -358,6 +358,12 @@ Friend MustInherit Class ModelDataBase
         End Get
     End Property
 
+    Public Iterator Function Elements() As IEnumerable(Of ElementWrapper)
+        For elemId As Integer = 1 To NEGESGlobal
+            Yield element(elemId)
+        Next
+    End Function
+
     Public ReadOnly Property element(ByVal ElemID As Integer) As ElementWrapper
         Get
             ' A new wrapper is built on every read, so compare elements by id rather than by

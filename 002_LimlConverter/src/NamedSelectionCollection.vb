@@ -55,7 +55,7 @@ Friend Class NamedSelectionCollection
         If namedSelection Is Nothing Then
             Throw New Exception("E123129")
         End If
-        namedSelection.Contains(nodeId) = True
+        namedSelection(nodeId) = True
 
         Return
 

@@ -54,7 +54,7 @@ Friend Class NodeFieldValue
     ''' <summary>
     ''' This is the highest node id set, not the number of values set.
     ''' </summary>
-    Public Function Count() As Integer Implements IFieldValueThing.Count
+    Public Function Count() As Integer
         Return (MaxNodeID)
     End Function
     Public Sub ChangeUnits(ByVal newSystem As UnitSystem, ByVal convertValues As Boolean, ByVal quantityId As QuantityType)

@@ -1405,9 +1405,9 @@ Friend Class SelectionPropertyCollection
                 ' File step ids start at 0 and are shifted up by one here. Step 1 loads are also
                 ' copied to step 0 so each series has a value at the start.
                 timeStep = ValInt(xpiter.Current.GetAttribute("id", "")) + 1
-                ' Reads every point load type in the enum range ForceX to Charge. Types not listed
+                ' Reads every point load type in the enum range ForceX to PointCharge. Types not listed
                 ' in the Select below are read and ignored without a message.
-                For typeToRead = PointLoad.PointLoadType.ForceX To PointLoad.PointLoadType.Charge
+                For typeToRead = PointLoad.PointLoadType.ForceX To PointLoad.PointLoadType.PointCharge
                     If xpiter.Current.MoveToChild(PointLoad.TypeToTypeName(typeToRead), "") Then
                         Do
                             nid = ValInt(xpiter.Current.GetAttribute("nid", ""))

@@ -1,4 +1,5 @@
 Public Enum ShapeType
+  AnyTrue = 0
   ''' <summary>
   ''' This is a literal equal to HEX20's code 15, and it does not follow added shapes.
   ''' </summary>

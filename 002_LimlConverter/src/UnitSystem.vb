@@ -205,13 +205,13 @@ Friend Class UnitSystem
           PredefinedSystemType.Fps}
         'Setup a dictionary to track how many similarities each system has to the current one
         Dim systemCount As New Dictionary(Of PredefinedSystemType, Integer)
-        For Each system In systems
+        For Each system As PredefinedSystemType In systems
             systemCount(system) = 0
         Next
         'Cycle through our units
         For Each key In UnitsOfQuantity.Keys
             'Cycle through the possible predefined systems
-            For Each system In systems
+            For Each system As PredefinedSystemType In systems
                 'If this is being used in that system (and for the same quantity)...
                 If UnitClass.UnitOfPrefinedSystem(system, key).IsEquivalentTo( _
                  UnitsOfQuantity(key)) Then
@@ -224,7 +224,7 @@ Friend Class UnitSystem
         Dim bestSystem As PredefinedSystemType = PredefinedSystemType.SI_deg
         Dim bestCount As Integer
         'Cycle through all the systems in precedence order
-        For Each system In systems
+        For Each system As PredefinedSystemType In systems
             'If the system has more than the last system, then it becomes the new best system.
             If systemCount(system) > bestCount Then
                 bestCount = systemCount(system)

@@ -129,6 +129,7 @@ End Enum
 ''' Different values for what field value to display on the graphics screen
 ''' </summary>
 Public Enum FieldValueType
+    None = 0
     ''' <summary>
     ''' Values count up from 1 without gaps and ShearVW is 114, so inserting a member here renumbers
     ''' every later name up to ReactionMomentZ.
@@ -504,4 +505,12 @@ Public Enum FieldValueType
     LamP1U40
     LamP2U40
     LamUVU40
+End Enum
+
+''' <summary>
+''' Slots of a summary FieldValueCollection: the maximum and the minimum of each field value.
+''' </summary>
+Public Enum FieldValueDataType
+    NodeMax = 1
+    NodeMin = 2
 End Enum

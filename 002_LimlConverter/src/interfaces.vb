@@ -16,7 +16,7 @@ Friend Interface INamedSelection
     ''' This is the default property, so selection(nodeId) reads or assigns the Boolean for that
     ''' node.
     ''' </summary>
-    Default Property ContainsNode(ByVal nodeID As Integer) As Boolean
+    Default Property Item(ByVal nodeID As Integer) As Boolean
     Property ContainsFace(ByVal theFace As AFace) As Boolean
     Property ContainsElement(ByVal elemID As Integer) As Boolean
     ReadOnly Property MatchesType(ByVal testSelectionType As SelectionType) As Boolean

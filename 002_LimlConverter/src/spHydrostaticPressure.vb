@@ -95,7 +95,7 @@ Friend Class spHydrostaticPressure
 
     Public Sub ApplyLoadsToFaces(ByVal model As ModelData, ByVal equations As ILoadable, ByVal loadCaseId As Integer)
         For Each f As AFace In model.NamedSelections.FacesInSelection(NamedSelection)
-            Dim elem As ElementWrapper = model.GetElemFast(f.ElemID)
+            Dim elem As ElementWrapper = model.Element(f.ElemID)
             ' Pressure acts on surfaces only, so point and edge faces are skipped.
             If elem.FaceShape(f.FaceID) = FaceShapeType.Point Or _
                 elem.FaceShape(f.FaceID) = FaceShapeType.Line2 Or _
@@ -107,7 +107,8 @@ Friend Class spHydrostaticPressure
             ' The upper bound 3 * EType gives 1-based slots. Node i uses (i - 1) * 3 + 1 to + 3,
             ' so node 2 uses slots 4, 5 and 6.
             Dim forces(3 * elem.EType) As Double
-            ElementMatrices.SurfaceLoad(elem, f.FaceID, forces, 0, -1, model.Is2D, , True, AddressOf PressureAtPoint, Nothing, Nothing, Nothing)
+            Dim area As Double
+            ElementMatrices.SurfaceLoad(elem, f.FaceID, forces, 0, -1, model.Is2D, area, True, AddressOf PressureAtPoint, Nothing, Nothing, Nothing)
 
             For i As Integer = 1 To elem.EType
                 equations.ApplyLoad(elem.Node(i), PointLoad.PointLoadType.ForceX, forces((i - 1) * 3 + 1), loadCaseId)

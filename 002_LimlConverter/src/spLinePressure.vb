@@ -174,7 +174,7 @@ Friend Class spLinePressure
             ' Scratch buffer for moments, reused across all faces in the selection.
             Dim forces(60) As Double
             For Each f As AFace In model.NamedSelections.FacesInSelection(namedSelection)
-                Dim e As ElementWrapper = model.GetElemFast(f.ElemID)
+                Dim e As ElementWrapper = model.Element(f.ElemID)
                 ' Only two- and three-node edge faces take a line load. Every other face in the
                 ' selection is skipped.
                 If e.FaceShape(f.FaceID) = FaceShapeType.Line2 Or e.FaceShape(f.FaceID) = FaceShapeType.Line3 Then
@@ -272,7 +272,7 @@ Friend Class spLinePressure
 
         Private Sub ApplyToFaces(ByVal model As ModelData, ByVal equations As ILoadable, ByVal loadCaseId As Integer, ByVal pressureX As Double, ByVal pressureY As Double, ByVal pressureZ As Double, ByVal namedSelection As INamedSelection)
             For Each f As AFace In model.NamedSelections.FacesInSelection(namedSelection)
-                Dim e As ElementWrapper = model.GetElemFast(f.ElemID)
+                Dim e As ElementWrapper = model.Element(f.ElemID)
                 ' Only two-node line elements qualify, and only through face 1. Other shapes and
                 ' faces in the selection are ignored.
                 If e.Shape = ShapeType.LINE2 And f.FaceID = 1 Then
