@@ -107,6 +107,15 @@ Friend Class TimeStepCollection
 
     Private ViewChanges As ViewNotificationType
 
+    Public Sub New()
+        Items = New Generic.Dictionary(Of Integer, TimeStep)
+        TimeValuesAndSteps = New Generic.List(Of TimeValueStep)
+        RequestedTimeStepSize = New ValueWithUnit(QuantityType.Time)
+        FieldValuesSummary = New FieldValueCollection
+        ViewChanges.Graphics = True
+        ViewChanges.Mesh = True
+    End Sub
+
     Private Sub AddTimeStep(ByVal timeStepID As Integer)
         'Adds  a time step based on the given id number.
         'If this time step already exists, nothing will be done

@@ -96,7 +96,7 @@ Module CommonCode
 
             If args.Count >= 2 Then
                 'Reattach console for display
-                AttachConsole(-1)
+                If Environment.OSVersion.Platform = PlatformID.Win32NT Then AttachConsole(-1)
                 Console.Out.WriteLine("")
                 ' Commands are case-insensitive. An unknown command only prints "Finished".
                 Dim command As String = Trim(args(1)).ToLower

@@ -649,8 +649,8 @@ Class EquationsEigenvalue
                 'the imaginary parts of the values are placed further up the vector, so take the odd indexes only
                 EigenValues(indexEigen) = soltemp((indexEigen - 1) * 2)
             Else
-                'take all values
-                EigenValues(indexEigen) = soltemp(indexEigen - 1)
+                'take all values (the dense solvers return them in temp, ARPACK in soltemp)
+                EigenValues(indexEigen) = If(UseDenseSolver, temp, soltemp)(indexEigen - 1)
             End If
         Next
 

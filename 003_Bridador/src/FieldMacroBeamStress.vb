@@ -77,14 +77,14 @@ Class FieldMacroBeamStress
 	End Function
 
 	Dim MultiMaxAndMin As MaxAndMinClass
-	Dim FieldVariablesForMultiMaxAndMin As FieldVariableCollection
+	Dim FieldVariablesForMultiMaxAndMin As SolutionVariableCollection
 
 	''' <summary>
 	''' With a single variable active the base range is used. Otherwise the combined range of points
 	''' 1 to 4 is used; the user-defined point is left out. That range is kept while the same
 	''' collection instance is passed in, and a different instance forces a rebuild.
 	''' </summary>
-	Public Overrides Function ActiveMaxAndMin(ByVal fieldVariables As FieldVariableCollection) As MaxAndMinClass
+	Public Overrides Function ActiveMaxAndMin(ByVal fieldVariables As SolutionVariableCollection) As MaxAndMinClass
 		Dim x = ActiveFieldVariableId(fieldVariables)
 		If x <> FieldVariableType.None Then
 			Return MyBase.ActiveMaxAndMin(fieldVariables)
@@ -101,7 +101,7 @@ Class FieldMacroBeamStress
 
 	End Function
 
-	Public Overrides Sub RenderGraphics(ByVal model As ModelData, ByVal displayInfo As ViewSettings, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal activeFieldVariables As FieldVariableCollection, ByVal maxAndMin As MaxAndMinClass)
+	Public Overrides Sub RenderGraphics(ByVal model As ModelData, ByVal displayInfo As ViewSettings, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal activeFieldVariables As SolutionVariableCollection, ByVal maxAndMin As MaxAndMinClass)
 		If activeFieldVariables Is Nothing Then
 			Return
 		End If
@@ -121,7 +121,7 @@ Class FieldMacroBeamStress
 		End If
 	End Sub
 
-	Public Overrides Sub Generate(model As ModelData, ByVal fieldVariables As FieldVariableCollection, time As Double?, temperatures As GlobalVector, temperatureDiffs As Double())
+	Public Overrides Sub Generate(model As ModelData, ByVal fieldVariables As SolutionVariableCollection, time As Double?, temperatures As GlobalVector, temperatureDiffs As Double())
 
 		' Results from an external solver are not processed here.
 		If model.SolutionFromExternalSolver Then

@@ -762,7 +762,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' Computes element-coordinate stresses for continuum elements, per-ply stresses for shells,
     ''' and longitudinal stresses at section points for Timoshenko beams.
     ''' </summary>
-    Private Sub GenerateStressInElementCoordinates(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal time As Double?, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GenerateStressInElementCoordinates(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal time As Double?, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         ' Either marker field means an earlier run already filled shells or beams, so nothing is
         ' recomputed. A model with continuum elements only writes neither marker, so its stresses
         ' are computed again on each call.
@@ -923,7 +923,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' <summary>
     ''' Computes stress in ply axes at each ply's midplane only (sp = 0), for shells alone.
     ''' </summary>
-    Private Sub GenerateStressInPlyCoordinates(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GenerateStressInPlyCoordinates(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         ' The ply 1 midplane Stress11 field stands for all plies. Once it exists, nothing is
         ' recomputed.
         If fieldVariables.ElementItem(FieldVariableNames.PlyVariable(FieldVariableType.Stress11, 1, 0)) IsNot Nothing Then
@@ -958,7 +958,7 @@ Partial Friend Class FieldMacroShellLayers
 
         End If
     End Sub
-    Private Sub GenerateStrainInPlyCoordinates(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GenerateStrainInPlyCoordinates(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         If fieldVariables.ElementItem(FieldVariableNames.PlyVariable(FieldVariableType.Strain11, 1, 0)) IsNot Nothing Then
             'Do not repeat computation of stresses
         ElseIf Not ValidityAnalysisType(model.AnalysisType, model.Solver) Then
@@ -998,7 +998,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' Computes global stresses. Unlike the element-coordinate version, this method also accepts
     ''' Nonlinear3D.
     ''' </summary>
-    Private Sub GenerateStress(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GenerateStress(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         ' An element StressXX field or a bottom-ply one means the values already exist.
         If fieldVariables.ElementItem(FieldVariableType.StressXX) IsNot Nothing Or fieldVariables.ElementItem(FieldVariableNames.Bottom(FieldVariableType.StressXX)) IsNot Nothing Then
             'Do nothing
@@ -1052,7 +1052,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' global form (True) and shell values from the False form, and both give the scalar either
     ''' frame would.
     ''' </summary>
-    Private Sub GenerateStressVonMises(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GenerateStressVonMises(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         If fieldVariables.ElementItem(FieldVariableType.StressVonMises) IsNot Nothing Or fieldVariables.ElementItem(FieldVariableNames.Bottom(FieldVariableType.StressVonMises)) IsNot Nothing Then
             'Do nothing
         ElseIf model.AnalysisType <> AnalysisTypeType.MinCode And model.AnalysisType <> AnalysisTypeType.Static3D And model.AnalysisType <> AnalysisTypeType.StaticAxi And model.AnalysisType <> AnalysisTypeType.DynResp2D And model.AnalysisType <> AnalysisTypeType.DynResp3D And model.AnalysisType <> AnalysisTypeType.DynRespAxi And model.AnalysisType <> AnalysisTypeType.Eigen3D And model.AnalysisType <> AnalysisTypeType.Nonlinear3D Then
@@ -1163,7 +1163,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' Tresca comes from the principal stresses at each point. Like von Mises, the result does not
     ''' depend on the frame the stress components are in.
     ''' </summary>
-    Private Sub GenerateTrescaStress(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GenerateTrescaStress(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         If fieldVariables.ElementItem(FieldVariableType.StressTresca) IsNot Nothing Or fieldVariables.ElementItem(FieldVariableNames.Bottom(FieldVariableType.StressTresca)) IsNot Nothing Then
             'Do nothing
         ElseIf model.AnalysisType <> AnalysisTypeType.MinCode And model.AnalysisType <> AnalysisTypeType.Static3D And model.AnalysisType <> AnalysisTypeType.StaticAxi And model.AnalysisType <> AnalysisTypeType.DynResp2D And model.AnalysisType <> AnalysisTypeType.DynResp3D And model.AnalysisType <> AnalysisTypeType.DynRespAxi And model.AnalysisType <> AnalysisTypeType.Eigen3D And model.AnalysisType <> AnalysisTypeType.Nonlinear3D Then
@@ -1208,7 +1208,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' modelDimensions only sets how many displacement components continuum elements read. Shells
     ''' always read three.
     ''' </summary>
-    Private Sub GeneratePrincipalStrain(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose), ByVal modelDimensions As Integer)
+    Private Sub GeneratePrincipalStrain(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose), ByVal modelDimensions As Integer)
         If fieldVariables.ElementItem(FieldVariableType.PrincipalStrain1) IsNot Nothing Then
             'Skip
         ElseIf model.AnalysisType <> AnalysisTypeType.MinCode And model.AnalysisType <> AnalysisTypeType.Static3D And model.AnalysisType <> AnalysisTypeType.StaticAxi And model.AnalysisType <> AnalysisTypeType.DynResp2D And model.AnalysisType <> AnalysisTypeType.DynResp3D And model.AnalysisType <> AnalysisTypeType.DynRespAxi Then
@@ -1273,7 +1273,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' Stores the strain components as returned, shear unhalved. The principal-strain code does its
     ''' own halving.
     ''' </summary>
-    Private Sub GenerateStrain(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GenerateStrain(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         If fieldVariables.ElementItem(FieldVariableType.StrainXX) IsNot Nothing Or fieldVariables.ElementItem(FieldVariableNames.Bottom(FieldVariableType.StrainXX)) IsNot Nothing Then
             'skip
         ElseIf model.AnalysisType <> AnalysisTypeType.MinCode And model.AnalysisType <> AnalysisTypeType.Static3D And model.AnalysisType <> AnalysisTypeType.StaticAxi And model.AnalysisType <> AnalysisTypeType.DynResp2D And model.AnalysisType <> AnalysisTypeType.DynResp3D And model.AnalysisType <> AnalysisTypeType.DynRespAxi Then
@@ -1326,7 +1326,7 @@ Partial Friend Class FieldMacroShellLayers
 
         End If
     End Sub
-    Private Sub GeneratePrincipalStress(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of SimpleBridadorW.ElementPose))
+    Private Sub GeneratePrincipalStress(ByVal model As Bridador.ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         If fieldVariables.ElementItem(FieldVariableType.StressPrincipal1) IsNot Nothing Or fieldVariables.ElementItem(FieldVariableNames.Bottom(FieldVariableType.StressPrincipal1)) IsNot Nothing Then
             'Nothing to do
         ElseIf model.AnalysisType <> AnalysisTypeType.MinCode And model.AnalysisType <> AnalysisTypeType.Static3D And model.AnalysisType <> AnalysisTypeType.StaticAxi And model.AnalysisType <> AnalysisTypeType.DynResp2D And model.AnalysisType <> AnalysisTypeType.DynResp3D And model.AnalysisType <> AnalysisTypeType.DynRespAxi And model.AnalysisType <> AnalysisTypeType.Eigen3D And model.AnalysisType <> AnalysisTypeType.Nonlinear3D Then
@@ -1477,7 +1477,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' Dispatches by solver. Each branch derives only what the results lack, then averages to nodes
     ''' where that branch requires it.
     ''' </summary>
-    Public Overrides Sub Generate(ByVal model As ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal time As Double?, ByVal temperatures As GlobalVector, ByVal globalTemperatureDiffs() As Double, ByVal poses As List(Of SimpleBridadorW.ElementPose), ByVal modeFrequency As Double?)
+    Public Overrides Sub Generate(ByVal model As ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal time As Double?, ByVal temperatures As GlobalVector, ByVal globalTemperatureDiffs() As Double, ByVal poses As List(Of ElementPose), ByVal modeFrequency As Double?)
         Select Case model.Solver
             Case SolverType.Internal
                 ' When stress stiffness applies, stress macros are neither generated nor averaged

@@ -5,9 +5,9 @@
 Friend Class FieldVariableGroupSimple
 	Implements IFieldVariableGroup
 
-	Private FieldVariables As FieldVariableCollection
+	Private FieldVariables As SolutionVariableCollection
 
-	Public Sub New(fieldVariables As FieldVariableCollection)
+	Public Sub New(fieldVariables As SolutionVariableCollection)
 		Me.FieldVariables = fieldVariables
 	End Sub
 
@@ -30,13 +30,13 @@ Friend Class FieldVariableGroupSimple
 	Public Sub RebuiltMesh() Implements IFieldVariableGroup.RebuiltMesh
 	End Sub
 
-	Public Function ActiveFieldVariables() As FieldVariableCollection Implements IFieldVariableGroup.ActiveFieldVariables
+	Public Function ActiveFieldVariables() As SolutionVariableCollection Implements IFieldVariableGroup.ActiveFieldVariables
 		Return Me.FieldVariables
 	End Function
 	''' <summary>
 	''' The summary is the same collection as the active set.
 	''' </summary>
-	Private Function ActiveFieldVariables1() As FieldVariableCollection Implements IFieldVariableGroup.ActiveFieldVariablesSummary
+	Private Function ActiveFieldVariables1() As SolutionVariableCollection Implements IFieldVariableGroup.ActiveFieldVariablesSummary
 		Return Me.ActiveFieldVariables()
 	End Function
 

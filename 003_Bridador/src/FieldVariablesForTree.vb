@@ -1,5 +1,5 @@
 Friend Class FieldVariablesForTree
-    Private _FieldVariables As FieldVariableCollection
+    Private _FieldVariables As SolutionVariableCollection
 
     ''' <summary>
     ''' Used as a set: presence of a key means the branch is expanded, and the stored value is never
@@ -12,9 +12,9 @@ Friend Class FieldVariablesForTree
     ''' <summary>
     ''' Per-variable choice between node and element values, filled lazily by ActiveThing.
     ''' </summary>
-    Private _ActiveThings As New Dictionary(Of FieldVariableType, FieldVariableCollection.FieldVariableThingType)
+    Private _ActiveThings As New Dictionary(Of FieldVariableType, SolutionVariableCollection.FieldVariableThingType)
 
-    Public Sub New(ByVal fieldVariables As FieldVariableCollection)
+    Public Sub New(ByVal fieldVariables As SolutionVariableCollection)
         _FieldVariables = fieldVariables
     End Sub
 
@@ -55,7 +55,7 @@ Friend Class FieldVariablesForTree
             ' and only through their magnitude entry (the one VectorMag maps to itself), so each
             ' reaction group appears once.
             If Not NodeFieldVariable.IsReaction(fieldVariableId) Or _
-                (Not isDynamicModel And FieldVariableCollection.VectorMag(fieldVariableId) = fieldVariableId) Then
+                (Not isDynamicModel And FieldMacroVector.VectorMag(fieldVariableId) = fieldVariableId) Then
                 Dim name As String
                 ' The reaction magnitude entry stands for the whole reaction group, so it gets the
                 ' group name.
@@ -108,12 +108,12 @@ Friend Class FieldVariablesForTree
 
             ' ActiveThing throws when the active variable has neither node nor element values.
             If ActiveThing(ActiveFieldVariableId) = _
-        FieldVariableCollection.FieldVariableThingType.NodeValues Then
+        SolutionVariableCollection.FieldVariableThingType.NodeValues Then
 
                 Return _FieldVariables.NodeItem(ActiveFieldVariableId)
 
             ElseIf ActiveThing(ActiveFieldVariableId) = _
-        FieldVariableCollection.FieldVariableThingType.ElementValues Then
+        SolutionVariableCollection.FieldVariableThingType.ElementValues Then
 
                 Return _FieldVariables.ElementItem(ActiveFieldVariableId)
 
@@ -163,9 +163,9 @@ Friend Class FieldVariablesForTree
         End Set
     End Property
 
-    Public Property ActiveThing(ByVal fieldVariableId As FieldVariableType) As FieldVariableCollection.FieldVariableThingType
+    Public Property ActiveThing(ByVal fieldVariableId As FieldVariableType) As SolutionVariableCollection.FieldVariableThingType
         Get
-            Dim answer As FieldVariableCollection.FieldVariableThingType
+            Dim answer As SolutionVariableCollection.FieldVariableThingType
             ' On the first read the choice is cached: node values win over element values. It
             ' throws when the variable has neither.
             If _ActiveThings.TryGetValue(fieldVariableId, answer) Then
@@ -173,10 +173,10 @@ Friend Class FieldVariablesForTree
             Else
                 If _FieldVariables.NodeItem(fieldVariableId) IsNot Nothing Then
                     _ActiveThings(fieldVariableId) = _
-        FieldVariableCollection.FieldVariableThingType.NodeValues
+        SolutionVariableCollection.FieldVariableThingType.NodeValues
                 ElseIf _FieldVariables.ElementItem(fieldVariableId) IsNot Nothing Then
                     _ActiveThings(fieldVariableId) = _
-        FieldVariableCollection.FieldVariableThingType.ElementValues
+        SolutionVariableCollection.FieldVariableThingType.ElementValues
                 End If
 
                 If _ActiveThings.ContainsKey(fieldVariableId) Then
@@ -187,13 +187,13 @@ Friend Class FieldVariablesForTree
             End If
         End Get
 
-        Set(ByVal thingId As FieldVariableCollection.FieldVariableThingType)
+        Set(ByVal thingId As SolutionVariableCollection.FieldVariableThingType)
             ' Any other kind is ignored and leaves the choice unchanged.
             Select Case thingId
-                Case FieldVariableCollection.FieldVariableThingType.NodeValues
+                Case SolutionVariableCollection.FieldVariableThingType.NodeValues
                     SetActiveThing(fieldVariableId, thingId, _
                     AddressOf HasNode)
-                Case FieldVariableCollection.FieldVariableThingType.ElementValues
+                Case SolutionVariableCollection.FieldVariableThingType.ElementValues
                     SetActiveThing(fieldVariableId, thingId, _
                     AddressOf HasElement)
             End Select
@@ -201,7 +201,7 @@ Friend Class FieldVariablesForTree
     End Property
 
     Private Sub SetActiveThing(ByVal fieldVariableId As FieldVariableType, _
-                               ByVal thingId As FieldVariableCollection.FieldVariableThingType, _
+                               ByVal thingId As SolutionVariableCollection.FieldVariableThingType, _
                                ByVal hasVariable As HasFieldVar)
         ' Both sides are always evaluated, so this reads ActiveThing for fieldVariableId. That
         ' throws if the variable has neither node nor element values, so callers must pass a

@@ -33,7 +33,7 @@ Public Class FrmLinkRenvonix
         cmdOK.FlatStyle = Windows.Forms.FlatStyle.System
         Const BCM_SETSHIELD As Integer = &H160C
         ' A nonzero lParam shows the shield, which needs the System flat style set above.
-        SendMessage(cmdOK.Handle, BCM_SETSHIELD, CType(0, IntPtr), CType(-1, IntPtr))
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then SendMessage(cmdOK.Handle, BCM_SETSHIELD, CType(0, IntPtr), CType(-1, IntPtr))
     End Sub
 #End Region
 

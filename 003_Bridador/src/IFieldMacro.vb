@@ -5,7 +5,7 @@
 Interface IFieldMacro
     Inherits ISolutionObjectNonGlobal
     Property ActiveComponent As String
-    Property ActiveThing As FieldVariableCollection.FieldVariableThingType
+    Property ActiveThing As SolutionVariableCollection.FieldVariableThingType
     Function IncludedFieldVariables() As IList(Of FieldVariableType)
     Function Components() As Dictionary(Of String, List(Of FieldVariableType))
     Sub StoreExpandedState(ByVal isExpanded As Boolean)
@@ -16,17 +16,17 @@ Interface IFieldMacro
     Sub GraphicsUnitChanger(ByVal mouseX As Integer, ByVal mouseY As Integer)
     Sub ChangeUnits(ByVal newSystem As UnitSystem, ByVal convertValues As Boolean)
     Function MacroDisplayName() As String
-    Function ActiveCombinedNameSubNameForDisplay(ByVal fieldVariables As FieldVariableCollection) As String
+    Function ActiveCombinedNameSubNameForDisplay(ByVal fieldVariables As SolutionVariableCollection) As String
     ''' <summary>
     ''' componentName and fieldVariables default to Nothing when omitted, so implementers must
     ''' accept calls without them.
     ''' </summary>
-    Function CombinedName(ByVal fieldVariableId As FieldVariableType, Optional ByVal componentName As String = Nothing, Optional ByVal fieldVariables As FieldVariableCollection = Nothing) As String
-    Function ActiveMaxAndMin(ByVal fieldVariables As FieldVariableCollection) As MaxAndMinClass
+    Function CombinedName(ByVal fieldVariableId As FieldVariableType, Optional ByVal componentName As String = Nothing, Optional ByVal fieldVariables As SolutionVariableCollection = Nothing) As String
+    Function ActiveMaxAndMin(ByVal fieldVariables As SolutionVariableCollection) As MaxAndMinClass
     ''' <summary>
     ''' Both time and modeFrequency are nullable, so implementers must handle Nothing for either.
     ''' </summary>
-    Sub Generate(ByVal model As ModelData, ByVal fieldVariables As FieldVariableCollection, ByVal time? As Double, ByVal temperatures As GlobalVector, ByVal globalTemperatureDiffs As Double(), ByVal elementOrientations As List(Of ElementProperties), ByVal modeFrequency As Double?)
+    Sub Generate(ByVal model As ModelData, ByVal fieldVariables As SolutionVariableCollection, ByVal time? As Double, ByVal temperatures As GlobalVector, ByVal globalTemperatureDiffs As Double(), ByVal elementOrientations As List(Of ElementProperties), ByVal modeFrequency As Double?)
     ReadOnly Property MacroId As FieldVariableType
     ''' <summary>
     ''' The solver is passed in, so the required field variables may differ per solver.

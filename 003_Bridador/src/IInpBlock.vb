@@ -11,4 +11,6 @@ Friend Interface IInpBlock
 
   ReadOnly Property LineNumber As Integer
 
+  ReadOnly Property Keyword As String
+
 End Interface

@@ -24,7 +24,7 @@ Partial Friend Class InpBlock
         End If
     End Sub
 
-    Public ReadOnly Property Keyword As String
+    Public ReadOnly Property Keyword As String Implements IInpBlock.Keyword
         Get
             Return _Keyword
         End Get

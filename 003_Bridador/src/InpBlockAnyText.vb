@@ -28,7 +28,7 @@ Friend Class InpBlockAnyText
         rawBlock.SetAnyText(Content)
     End Sub
 
-    Public ReadOnly Property Keyword As String
+    Public ReadOnly Property Keyword As String Implements IInpBlock.Keyword
         Get
             ' This block has no keyword.
             Return ""

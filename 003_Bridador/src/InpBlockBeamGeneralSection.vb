@@ -89,7 +89,7 @@ Friend Class InpBlockBeamGeneralSection
         Return "BEAM GENERAL SECTION"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

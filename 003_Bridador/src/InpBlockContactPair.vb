@@ -46,7 +46,7 @@ Friend Class InpBlockContactPair
         Return "CONTACT PAIR"
     End Function
 
-    Public ReadOnly Property Keyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

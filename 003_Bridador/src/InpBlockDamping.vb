@@ -22,7 +22,7 @@ Friend Class InpBlockDamping
         Return "DAMPING"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

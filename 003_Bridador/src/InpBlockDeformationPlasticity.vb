@@ -36,7 +36,7 @@ Friend Class InpBlockDeformationPlasticity
         Return "DEFORMATION PLASTICITY"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

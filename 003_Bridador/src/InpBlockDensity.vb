@@ -36,7 +36,7 @@ Class InpBlockDensity
         Return "DENSITY"
     End Function
 
-    ReadOnly Property BlockKeyword As String
+    ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -69,7 +69,7 @@ Friend Class InpBlockElgen
         Return "ELGEN"
     End Function
 
-    Public ReadOnly Property KeywordName As String
+    Public ReadOnly Property KeywordName As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -88,7 +88,7 @@ Friend Class InpBlockElset
         Return ParamElset
     End Function
 
-    Public ReadOnly Property KeywordName As String
+    Public ReadOnly Property KeywordName As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

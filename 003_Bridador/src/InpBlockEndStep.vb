@@ -15,7 +15,7 @@ Class InpBlockEndStep
         Return "END STEP"
     End Function
 
-    ReadOnly Property BlockKeyword As String
+    ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

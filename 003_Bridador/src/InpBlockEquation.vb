@@ -26,7 +26,7 @@ Friend Class InpBlockEquation
         Return "EQUATION"
     End Function
 
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

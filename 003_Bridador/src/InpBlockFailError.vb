@@ -13,7 +13,7 @@ Class InpBlockFailError
     End Sub
 #Region "Export"
 
-    Private ReadOnly Property BlockKeyword As String
+    Private ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return Keyword
         End Get

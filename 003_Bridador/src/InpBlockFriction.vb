@@ -35,7 +35,7 @@ Friend Class InpBlockFriction
         Return "FRICTION"
     End Function
 
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -27,7 +27,7 @@ Friend Class InpBlockGapConductance
         Return "GAP CONDUCTANCE"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -74,7 +74,7 @@ Friend Class InpBlockInclude
         Return "INCLUDE"
     End Function
 
-    Public ReadOnly Property KeywordName As String
+    Public ReadOnly Property KeywordName As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

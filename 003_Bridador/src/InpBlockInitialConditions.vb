@@ -157,7 +157,7 @@ Friend Class InpBlockInitialConditions
         Return "INITIAL CONDITIONS"
     End Function
 
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

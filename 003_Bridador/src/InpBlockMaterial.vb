@@ -46,7 +46,7 @@ Class InpBlockMaterial
         Return "MATERIAL"
     End Function
 
-    ReadOnly Property BlockKeyword As String
+    ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

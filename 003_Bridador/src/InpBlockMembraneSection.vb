@@ -40,7 +40,7 @@ Friend Class InpBlockMembraneSection
         Return "MEMBRANE SECTION"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return InpBlockMembraneSection.KeyWord
         End Get

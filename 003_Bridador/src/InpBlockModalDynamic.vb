@@ -25,7 +25,7 @@ Friend Class InpBlockModalDynamic
         Return "MODAL DYNAMIC"
     End Function
 
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -113,7 +113,7 @@ Friend Class InpBlockNcopy
         Return "NCOPY"
     End Function
 
-    Public ReadOnly Property KeywordName As String
+    Public ReadOnly Property KeywordName As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -115,7 +115,7 @@ Friend Class InpBlockNode
     Public Shared Function KeyWord() As String
         Return "NODE"
     End Function
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

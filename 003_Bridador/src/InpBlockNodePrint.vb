@@ -47,7 +47,7 @@ Friend Class InpBlockNodePrint
     Public Shared Function KeyWord() As String
         Return "NODE PRINT"
     End Function
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -30,7 +30,7 @@ Friend Class InpBlockNset
     Public Shared Function KeyWord() As String
         Return ParamNSET
     End Function
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -114,7 +114,7 @@ Friend Class InpBlockOrientation
         Return "ORIENTATION"
     End Function
 
-    Public ReadOnly Property KeywordText As String
+    Public ReadOnly Property KeywordText As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -58,7 +58,7 @@ Friend Class InpBlockPhysicalConstants
         Return "PHYSICAL CONSTANTS"
     End Function
 
-    Public ReadOnly Property KeywordText As String
+    Public ReadOnly Property KeywordText As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

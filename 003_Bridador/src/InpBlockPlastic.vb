@@ -46,7 +46,7 @@ Friend Class InpBlockPlastic
         Return "PLASTIC"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -142,7 +142,7 @@ Friend Class InpBlockShellSection
     End Function
 
     'Keyword
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -45,7 +45,7 @@ Friend Class InpBlockStep
     Public Shared Function KeyWord() As String
         Return "STEP"
     End Function
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

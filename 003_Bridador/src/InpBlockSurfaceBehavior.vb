@@ -47,7 +47,7 @@ Friend Class InpBlockSurfaceBehavior
         Return "SURFACE BEHAVIOR"
     End Function
 
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -32,7 +32,7 @@ Friend Class InpBlockSurfaceInteraction
         Return "SURFACE INTERACTION"
     End Function
 
-    Public ReadOnly Property BlockKeyword() As String
+    Public ReadOnly Property BlockKeyword() As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -48,7 +48,7 @@ Friend Class InpBlockTemperature
         Return "TEMPERATURE"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

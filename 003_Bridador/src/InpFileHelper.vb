@@ -137,7 +137,7 @@ Class InpBlockSurface
     Public Shared Function KeyWord() As String
         Return "SURFACE"
     End Function
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get
@@ -266,7 +266,7 @@ Class InpBlockTransform
         Return "TRANSFORM"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

@@ -173,7 +173,7 @@ Class InpBlockUnrecognized
         Return {"Keyword is not supported."}
     End Function
 
-    Private ReadOnly Property InpBlockKeyword As String
+    Private ReadOnly Property InpBlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return Me.Keyword
         End Get

@@ -4,6 +4,7 @@ Option Infer Off
 
 Imports System.Xml.Serialization
 
+<Serializable>
 Partial Class MaterialProperties
 
 
@@ -206,26 +207,10 @@ Partial Class MaterialProperties
             End If
         End If
     End Function
-    Public Enum LayerPropertyId
-        'Thickness is never asked of a layer because it's the same for all layers in a ply.
-        ThicknessX = 1
-        ThicknessY = 2
-        Thickness = 3
-        E1 = 5
-        E2 = 6
-        E3 = 7
-        G12 = 8
-        G23 = 9
-        G31 = 10
-        Nu12 = 11
-        Angle = 12
-    End Enum
-
     Public Property UserLayerValue(ByVal ValueId As LayerPropertyId, ByVal layerNum As Integer) As Double
         'When adding layers, we need to do it in order.
         Get
             ' The getter does not grow the array, so a layer past NumberOfLayers throws.
-            ' ThicknessX and ThicknessY match no case here and return 0.
             Select Case ValueId
                 Case LayerPropertyId.Thickness
                     Return LayerData(layerNum).UserThickness

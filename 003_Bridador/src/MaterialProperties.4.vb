@@ -421,6 +421,13 @@ Partial Class MaterialProperties
     End Sub
 
     ''' <summary>
+    ''' Materials sort by name, so sorted lists of materials read alphabetically.
+    ''' </summary>
+    Public Function CompareTo(obj As Object) As Integer Implements IComparable.CompareTo
+        Return String.Compare(Name, DirectCast(obj, MaterialProperties).Name, StringComparison.CurrentCultureIgnoreCase)
+    End Function
+
+    ''' <summary>
     ''' The groups are written in a different order from the one ReadLimlFile checks them in. The
     ''' reader looks up each group by name, so order within mat does not affect loading.
     ''' </summary>

@@ -14,14 +14,6 @@ Partial Class MaterialProperties
 
 #Region " Fields "
 
-  Public Property MechanicalType As MaterialTypeType
-  Public Property EMType As MaterialTypeType
-  Public Property PiezoElectricType As MaterialTypeType
-  ''' <summary>
-  ''' This is the highest PlyData index the ply loops touch, and those loops start at 1.
-  ''' </summary>
-  Public Property NumberOfPlies As Integer
-  Public Property NumberOfLayers As Integer
 
 #End Region
 

@@ -52,8 +52,6 @@ Partial Friend Class MaterialProperties
     Private PermittivityMatrix As LittleMatrix
     Private eMatrix As LittleMatrix
     Private PropertyNamesToIds As Dictionary(Of String, Integer)
-    Private _ManagerNodeExpanded As Boolean = False
-    Private _ManagerNodeExpandedInverted As Boolean = False
 
     ''' <summary>
     ''' The name-to-id map is built on the first call and kept. Assigning by indexer means a name

@@ -207,7 +207,7 @@ Partial Friend Class ModelToInpConverter
                     If directionOut = 0 Then
                         Throw New Exception("E909774") 'timeTableIndex version is not implemented for this constraint type
                     End If
-                    Dim pt As PointLoad.PointLoadType = PointLoad.AxisToDof(directionOut, If(constraint.IsRotation, PointLoad.VectorDof.Rotation, PointLoad.VectorDof.Displacement))
+                    Dim pt As PointLoad.PointLoadType = PointLoad.AxisToDof(directionOut, If(constraint.IsRotation, PointLoad.VectorDof.Rot, PointLoad.VectorDof.Displ))
                     Dim newConstraint As New ConstraintForExternalSolver
                     newConstraint.NodeId = nodeId
                     newConstraint.Dof = pt

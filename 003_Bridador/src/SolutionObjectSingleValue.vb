@@ -23,7 +23,7 @@ Implements ISolutionObjectNonGlobal
 	Public DisplayUnit As UnitClass
 
 	''' <summary>
-	''' Key of this object's result in a FieldVariableCollection; the same id survives DeepCopy.
+	''' Key of this object's result in a SolutionVariableCollection; the same id survives DeepCopy.
 	''' </summary>
 	Public ReadOnly SingleValueId As Integer
 
@@ -119,7 +119,7 @@ Implements ISolutionObjectNonGlobal
 	''' </summary>
 	Public MustOverride Function QuantityId() As QuantityType Implements ISolutionObjectNonGlobal.QuantityId
 
-	Public MustOverride Function EvaluateNative(model As ModelData, fieldVariables As FieldVariableCollection, ByRef errorMessage As String) As Double? Implements ISolutionObjectNonGlobal.EvaluateNative
+	Public MustOverride Function EvaluateNative(model As ModelData, fieldVariables As SolutionVariableCollection, ByRef errorMessage As String) As Double? Implements ISolutionObjectNonGlobal.EvaluateNative
 
 	''' <summary>
 	'''Value of parameter frmIntegral.Function to pass to SolutionObjectSingleValue when activating a SolutionObjectSingleValue
@@ -155,7 +155,7 @@ Implements ISolutionObjectNonGlobal
 		Throw New Exception("E236733")
 	End Sub
 
-	Public Function ManagerTreeNode(fieldVariables As FieldVariableCollection, model As ModelData, modelerAnalysisType As AnalysisTypeType, modelerSolver As SolverType, modelerStressStiffening As Boolean, hasSectionForces As Boolean, modelerHasElasticSupport As Boolean) As TreeNode Implements ISolutionObject.ManagerTreeNode
+	Public Function ManagerTreeNode(fieldVariables As SolutionVariableCollection, model As ModelData, modelerAnalysisType As AnalysisTypeType, modelerSolver As SolverType, modelerStressStiffening As Boolean, hasSectionForces As Boolean, modelerHasElasticSupport As Boolean) As TreeNode Implements ISolutionObject.ManagerTreeNode
 		Dim postfix = ""
 		Dim value = fieldVariables.Item(Me.SingleValueId)
 		' A value is shown only when both a result and a display unit exist, formatted in user
@@ -205,7 +205,7 @@ Implements ISolutionObjectNonGlobal
 	''' <summary>
 	''' Nothing is drawn for a single number.
 	''' </summary>
-	Public Sub RenderGraphics(model As ModelData, displayInfo As ViewSettings, slimDXDevice As SlimDX.Direct3D9.Device, activeFieldVariables As FieldVariableCollection, maxAndMin As MaxAndMinClass, isActive As Boolean, phase As Double) Implements ISolutionObject.RenderGraphics
+	Public Sub RenderGraphics(model As ModelData, displayInfo As ViewSettings, slimDXDevice As SlimDX.Direct3D9.Device, activeFieldVariables As SolutionVariableCollection, maxAndMin As MaxAndMinClass, isActive As Boolean, phase As Double) Implements ISolutionObject.RenderGraphics
 	End Sub
 
 	''' <summary>
@@ -343,7 +343,7 @@ Implements ISolutionObjectNonGlobal
 	''' </summary>
 	''' <param name="model">Model</param>
 	''' <param name="fieldVariables">Configuration's field variables</param>
-	Public Sub Generate([model] As ModelData, fieldVariables As FieldVariableCollection) Implements ISolutionObject.Generate
+	Public Sub Generate([model] As ModelData, fieldVariables As SolutionVariableCollection) Implements ISolutionObject.Generate
 		' Remove the old result first so the evaluation runs without the previous value present.
 		fieldVariables.DeleteSingleValue(Me.SingleValueId)
 		Dim message As String = Nothing

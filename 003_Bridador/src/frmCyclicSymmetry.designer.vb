@@ -1,5 +1,5 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-Friend Class frmCyclicSymmetry
+Partial Friend Class frmCyclicSymmetry
     Inherits System.Windows.Forms.Form
 
     'Form overrides dispose to clean up the component list.

@@ -120,14 +120,14 @@ Friend Class frmEquationCurve
                     ''Move start, end, and other points to a coordinate system with the start point on the +X axis and the other point in the +Y direction
 
 
-                    Dim StartPt As New Geometry.VectorDouble(InputBoxResults(0), InputBoxResults(1), InputBoxResults(2))
-                    Dim EndPt As New Geometry.VectorDouble(InputBoxResults(3), InputBoxResults(4), InputBoxResults(5))
-                    Dim OtherPt As New Geometry.VectorDouble(InputBoxResults(6), InputBoxResults(7), InputBoxResults(8))
+                    Dim StartPt As New VectorDouble(InputBoxResults(0), InputBoxResults(1), InputBoxResults(2))
+                    Dim EndPt As New VectorDouble(InputBoxResults(3), InputBoxResults(4), InputBoxResults(5))
+                    Dim OtherPt As New VectorDouble(InputBoxResults(6), InputBoxResults(7), InputBoxResults(8))
 
                     'Axes
-                    Dim Y As New Geometry.VectorDouble
-                    Dim X As New Geometry.VectorDouble
-                    Dim Z As New Geometry.VectorDouble
+                    Dim Y As New VectorDouble
+                    Dim X As New VectorDouble
+                    Dim Z As New VectorDouble
 
 
                     ' Y is the plane normal, built from the chords End to Start and End to Other.
@@ -259,14 +259,14 @@ Friend Class frmEquationCurve
                     ''Move start, end, and other points to a coordinate system with the start point on the +X axis and the other point in the +Y direction
 
 
-                    Dim Center As New Geometry.VectorDouble(InputBoxResults(0), InputBoxResults(1), InputBoxResults(2))
-                    Dim StartPt As New Geometry.VectorDouble(InputBoxResults(3), InputBoxResults(4), InputBoxResults(5))
-                    Dim EndPt As New Geometry.VectorDouble(InputBoxResults(6), InputBoxResults(7), InputBoxResults(8))
+                    Dim Center As New VectorDouble(InputBoxResults(0), InputBoxResults(1), InputBoxResults(2))
+                    Dim StartPt As New VectorDouble(InputBoxResults(3), InputBoxResults(4), InputBoxResults(5))
+                    Dim EndPt As New VectorDouble(InputBoxResults(6), InputBoxResults(7), InputBoxResults(8))
 
                     'Axes
-                    Dim Z As New Geometry.VectorDouble
-                    Dim X As New Geometry.VectorDouble
-                    Dim Y As New Geometry.VectorDouble
+                    Dim Z As New VectorDouble
+                    Dim X As New VectorDouble
+                    Dim Y As New VectorDouble
 
                     Dim CenterX As Double
                     Dim CenterY As Double
@@ -283,11 +283,11 @@ Friend Class frmEquationCurve
                     If Z.Magnitude = 0 Then
                         If StartPt.Z - Center.Z > Math.Sqrt((StartPt.X - Center.X) ^ 2 + (StartPt.Y - Center.Y) ^ 2) * 10 Then
                             'Circle is in YZ plane
-                            Z = Geometry.VectorDouble.UnitAxis(CommonCode.AxisType.X)
+                            Z = VectorDouble.UnitAxis(CommonCode.AxisType.X)
                         Else
 
                             'Circle is in XY plane
-                            Z = Geometry.VectorDouble.UnitAxis(CommonCode.AxisType.Z)
+                            Z = VectorDouble.UnitAxis(CommonCode.AxisType.Z)
                         End If
                     End If
                     X = StartPt.Minus(Center).Normalized()

@@ -38,7 +38,7 @@ Friend Class inpBlockAmplitude
 		Return "AMPLITUDE"
 	End Function
 
-	ReadOnly Property Keyword As String
+	ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
 		Get
 			Return KeyWord()
 		End Get

@@ -21,7 +21,7 @@ Friend Class InpBlockBuckle
 		Return "BUCKLE"
 	End Function
 
-	Public ReadOnly Property Keyword As String
+	Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
 		Get
 			Return KeyWord()
 		End Get

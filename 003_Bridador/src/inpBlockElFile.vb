@@ -62,7 +62,7 @@ Friend Class InpBlockElFile
 		Return "EL FILE"
 	End Function
 
-	ReadOnly Property Keyword As String
+	ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
 		Get
 			Return KeyWord()
 		End Get

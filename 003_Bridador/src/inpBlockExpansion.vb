@@ -49,7 +49,7 @@ Friend Class inpBlockExpansion
         Return "EXPANSION"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

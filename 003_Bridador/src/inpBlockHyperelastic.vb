@@ -61,7 +61,7 @@ Friend Class inpBlockHyperelastic
         Return "HYPERELASTIC"
     End Function
 
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

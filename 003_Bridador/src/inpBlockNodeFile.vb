@@ -69,7 +69,7 @@ Friend Class InpBlockNodeFile
 		Return "NODE FILE"
 	End Function
 
-	ReadOnly Property Keyword As String
+	ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
 		Get
 			Return KeyWord()
 		End Get

@@ -59,7 +59,7 @@ Friend Class InpBlockNfill
     Public Shared Function KeyWord() As String
         Return "NFILL"
     End Function
-    Public ReadOnly Property BlockKeyword As String
+    Public ReadOnly Property BlockKeyword As String Implements IInpBlock.Keyword
         Get
             Return KeyWord()
         End Get

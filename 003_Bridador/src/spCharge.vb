@@ -26,9 +26,9 @@ Friend Class spCharge
     ''' the summed element volume is zero, and nodes only when both sums are zero. Only one stage
     ''' ever applies load, and every stage applies the charge negated.
     ''' </summary>
-    Public Overrides Sub ApplyLoads(ByVal model As ModelData, ByVal equations As ILoadable, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of Bridador.Common.BridadorCommon.Geometry.ElementPose))
+    Public Overrides Sub ApplyLoads(ByVal model As ModelData, ByVal equations As ILoadable, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of ElementPose))
         ' No charge is applied in DC current analyses.
-        If model.AnalysisType = Common.BridadorCommon.AnalysisTypeType.DCCurrent3D Then Return
+        If model.AnalysisType = AnalysisTypeType.DCCurrent3D Then Return
         ' Despite its name this sums element volumes. It is the divisor that turns the total
         ' charge into a density.
         Dim Area As Double = 0
@@ -99,7 +99,7 @@ Friend Class spCharge
         End Get
     End Property
     Public Overrides Function EditUI(ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, _
-                                     ByVal maxNodeId As Integer, ByVal solver As Common.BridadorCommon.SolverType, ByVal analysisType As Common.BridadorCommon.AnalysisTypeType, ByVal ic As Boolean) As Boolean
+                                     ByVal maxNodeId As Integer, ByVal solver As SolverType, ByVal analysisType As AnalysisTypeType, ByVal ic As Boolean) As Boolean
         ' Time dependence is offered only when both the caller and this load type allow it.
         allowTimeDependence = allowTimeDependence And CanAllowTimeDependence
 
@@ -113,7 +113,7 @@ Friend Class spCharge
         If CommonCode.UIState.ShowForm(f, True, Nothing) = System.Windows.Forms.DialogResult.OK Then
             ViewChanges.Manager = True
             SelectionPropertyHelper.ChangeNamedSelection(NamedSelection, namedSelections, f.cboNS)
-            Me.ScalarValue = New LoadScalar(Common.BridadorCommon.QuantityType.Charge, f.LoadControls(0), Nothing)
+            Me.ScalarValue = New LoadScalar(QuantityType.Charge, f.LoadControls(0), Nothing)
             Return True
         End If
         Return False
@@ -154,19 +154,19 @@ Friend Class spCharge
         Return SelectionType.Elements Or SelectionType.Nodes Or SelectionType.Faces
     End Function
 
-    Public Overrides Function RotatableVertexBuffer(ByRef Display As Common.BridadorCommon.Display.ViewSettings, ByVal model As CommonCode.ModelData, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal time As Double, ByVal isActive As Boolean) As System.Collections.Generic.IList(Of CommonCode.VertexBufferWrapper)
+    Public Overrides Function RotatableVertexBuffer(ByRef Display As ViewSettings, ByVal model As ModelData, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal time As Double, ByVal isActive As Boolean) As System.Collections.Generic.IList(Of CommonCode.VertexBufferWrapper)
         Return New VertexBufferWrapper() {CommonCode.VertexBufferSpheres(Display, model, slimDXDevice, NamedSelection)}
     End Function
-    Public Shared Function ValidityAnalysisType(ByVal analysisType As Common.BridadorCommon.AnalysisTypeType, ByVal solver As Common.BridadorCommon.SolverType) As Boolean
+    Public Shared Function ValidityAnalysisType(ByVal analysisType As AnalysisTypeType, ByVal solver As SolverType) As Boolean
         ' Valid only for static 3D analyses with the internal solver.
-        Return solver = Common.BridadorCommon.SolverType.Internal And _
-            analysisType = Common.BridadorCommon.AnalysisTypeType.Static3D
+        Return solver = SolverType.Internal And _
+            analysisType = AnalysisTypeType.Static3D
     End Function
-    Public Overrides Sub ChangeUnits(ByVal newSystem As Common.BridadorCommon.UnitSystem, ByVal convertValues As Boolean)
+    Public Overrides Sub ChangeUnits(ByVal newSystem As UnitSystem, ByVal convertValues As Boolean)
         Me.ScalarValue = New LoadScalar(ScalarValue, newSystem, convertValues)
         Me.ViewChanges.Manager = True
     End Sub
-    Public Overrides Sub UpdateUnitSystem(ByVal system As Common.BridadorCommon.UnitSystem)
+    Public Overrides Sub UpdateUnitSystem(ByVal system As UnitSystem)
         Me.ScalarValue.UpdateUnitSystem(system)
     End Sub
 
@@ -175,7 +175,7 @@ Friend Class spCharge
     End Sub
     Public Overrides Function ComponentsByName() As CommonCode.LoadComponentsByName
         Dim lcbn As New LoadComponentsByName
-        lcbn.AddScalar(ScalarValue, Common.BridadorCommon.QuantityType.Charge, "value")
+        lcbn.AddScalar(ScalarValue, QuantityType.Charge, "value")
         Return lcbn
     End Function
 End Class

@@ -28,8 +28,8 @@ Friend Class spConvection
     ''' </summary>
     Sub New(ByVal namedSelection As INamedSelection, ByVal ambientTemperature As Double, ByVal heatTransferCoefficient As Double, ByVal configurations As IConfigurationCollection)
         MyBase.new(configurations)
-        Me.AmbientTemperature = New LoadScalar(Common.BridadorCommon.QuantityType.Temperature, ambientTemperature)
-        Me.HeatTransferCoefficient = New LoadScalar(Common.BridadorCommon.QuantityType.HeatFluxPerUnitTemperature, heatTransferCoefficient)
+        Me.AmbientTemperature = New LoadScalar(QuantityType.Temperature, ambientTemperature)
+        Me.HeatTransferCoefficient = New LoadScalar(QuantityType.HeatFluxPerUnitTemperature, heatTransferCoefficient)
         Me.NamedSelection = namedSelection
     End Sub
 
@@ -54,22 +54,22 @@ Friend Class spConvection
     ''' </summary>
     Private Sub Apply(ByVal model As ModelData, ByVal equations As ILoadable, _
         ByVal ambientTemp As DelegateVectorToDouble, ByVal htCoeff As DelegateVectorToDouble, _
-          ByVal poses As List(Of Bridador.Common.BridadorCommon.Geometry.ElementPose))
-        If model.AnalysisType = Common.BridadorCommon.AnalysisTypeType.ThermalSteady3D Or model.AnalysisType = Common.BridadorCommon.AnalysisTypeType.ThermalTransient3D Then
+          ByVal poses As List(Of ElementPose))
+        If model.AnalysisType = AnalysisTypeType.ThermalSteady3D Or model.AnalysisType = AnalysisTypeType.ThermalTransient3D Then
             For Each f In model.NamedSelections.FacesInSelection(NamedSelection)
                 Dim Face As FaceWrapper = model.Element(f.ElemID).Face(f.FaceID)
 
-                ElementMatrices.ApplyRobinBoundary(equations, Common.BridadorCommon.PointLoad.PointLoadType.Heatflux, Common.BridadorCommon.PointLoad.PointLoadType.Empty, Face, _
+                ElementMatrices.ApplyRobinBoundary(equations, PointLoad.PointLoadType.Heatflux, PointLoad.PointLoadType.Empty, Face, _
                     Function(position) htCoeff(position), Function(position) -htCoeff(position) * ambientTemp(position), poses(f.ElemID))
             Next
         End If
     End Sub
-    Public Overrides Sub ApplyLoads(ByVal model As ModelData, ByVal equations As ILoadable, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of Bridador.Common.BridadorCommon.Geometry.ElementPose))
+    Public Overrides Sub ApplyLoads(ByVal model As ModelData, ByVal equations As ILoadable, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of ElementPose))
         ' Values are read without time here; the transient overload passes its time to the same
         ' Apply.
         Apply(model, equations, Function(position) AmbientTemperature.Component.NativeValue(position), Function(position) HeatTransferCoefficient.Component.NativeValue(position), poses)
     End Sub
-    Public Overrides Sub ApplyLoadsAtTime(ByVal model As ModelData, ByVal equations As ILoadable, ByVal time As Double, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of Bridador.Common.BridadorCommon.Geometry.ElementPose))
+    Public Overrides Sub ApplyLoadsAtTime(ByVal model As ModelData, ByVal equations As ILoadable, ByVal time As Double, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of ElementPose))
         Apply(model, equations, Function(position) AmbientTemperature.Component.NativeValue(time, position), Function(position) HeatTransferCoefficient.Component.NativeValue(time, position), poses)
     End Sub
 
@@ -92,7 +92,7 @@ Friend Class spConvection
             ' The CCX solver rejects any mix of time and position dependence across the two
             ' values, not just within one. Ambient varying in time while the coefficient varies in
             ' position is also fatal.
-            If model.Solver = Common.BridadorCommon.SolverType.CCX AndAlso ((Me.AmbientTemperature.Component.DependsOnTime Or Me.HeatTransferCoefficient.Component.DependsOnTime) And (Me.AmbientTemperature.Component.DependsOnPosition Or Me.HeatTransferCoefficient.Component.DependsOnPosition)) Then
+            If model.Solver = SolverType.CCX AndAlso ((Me.AmbientTemperature.Component.DependsOnTime Or Me.HeatTransferCoefficient.Component.DependsOnTime) And (Me.AmbientTemperature.Component.DependsOnPosition Or Me.HeatTransferCoefficient.Component.DependsOnPosition)) Then
                 ret.ReportError(CommonUtilities.Capitalize(Me.DefaultNameShared) & " cannot be a function of both time and position with the CCX solver.", ErrorSeverity.Fatal)
             End If
         End If
@@ -120,7 +120,7 @@ Friend Class spConvection
         End Get
     End Property
     Public Overrides Function EditUI(ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, _
-                                     ByVal maxNodeId As Integer, ByVal solver As Common.BridadorCommon.SolverType, ByVal analysisType As Common.BridadorCommon.AnalysisTypeType, ByVal ic As Boolean) As Boolean
+                                     ByVal maxNodeId As Integer, ByVal solver As SolverType, ByVal analysisType As AnalysisTypeType, ByVal ic As Boolean) As Boolean
         allowTimeDependence = allowTimeDependence And CanAllowTimeDependence
 
         Dim f As New frmSelectionPropertyEditor
@@ -137,8 +137,8 @@ Friend Class spConvection
         If CommonCode.UIState.ShowForm(f, True, Nothing) = System.Windows.Forms.DialogResult.OK Then
             ViewChanges.Manager = True
             SelectionPropertyHelper.ChangeNamedSelection(NamedSelection, namedSelections, f.cboNS)
-            Me.AmbientTemperature = New LoadScalar(Common.BridadorCommon.QuantityType.Temperature, f.LoadControls(0), Nothing)
-            Me.HeatTransferCoefficient = New LoadScalar(Common.BridadorCommon.QuantityType.HeatFluxPerUnitTemperature, f.LoadControls(1), Nothing)
+            Me.AmbientTemperature = New LoadScalar(QuantityType.Temperature, f.LoadControls(0), Nothing)
+            Me.HeatTransferCoefficient = New LoadScalar(QuantityType.HeatFluxPerUnitTemperature, f.LoadControls(1), Nothing)
             Return True
         End If
         Return False
@@ -147,14 +147,14 @@ Friend Class spConvection
         ' Only faces are accepted, because the boundary is applied face by face.
         Return SelectionType.Faces
     End Function
-    Public Overrides Sub Render(ByRef Display As Common.BridadorCommon.Display.ViewSettings, ByVal model As CommonCode.ModelData, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal time As Double, ByVal isActive As Boolean)
+    Public Overrides Sub Render(ByRef Display As ViewSettings, ByVal model As ModelData, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal time As Double, ByVal isActive As Boolean)
         CreateSymbols(Display, model, slimDXDevice).Render(True, False)
     End Sub
     ''' <summary>
     ''' Builds one arrow of line segments per face whose element is visible. A missing selection
     ''' yields an empty buffer, and no visible faces yield an empty vertex array.
     ''' </summary>
-    Private Function CreateSymbols(ByRef displayInfo As Common.BridadorCommon.Display.ViewSettings, ByRef Model As ModelData, ByVal slimDXDevice As SlimDX.Direct3D9.Device) As VertexBufferWrapper
+    Private Function CreateSymbols(ByRef displayInfo As ViewSettings, ByRef Model As ModelData, ByVal slimDXDevice As SlimDX.Direct3D9.Device) As VertexBufferWrapper
         If NamedSelection Is Nothing Then Return New VertexBufferWrapper(slimDXDevice)
         ' This count must match the faces drawn in the second loop, because the vertex array is
         ' sized from it.
@@ -190,7 +190,7 @@ Friend Class spConvection
                     Vertices(i).Position = displayInfo.UnProjectPoint(Vertices(i).Position)
                 Next
 
-                Dim ElemPoseCache As Bridador.Common.BridadorCommon.Geometry.ElementPose = Model.DisplayCache.Pose(f.ElemID)
+                Dim ElemPoseCache As ElementPose = Model.DisplayCache.Pose(f.ElemID)
                 Dim center As SlimDX.Vector3 = (Model.Element(f.ElemID).FaceCenterApproxForDisplay(f.FaceID, ElemPoseCache).ToVector3())
                 ' Moves the arrow to the approximate face centre, using the pose from the display
                 ' cache.
@@ -255,20 +255,20 @@ Friend Class spConvection
     ''' <summary>
     ''' Valid only for steady or transient thermal analyses with the internal or CCX solver.
     ''' </summary>
-    Public Shared Function ValidityAnalysisType(ByVal analysisType As Common.BridadorCommon.AnalysisTypeType, ByVal solver As Common.BridadorCommon.SolverType) As Boolean
+    Public Shared Function ValidityAnalysisType(ByVal analysisType As AnalysisTypeType, ByVal solver As SolverType) As Boolean
         Select Case solver
-            Case Common.BridadorCommon.SolverType.Internal, Common.BridadorCommon.SolverType.CCX
-                Return analysisType = Common.BridadorCommon.AnalysisTypeType.ThermalSteady3D Or analysisType = Common.BridadorCommon.AnalysisTypeType.ThermalTransient3D
+            Case SolverType.Internal, SolverType.CCX
+                Return analysisType = AnalysisTypeType.ThermalSteady3D Or analysisType = AnalysisTypeType.ThermalTransient3D
             Case Else
                 Return False
         End Select
     End Function
-    Public Overrides Sub ChangeUnits(ByVal newSystem As Common.BridadorCommon.UnitSystem, ByVal convertValues As Boolean)
+    Public Overrides Sub ChangeUnits(ByVal newSystem As UnitSystem, ByVal convertValues As Boolean)
         Me.AmbientTemperature = New LoadScalar(AmbientTemperature, newSystem, convertValues)
         Me.HeatTransferCoefficient = New LoadScalar(HeatTransferCoefficient, newSystem, convertValues)
         Me.ViewChanges.Manager = True
     End Sub
-    Public Overrides Sub UpdateUnitSystem(ByVal system As Common.BridadorCommon.UnitSystem)
+    Public Overrides Sub UpdateUnitSystem(ByVal system As UnitSystem)
         Me.AmbientTemperature.UpdateUnitSystem(system)
         Me.HeatTransferCoefficient.UpdateUnitSystem(system)
     End Sub
@@ -294,8 +294,8 @@ Friend Class spConvection
     End Sub
     Public Overrides Function ComponentsByName() As CommonCode.LoadComponentsByName
         Dim lcbn As New LoadComponentsByName
-        lcbn.AddScalar(AmbientTemperature, Common.BridadorCommon.QuantityType.Temperature, "ambienttemp")
-        lcbn.AddScalar(HeatTransferCoefficient, Common.BridadorCommon.QuantityType.HeatFluxPerUnitTemperature, "coefficient")
+        lcbn.AddScalar(AmbientTemperature, QuantityType.Temperature, "ambienttemp")
+        lcbn.AddScalar(HeatTransferCoefficient, QuantityType.HeatFluxPerUnitTemperature, "coefficient")
         Return lcbn
     End Function
 End Class

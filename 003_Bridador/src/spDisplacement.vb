@@ -297,7 +297,7 @@ Friend Class spDisplacement
         Dim nodeIds = Me.NodesAppliedTo(model)
         Dim numEntities As Integer
         Dim i As Integer
-        Dim initialCoordinates = CommonCode.SlimDXCommon.MakeArrowHead(False)
+        Dim initialCoordinates = SlimDXCommon.MakeArrowHead(False)
         Dim initialNumEntities = initialCoordinates.Length
         For i = 0 To initialNumEntities - 1
             ' Scaling the arrow to the screen happens before any rotation, so its size stays
@@ -311,7 +311,7 @@ Friend Class spDisplacement
         If didone Then
             'Do the precalculations here.
             Dim direction As VectorDouble = Me.VectorValue.NativeTimeless()
-            rotationMatrix = CommonCode.SlimDXCommon.RotationMatrix(-1 * direction.ToVector3)
+            rotationMatrix = SlimDXCommon.RotationMatrix(-1 * direction.ToVector3)
             For i = 0 To initialNumEntities - 1
                 initialCoordinates(i).position = SlimDX.Vector3.TransformCoordinate(initialCoordinates(i).position, rotationMatrix)
                 initialCoordinates(i).normal = SlimDX.Vector3.TransformNormal(initialCoordinates(i).normal, rotationMatrix)
@@ -323,7 +323,7 @@ Friend Class spDisplacement
         For Each nodeId As Integer In nodeIds
             If model.NodeVisible(nodeId) Then numEntities += initialNumEntities
         Next
-        Dim c(numEntities - 1) As CommonCode.SlimDXCommon.VertexPositionNormalColor2
+        Dim c(numEntities - 1) As SlimDXCommon.VertexPositionNormalColor2
         Dim arrayIndex As Integer = 0
         ' This second pass over nodeIds must yield the same visible nodes as the counting pass
         ' above. Otherwise arrayIndex runs past the end of c.
@@ -334,7 +334,7 @@ Friend Class spDisplacement
                 arrayIndex += initialNumEntities
                 If Not didone Then
                     Dim direction = DirectionAtNode(model.Mesh, nodeId)
-                    rotationMatrix = CommonCode.SlimDXCommon.RotationMatrix(-1 * direction.ToVector3)
+                    rotationMatrix = SlimDXCommon.RotationMatrix(-1 * direction.ToVector3)
                     ' The rotation is applied while the arrow still sits at the origin.
                     ' Translating to the node first would swing the arrow around the origin
                     ' instead of turning it in place.

@@ -122,7 +122,7 @@ Friend Class spHeatFlux
         Dim allowTimeDependent = True
         ' The name includes the value summary, so any change to the value must set
         ' ViewChanges.Manager for the tree to show it.
-        Dim node = New Forms.MecwayUITreeNode.ManagerCustomTreeNode(Me.DisplayName & Me.ScalarValue.SummaryForManager, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), 54, "")
+        Dim node = New ManagerCustomTreeNode(Me.DisplayName & Me.ScalarValue.SummaryForManager, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), 54, "")
         SelectionPropertyHelper.ShowSuppressState(node, Me.SuppressedSomehow(container))
         If Me.NamedSelection IsNot Nothing AndAlso Not Me.NamedSelection.Hidden Then
             node.Nodes.Add(Me.NamedSelection.ManagerTreeNode(model, namedSelections, ""))

@@ -121,7 +121,7 @@ Friend Class spStressStiffening
             outlineNode.ReportError("Load will be ignored unless stress stiffening is also applied", ErrorType.Ignored)
         End If
     End Sub
-    Public Overrides Function NamedSelections() As List(Of mecwayg.INamedSelection)
-        Return New List(Of mecwayg.INamedSelection)
+    Public Overrides Function NamedSelections() As List(Of INamedSelection)
+        Return New List(Of INamedSelection)
     End Function
 End Class

@@ -1,0 +1,289 @@
+/*
+ * mecwayh.c - stand-in for the program's native curved-shell library "mecwayh.dll".
+ *
+ * The original library is not available. This is a small replacement, built as
+ * libmecwayh.so, which Mono finds beside Bridador.exe for Declare ... Lib "mecwayh.dll".
+ * It holds the entry points CurvedShellDll.vb has callers for (CurvedShell.vb,
+ * LittleMatrix.vb, IncompatibleHex8.vb); each computes what its managed twin computes:
+ *   Shell_Create, Shell_Delete                 keep a shell's node coordinates and directors
+ *   MidsurfaceNormal                           CurvedShell.MidsurfaceNormal
+ *   CovariantBasis                             CurvedShell.CovariantBasis
+ *   CovariantStrainDirectInterpolation         CurvedShell.CovariantStrainDirectInterpolation
+ *   TransformStrainDisplacementAndDoubleShear  CurvedShell.TransformStrainDisplacementAndDoubleShear
+ *   AddMatrixTimesScalar                       M += s O
+ *   BTDB6                                      K += s B^T D B (CurvedShell.StiffnessMatrix)
+ *
+ * Node arrays are 1-based (slot 0 unused). Matrices are column-major; strain-displacement
+ * matrices are 6 x (6 * nodes) with six dofs per node (three translations, three rotations)
+ * and rows in the order 11, 22, 33, 12, 23, 13.
+ * Shapes by node count: 3 TRI3 (nodes at (0,0), (1,0), (0,1)); 4 QUAD4 (counter-clockwise
+ * from (-1,-1)); 6 TRI6 and 8 QUAD8 in the program's order, corner and midside nodes
+ * alternating around the element from the first corner (TRI6 corners at (0,0), (1,0),
+ * (0,1); QUAD8 corners as QUAD4).
+ */
+
+#include <stdlib.h>
+#include <math.h>
+
+#define MAX_NODES 8
+
+typedef struct {
+    int numNodes;
+    double x[MAX_NODES + 1][3];        /* node coordinates */
+    double director[MAX_NODES + 1][3]; /* unit directors */
+} Shell;
+
+/* Shape functions N and their derivatives Nr, Ns at (r, s), 1-based. */
+static void ShapeFunctions(int numNodes, double r, double s, double *N, double *Nr, double *Ns)
+{
+    int i;
+    switch (numNodes) {
+    case 3:
+        N[1] = 1 - r - s; Nr[1] = -1; Ns[1] = -1;
+        N[2] = r;         Nr[2] = 1;  Ns[2] = 0;
+        N[3] = s;         Nr[3] = 0;  Ns[3] = 1;
+        break;
+    case 4: {
+        static const double nodeR[5] = {0, -1, 1, 1, -1};
+        static const double nodeS[5] = {0, -1, -1, 1, 1};
+        for (i = 1; i <= 4; i++) {
+            N[i] = 0.25 * (1 + nodeR[i] * r) * (1 + nodeS[i] * s);
+            Nr[i] = 0.25 * nodeR[i] * (1 + nodeS[i] * s);
+            Ns[i] = 0.25 * nodeS[i] * (1 + nodeR[i] * r);
+        }
+        break;
+    }
+    case 6: {
+        double l1 = 1 - r - s, l2 = r, l3 = s;
+        N[1] = l1 * (2 * l1 - 1); Nr[1] = 1 - 4 * l1;      Ns[1] = 1 - 4 * l1;
+        N[2] = 4 * l1 * l2;       Nr[2] = 4 * (l1 - l2);   Ns[2] = -4 * l2;
+        N[3] = l2 * (2 * l2 - 1); Nr[3] = 4 * l2 - 1;      Ns[3] = 0;
+        N[4] = 4 * l2 * l3;       Nr[4] = 4 * l3;          Ns[4] = 4 * l2;
+        N[5] = l3 * (2 * l3 - 1); Nr[5] = 0;               Ns[5] = 4 * l3 - 1;
+        N[6] = 4 * l3 * l1;       Nr[6] = -4 * l3;         Ns[6] = 4 * (l1 - l3);
+        break;
+    }
+    case 8: {
+        static const double nodeR[9] = {0, -1, 0, 1, 1, 1, 0, -1, -1};
+        static const double nodeS[9] = {0, -1, -1, -1, 0, 1, 1, 1, 0};
+        for (i = 1; i <= 8; i++) {
+            double ri = nodeR[i], si = nodeS[i];
+            if (ri != 0 && si != 0) {
+                N[i] = 0.25 * (1 + ri * r) * (1 + si * s) * (ri * r + si * s - 1);
+                Nr[i] = 0.25 * ri * (1 + si * s) * (2 * ri * r + si * s);
+                Ns[i] = 0.25 * si * (1 + ri * r) * (ri * r + 2 * si * s);
+            } else if (ri == 0) {
+                N[i] = 0.5 * (1 - r * r) * (1 + si * s);
+                Nr[i] = -r * (1 + si * s);
+                Ns[i] = 0.5 * si * (1 - r * r);
+            } else {
+                N[i] = 0.5 * (1 + ri * r) * (1 - s * s);
+                Nr[i] = 0.5 * ri * (1 - s * s);
+                Ns[i] = -s * (1 + ri * r);
+            }
+        }
+        break;
+    }
+    }
+}
+
+/* Covariant basis g1, g2, g3 (0-based vectors) at (r, s, t), x = sum N (X + t h/2 d). */
+static void Basis(const Shell *shell, double r, double s, double t, double h, double g[3][3])
+{
+    double N[MAX_NODES + 1], Nr[MAX_NODES + 1], Ns[MAX_NODES + 1];
+    int node, k;
+
+    ShapeFunctions(shell->numNodes, r, s, N, Nr, Ns);
+    for (k = 0; k < 3; k++) g[0][k] = g[1][k] = g[2][k] = 0.0;
+    for (node = 1; node <= shell->numNodes; node++) {
+        for (k = 0; k < 3; k++) {
+            double lever = t / 2 * h * shell->director[node][k];
+            g[0][k] += Nr[node] * (shell->x[node][k] + lever);
+            g[1][k] += Ns[node] * (shell->x[node][k] + lever);
+            g[2][k] += N[node] * h / 2 * shell->director[node][k];
+        }
+    }
+}
+
+/* Contracted row of the symmetric tensor pair (a, b), 1-based: 11 12 13 / 22 23 / 33. */
+static int Contract(int a, int b)
+{
+    static const int map[4][4] = {{0, 0, 0, 0}, {0, 1, 4, 6}, {0, 4, 2, 5}, {0, 6, 5, 3}};
+    return map[a][b];
+}
+
+/* Element (row, col), 1-based, of a column-major matrix with the given number of rows. */
+#define AT(matrix, rows, row, col) ((matrix)[((row) - 1) + (size_t)(rows) * ((col) - 1)])
+
+void *Shell_Create(int numNodes, double *x, double *y, double *z, double *dx, double *dy, double *dz)
+{
+    Shell *shell;
+    int node;
+
+    if (numNodes != 3 && numNodes != 4 && numNodes != 6 && numNodes != 8) return NULL;
+    shell = calloc(1, sizeof(Shell));
+    if (!shell) return NULL;
+    shell->numNodes = numNodes;
+    for (node = 1; node <= numNodes; node++) {
+        shell->x[node][0] = x[node];
+        shell->x[node][1] = y[node];
+        shell->x[node][2] = z[node];
+        shell->director[node][0] = dx[node];
+        shell->director[node][1] = dy[node];
+        shell->director[node][2] = dz[node];
+    }
+    return shell;
+}
+
+void Shell_Delete(void *value)
+{
+    free(value);
+}
+
+/* Unit normal dx/dr x dx/ds of the node surface; its sign follows the node order. */
+void MidsurfaceNormal(void *value, double r, double s, double *vx, double *vy, double *vz)
+{
+    const Shell *shell = value;
+    double N[MAX_NODES + 1], Nr[MAX_NODES + 1], Ns[MAX_NODES + 1];
+    double dr[3] = {0, 0, 0}, ds[3] = {0, 0, 0}, n[3], length;
+    int node, k;
+
+    ShapeFunctions(shell->numNodes, r, s, N, Nr, Ns);
+    for (node = 1; node <= shell->numNodes; node++) {
+        for (k = 0; k < 3; k++) {
+            dr[k] += Nr[node] * shell->x[node][k];
+            ds[k] += Ns[node] * shell->x[node][k];
+        }
+    }
+    n[0] = dr[1] * ds[2] - dr[2] * ds[1];
+    n[1] = dr[2] * ds[0] - dr[0] * ds[2];
+    n[2] = dr[0] * ds[1] - dr[1] * ds[0];
+    length = sqrt(n[0] * n[0] + n[1] * n[1] + n[2] * n[2]);
+    *vx = n[0] / length;
+    *vy = n[1] / length;
+    *vz = n[2] / length;
+}
+
+/* g1, g2, g3 into basis[1..3], [4..6], [7..9]; h is the effective thickness. */
+void CovariantBasis(void *value, double r, double s, double t, double h, double *basis)
+{
+    double g[3][3];
+    int i, k;
+
+    Basis(value, r, s, t, h, g);
+    basis[0] = 0.0;
+    for (i = 0; i < 3; i++) {
+        for (k = 0; k < 3; k++) basis[1 + 3 * i + k] = g[i][k];
+    }
+}
+
+/*
+ * Covariant strain-displacement rows rowFrom..rowTo (contracted numbering) at (r, s, t).
+ * The pairs 11, 12, 13, 22, 23 are built; row 33 stays zero.
+ */
+void CovariantStrainDirectInterpolation(void *value, double r, double s, double t, double h,
+                                        int rowFrom, int rowTo, double *B)
+{
+    const Shell *shell = value;
+    int numNodes = shell->numNodes, columns = 6 * numNodes;
+    double N[MAX_NODES + 1], Nr[MAX_NODES + 1], Ns[MAX_NODES + 1];
+    double basis[3][3], g[4][3];
+    int rowU, rowV, node, i, k;
+
+    ShapeFunctions(numNodes, r, s, N, Nr, Ns);
+    Basis(shell, r, s, t, h, basis);
+    for (i = 1; i <= 3; i++) {
+        for (k = 0; k < 3; k++) g[i][k] = basis[i - 1][k];
+    }
+    for (i = 0; i < 6 * columns; i++) B[i] = 0.0;
+
+    for (rowU = 1; rowU <= 2; rowU++) {
+        for (rowV = rowU; rowV <= 3; rowV++) {
+            int row = Contract(rowU, rowV);
+            if (row < rowFrom || row > rowTo) continue;
+            for (node = 1; node <= numNodes; node++) {
+                int start = 6 * (node - 1);
+                const double *d = shell->director[node];
+                double dN[4] = {0.0, Nr[node], Ns[node], 0.0};
+                /* d x g for g = g(rowV) and g(rowU) */
+                double dxgV[3], dxgU[3];
+                dxgV[0] = g[rowV][2] * d[1] - g[rowV][1] * d[2];
+                dxgV[1] = g[rowV][0] * d[2] - g[rowV][2] * d[0];
+                dxgV[2] = g[rowV][1] * d[0] - g[rowV][0] * d[1];
+                dxgU[0] = g[rowU][2] * d[1] - g[rowU][1] * d[2];
+                dxgU[1] = g[rowU][0] * d[2] - g[rowU][2] * d[0];
+                dxgU[2] = g[rowU][1] * d[0] - g[rowU][0] * d[1];
+                for (k = 0; k < 3; k++) {
+                    AT(B, 6, row, start + 1 + k) = 0.5 * (dN[rowU] * g[rowV][k] + dN[rowV] * g[rowU][k]);
+                    AT(B, 6, row, start + 4 + k) = h / 4 * t * dN[rowU] * dxgV[k];
+                    if (rowV == 3) {
+                        /* the director term differentiated with respect to t */
+                        AT(B, 6, row, start + 4 + k) += h / 4 * N[node] * dxgU[k];
+                    } else {
+                        AT(B, 6, row, start + 4 + k) += h / 4 * t * dN[rowV] * dxgU[k];
+                    }
+                }
+            }
+        }
+    }
+}
+
+/*
+ * Bbar = tensor transform of the rows of B by the 3 x 3 transform T, then rows 4-6
+ * doubled (tensor to engineering shear).
+ */
+void TransformStrainDisplacementAndDoubleShear(void *value, const double *B, const double *transform, double *result)
+{
+    const Shell *shell = value;
+    static const int tensorRow[7] = {0, 1, 2, 3, 1, 2, 1};
+    static const int tensorCol[7] = {0, 1, 2, 3, 2, 3, 3};
+    int columns = 6 * shell->numNodes;
+    int voigt, i, j, col;
+
+    for (i = 0; i < 6 * columns; i++) result[i] = 0.0;
+    for (voigt = 1; voigt <= 6; voigt++) {
+        for (i = 1; i <= 3; i++) {
+            for (j = 1; j <= 3; j++) {
+                int row = Contract(i, j);
+                double factor = AT(transform, 3, tensorRow[voigt], i) * AT(transform, 3, tensorCol[voigt], j);
+                for (col = 1; col <= columns; col++) {
+                    AT(result, 6, voigt, col) += AT(B, 6, row, col) * factor;
+                }
+            }
+        }
+    }
+    for (voigt = 4; voigt <= 6; voigt++) {
+        for (col = 1; col <= columns; col++) AT(result, 6, voigt, col) *= 2;
+    }
+}
+
+/* matrix += scalar * otherMatrix over size values. */
+void AddMatrixTimesScalar(double *matrix, const double *otherMatrix, double scalar, int size)
+{
+    int i;
+    for (i = 0; i < size; i++) matrix[i] += scalar * otherMatrix[i];
+}
+
+/* K (m x m) += scalar * B^T D B, with B 6 x m and D 6 x 6. */
+void BTDB6(double *K, const double *B, const double *D, double scalar, int m)
+{
+    double *DB = malloc(6 * (size_t)m * sizeof(double));
+    int i, j, a, b;
+
+    if (!DB) return;
+    for (j = 1; j <= m; j++) {
+        for (a = 1; a <= 6; a++) {
+            double sum = 0.0;
+            for (b = 1; b <= 6; b++) sum += AT(D, 6, a, b) * AT(B, 6, b, j);
+            AT(DB, 6, a, j) = sum;
+        }
+    }
+    for (j = 1; j <= m; j++) {
+        for (i = 1; i <= m; i++) {
+            double sum = 0.0;
+            for (a = 1; a <= 6; a++) sum += AT(B, 6, a, i) * AT(DB, 6, a, j);
+            AT(K, m, i, j) += scalar * sum;
+        }
+    }
+    free(DB);
+}
