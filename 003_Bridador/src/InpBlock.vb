@@ -36,6 +36,10 @@ Partial Friend Class InpBlock
         Data.Add(values.ToArray())
     End Sub
 
+    Public Sub AddDataLine(ByVal ParamArray values() As String)
+        Data.Add(values)
+    End Sub
+
     Public Sub AddToInpModel(ByVal model As InpModel, ByVal blocks As IList(Of IInpBlock), ByRef blockIndex As Integer) Implements IInpBlock.AddToInpModel
     End Sub
 

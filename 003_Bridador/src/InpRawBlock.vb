@@ -51,6 +51,10 @@ Friend Class InpRawBlock
         Data.Add(values.ToArray)
     End Sub
 
+    Public Sub AddDataLine(ByVal ParamArray values() As String)
+        Data.Add(values)
+    End Sub
+
     Public Sub SetAnyText(ByVal newText As String)
         AnyText = newText
     End Sub
@@ -122,6 +126,10 @@ Friend Class InpRawBlock
     ''' the full name. Several matches keep the key only if it is itself a full name. No match drops
     ''' the parameter. Example: with ELSET and ELEMENT, ELS becomes ELSET and EL is dropped.
     ''' </summary>
+    Public Sub CompleteParameterNames(ByVal ParamArray fullNames() As String)
+        CompleteParameterNames(CType(fullNames, IList(Of String)))
+    End Sub
+
     Public Sub CompleteParameterNames(ByVal fullNames As IList(Of String))
         Dim completedParameters As New Dictionary(Of String, String)
         For Each abbrev As String In Parameters.Keys

@@ -127,7 +127,7 @@ Friend Class ViewPort
         Using bmp As New Bitmap(size, size, PixelFormat.Format32bppArgb)
             Using g = Graphics.FromImage(bmp), font As New Font(FontFamily.GenericMonospace, 8.0F, If(bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point), brush As New SolidBrush(textColor)
                 g.Clear(Color.Transparent)
-                g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAliasGridFit
+                g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAliasGridFit
                 For cell = 0 To SlimDXCommon.FontCharacters.Length - 1
                     Dim x = (cell Mod cellsPerRow) * SlimDXCommon.FontCellSize
                     Dim y = (cell \ cellsPerRow) * SlimDXCommon.FontCellSize
@@ -146,7 +146,7 @@ Friend Class ViewPort
         Dim picture As Bitmap
         Try
             picture = TryCast(My.Resources.ResourceManager.GetObject(name, My.Resources.Culture), Bitmap)
-        Catch ex As Resources.MissingManifestResourceException
+        Catch ex As System.Resources.MissingManifestResourceException
             Return Nothing
         End Try
         If picture Is Nothing Then Return Nothing
@@ -164,7 +164,7 @@ Friend Class ViewPort
             Dim row(picture.Width * 4 - 1) As Byte
             Dim locked = texture.LockRectangle(0, LockFlags.None)
             For y = 0 To picture.Height - 1
-                Runtime.InteropServices.Marshal.Copy(bits.Scan0 + y * bits.Stride, row, 0, row.Length)
+                System.Runtime.InteropServices.Marshal.Copy(bits.Scan0 + y * bits.Stride, row, 0, row.Length)
                 locked.Data.Position = y * locked.Pitch
                 locked.Data.Write(row, 0, row.Length)
             Next
@@ -190,7 +190,7 @@ Friend Class ViewPort
             Using bmp As New Bitmap(panel.ClientSize.Width, panel.ClientSize.Height, PixelFormat.Format32bppArgb)
                 panel.DrawToBitmap(bmp, New Rectangle(Point.Empty, panel.ClientSize))
                 Dim format As ImageFormat
-                Select Case IO.Path.GetExtension(fileName).ToLowerInvariant()
+                Select Case System.IO.Path.GetExtension(fileName).ToLowerInvariant()
                     Case ".bmp" : format = ImageFormat.Bmp
                     Case ".jpg", ".jpeg" : format = ImageFormat.Jpeg
                     Case ".gif" : format = ImageFormat.Gif

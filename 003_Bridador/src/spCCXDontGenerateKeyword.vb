@@ -98,10 +98,10 @@ Friend Class spCCXDontGenerateKeyword
     End Function
 #End Region
 
-    Public Overrides Sub StoreExpandedState(ByVal isExpanded As Boolean)
+    Public Shadows Sub StoreExpandedState(ByVal isExpanded As Boolean)
     End Sub
 
-    Public Overrides Sub WriteLimlFile(ByVal Writer As XmlWriter, ByVal fileFormatVersion As LimlFormatVersion)
+    Public Overrides Sub WriteLimlFile(ByVal Writer As XmlWriter)
         Writer.WriteStartElement(Me.TypeName)
         ' Written only when true, so unsuppressed items carry no suppressed attribute.
         If Me.Suppressed Then
@@ -116,5 +116,12 @@ Friend Class spCCXDontGenerateKeyword
     End Sub
     Public Overrides Function NamedSelections() As System.Collections.Generic.List(Of INamedSelection)
         Return New List(Of INamedSelection)
+    End Function
+
+    Protected Overrides Sub InstantiateValues()
+    End Sub
+
+    Public Overrides Function ComponentsByName() As LoadComponentsByName
+        Return New LoadComponentsByName()
     End Function
 End Class

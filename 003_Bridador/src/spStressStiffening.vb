@@ -88,9 +88,9 @@ Friend Class spStressStiffening
 
 #Region " Writing Liml File "
 
-    Public Overrides Sub WriteLimlFile(ByVal writer As XmlWriter, ByVal fileFormatVersion As LimlFormatVersion)
+    Public Overrides Sub WriteLimlFile(ByVal writer As XmlWriter)
         writer.WriteStartElement(TypeName)
-        SuppressedStates.WriteLimlFile(writer, fileFormatVersion)
+        SuppressedStates.WriteLimlFile(writer)
         writer.WriteEndElement()
     End Sub
 
@@ -106,7 +106,7 @@ Friend Class spStressStiffening
     End Function
 #End Region
 
-    Public Overrides Sub StoreExpandedState(ByVal isExpanded As Boolean)
+    Public Shadows Sub StoreExpandedState(ByVal isExpanded As Boolean)
     End Sub
 
     Public Overrides Sub ChangeUnits(ByVal newSystem As UnitSystem, ByVal convertValues As Boolean)
@@ -123,5 +123,12 @@ Friend Class spStressStiffening
     End Sub
     Public Overrides Function NamedSelections() As List(Of INamedSelection)
         Return New List(Of INamedSelection)
+    End Function
+
+    Protected Overrides Sub InstantiateValues()
+    End Sub
+
+    Public Overrides Function ComponentsByName() As LoadComponentsByName
+        Return New LoadComponentsByName()
     End Function
 End Class
