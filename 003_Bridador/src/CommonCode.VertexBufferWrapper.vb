@@ -120,7 +120,7 @@ Partial Module CommonCode
         ''' Draws the buffer untextured. disposeAfter frees it once drawn, for buffers made for
         ''' one frame; lighting tells that the vertices are lit through their normals.
         ''' </summary>
-        Public Sub Render(disposeAfter As Boolean, Optional lighting As Boolean = False)
+        Public Sub Render(Optional disposeAfter As Boolean = False, Optional lighting As Boolean = False)
             If _Device IsNot Nothing Then _Device.SetTexture(0, Nothing)
             Draw(0, -1)
             If disposeAfter Then Dispose()

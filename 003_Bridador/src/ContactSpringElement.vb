@@ -17,13 +17,13 @@ Friend Class ContactSpringElement
 		Return New PointLoad.PointLoadType() {PointLoad.PointLoadType.DisplX, PointLoad.PointLoadType.DisplY, PointLoad.PointLoadType.DisplZ}
 	End Function
 
-	Public ReadOnly Property Etype() As Integer
+	Public ReadOnly Property Etype() As Integer Implements IElementForSolver.Etype
 		Get
 			Return 2
 		End Get
 	End Property
 
-	Public ReadOnly Property Links() As Integer()
+	Public ReadOnly Property Links() As Integer() Implements IElementForSolver.Links
 		Get
 			Return _Links
 		End Get

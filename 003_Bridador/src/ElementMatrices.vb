@@ -2464,5 +2464,14 @@ Friend Class ElementMatrices
         TractionLoadVector
         MatrixToMatrix
         ScalarToSingleScalar
+        ' Older names for the modes above, still used by callers. Each integrates the scalar times
+        ' N_i, one row per face node, except RhatSquared, which integrates a matrix.
+        Mass = ScalarToScalarPerNode
+        ConsistentMass = ScalarToScalarPerNode
+        Fs_X_Fs = ScalarToScalarPerNode
+        IntegrateResults = ScalarToScalarPerNode
+        NoPartialDer = ScalarToScalarPerNode
+        LoadScalingTerms = ScalarToScalarPerNode
+        RhatSquared = MatrixToMatrix
     End Enum
 End Class

@@ -39,7 +39,7 @@ Friend Class EquationsEigenvalueComplexUnsymmetric
             End Get
             Set(ByVal value As MathDll.MKL_Complex16)
                 ' Dofs that are not positive have no equation; writes to them are dropped.
-                If row < 1 Or col < 1 Or row > NumRows Or col > NumRows Then Exit Sub
+                If row < 1 Or col < 1 Or row > NumRows Or col > NumRows Then Exit Property
                 Rows(row)(col) = value
             End Set
         End Property
@@ -270,8 +270,8 @@ Friend Class EquationsEigenvalueComplexUnsymmetric
             Throw New SolverException("Mass matrix is singular. Material properties may be zero.")
         End If
         Dim values() As System.Numerics.Complex = Nothing
-        Dim vectors(,) As System.Numerics.Complex = Nothing
-        DenseEigen(a, n, values, vectors)
+        Dim schurVectors(,) As System.Numerics.Complex = Nothing
+        DenseEigen(a, n, values, schurVectors)
 
         ' Keep the eigenvalues of smallest magnitude, then order them by imaginary part.
         Dim order As New List(Of Integer)(Enumerable.Range(0, n))
@@ -288,17 +288,18 @@ Friend Class EquationsEigenvalueComplexUnsymmetric
             Dim k As Integer = chosen(mode - 1)
             EigenValuesReal(mode) = values(k).Real
             EigenValuesImag(mode) = values(k).Imaginary
+            Dim vector() As System.Numerics.Complex = EigenvectorFromSchur(a, schurVectors, n, k)
             ' Unit length, with the largest component made real and positive.
             Dim norm As Double = 0, largest As System.Numerics.Complex = System.Numerics.Complex.Zero
             For row = 0 To n - 1
-                norm += vectors(row, k).Magnitude ^ 2
-                If vectors(row, k).Magnitude > largest.Magnitude Then largest = vectors(row, k)
+                norm += vector(row).Magnitude ^ 2
+                If vector(row).Magnitude > largest.Magnitude Then largest = vector(row)
             Next
             norm = Math.Sqrt(norm)
             Dim scale As System.Numerics.Complex = System.Numerics.Complex.One
             If norm > 0 Then scale = System.Numerics.Complex.Conjugate(largest) / (largest.Magnitude * norm)
             For row = 1 To n
-                Dim v As System.Numerics.Complex = vectors(row - 1, k) * scale
+                Dim v As System.Numerics.Complex = vector(row - 1) * scale
                 EigenvectorsReal(row, mode) = v.Real
                 EigenvectorsImag(row, mode) = v.Imaginary
             Next
@@ -353,12 +354,12 @@ Friend Class EquationsEigenvalueComplexUnsymmetric
     End Function
 
     ''' <summary>
-    ''' Eigenvalues and eigenvectors of a general complex matrix: Householder reduction to
-    ''' Hessenberg form, shifted QR to Schur form, then back substitution. h is destroyed; column k
-    ''' of vectors belongs to values(k).
+    ''' Eigenvalues of a general complex matrix: Householder reduction to Hessenberg form, then
+    ''' shifted QR to the Schur form h = z* · (original h) · z, which is left in h with the unitary
+    ''' z. values(k) is h(k, k); EigenvectorFromSchur gives its eigenvector.
     ''' </summary>
-    Private Shared Sub DenseEigen(ByVal h(,) As System.Numerics.Complex, ByVal n As Integer, ByRef values() As System.Numerics.Complex, ByRef vectors(,) As System.Numerics.Complex)
-        Dim z(n - 1, n - 1) As System.Numerics.Complex
+    Private Shared Sub DenseEigen(ByVal h(,) As System.Numerics.Complex, ByVal n As Integer, ByRef values() As System.Numerics.Complex, ByRef z(,) As System.Numerics.Complex)
+        ReDim z(n - 1, n - 1)
         For i = 0 To n - 1
             z(i, i) = System.Numerics.Complex.One
         Next
@@ -490,36 +491,39 @@ Friend Class EquationsEigenvalueComplexUnsymmetric
         For i = 0 To n - 1
             values(i) = h(i, i)
         Next
+    End Sub
 
-        ' Eigenvectors of the triangular form, then back to the original basis.
+    ''' <summary>
+    ''' Eigenvector k of the original matrix from its Schur form h and unitary z: back substitution
+    ''' in the triangle, then back to the original basis.
+    ''' </summary>
+    Private Shared Function EigenvectorFromSchur(ByVal h(,) As System.Numerics.Complex, ByVal z(,) As System.Numerics.Complex, ByVal n As Integer, ByVal k As Integer) As System.Numerics.Complex()
         Dim norm As Double = 0
         For i = 0 To n - 1
             For j = i To n - 1
                 norm = Math.Max(norm, h(i, j).Magnitude)
             Next
         Next
-        Dim small As Double = Math.Max(norm, 1.0E-300) * eps
-        ReDim vectors(n - 1, n - 1)
+        Dim small As Double = Math.Max(norm, 1.0E-300) * 0.0000000000000002220446
         Dim y(n - 1) As System.Numerics.Complex
-        For k = 0 To n - 1
-            Array.Clear(y, 0, n)
-            y(k) = System.Numerics.Complex.One
-            For i = k - 1 To 0 Step -1
-                Dim sum As System.Numerics.Complex = System.Numerics.Complex.Zero
-                For j = i + 1 To k
-                    sum += h(i, j) * y(j)
-                Next
-                Dim denominator As System.Numerics.Complex = h(i, i) - h(k, k)
-                If denominator.Magnitude < small Then denominator = small
-                y(i) = -sum / denominator
+        y(k) = System.Numerics.Complex.One
+        For i = k - 1 To 0 Step -1
+            Dim sum As System.Numerics.Complex = System.Numerics.Complex.Zero
+            For j = i + 1 To k
+                sum += h(i, j) * y(j)
             Next
-            For i = 0 To n - 1
-                Dim sum As System.Numerics.Complex = System.Numerics.Complex.Zero
-                For j = 0 To k
-                    sum += z(i, j) * y(j)
-                Next
-                vectors(i, k) = sum
-            Next
+            Dim denominator As System.Numerics.Complex = h(i, i) - h(k, k)
+            If denominator.Magnitude < small Then denominator = small
+            y(i) = -sum / denominator
         Next
-    End Sub
+        Dim vector(n - 1) As System.Numerics.Complex
+        For i = 0 To n - 1
+            Dim sum As System.Numerics.Complex = System.Numerics.Complex.Zero
+            For j = 0 To k
+                sum += z(i, j) * y(j)
+            Next
+            vector(i) = sum
+        Next
+        Return vector
+    End Function
 End Class

@@ -478,6 +478,37 @@ Friend Class FieldMacroFormula
         AssignFieldVariableNamesAndIds()
     End Sub
 
+    ''' <summary>
+    ''' Writes what ReadLimlFile reads. The field variable names are written for the result type,
+    ''' so reading them back restores both the type and the ids.
+    ''' </summary>
+    Public Overrides Sub WriteLimlFile(ByRef Writer As Xml.XmlWriter)
+        Dim names = FieldVariableNames.GetInstance()
+        Writer.WriteStartElement(DefaultDisplayNameStatic())
+        Writer.WriteAttributeString("name", _Name)
+        WriteLimlFileCommon(Writer)
+        If ResultType = FieldType.ScalarField Then
+            Writer.WriteAttributeString("fieldscalar", names.FieldVariableShortName(ScalarFieldVariableId))
+        ElseIf ResultType = FieldType.VectorField Then
+            Writer.WriteAttributeString("fieldmag", names.FieldVariableShortName(VectorFieldVariableIds(0)))
+            Writer.WriteAttributeString("fieldx", names.FieldVariableShortName(VectorFieldVariableIds(1)))
+            Writer.WriteAttributeString("fieldy", names.FieldVariableShortName(VectorFieldVariableIds(2)))
+            Writer.WriteAttributeString("fieldz", names.FieldVariableShortName(VectorFieldVariableIds(3)))
+        End If
+        Writer.WriteStartElement("resultunit")
+        Writer.WriteAttributeString("exponents", UnitClass.QuantityIdString(ResultUnit.Quantity))
+        Writer.WriteString(ResultUnit.ToString())
+        Writer.WriteEndElement()
+        For Each u As UnitClass In Units.Values
+            Writer.WriteStartElement("unit")
+            Writer.WriteAttributeString("exponents", UnitClass.QuantityIdString(u.Quantity))
+            Writer.WriteString(u.ToString())
+            Writer.WriteEndElement()
+        Next
+        Writer.WriteElementString("formula", FormulaString())
+        Writer.WriteEndElement()
+    End Sub
+
     Public Overrides Function UnitQuantity() As QuantityType
         Return ResultUnit.Quantity
     End Function

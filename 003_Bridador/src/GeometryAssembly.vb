@@ -714,7 +714,7 @@ Class GeometryAssembly
         Else
             nodeText = Me.OccurrenceName
         End If
-        Dim node As New ManagerCustomTreeNode(nodeText, New GeometryAssemblyOperations(Me, geometries, modelermodel, rootAssembly), MenuIcon.MenuIconSet.Assembly, "")
+        Dim node As New ManagerCustomTreeNode(nodeText, New GeometryAssemblyOperations(Me, geometries, modelermodel, rootAssembly), ImageIndex.Assembly, "")
         If Not Visible Then
             node.ImageIndex = 89
             node.SelectedImageIndex = 89

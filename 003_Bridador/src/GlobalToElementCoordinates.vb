@@ -32,7 +32,8 @@ Friend Class GlobalToElementCoordinates
     ''' </summary>
     Public Function Find(point As VectorDouble) As Boolean
         For elemId As Integer = 1 To Mesh.NumberOfElements
-            If BoundingBoxes IsNot Nothing AndAlso elemId <= BoundingBoxes.GetUpperBound(0) AndAlso BoundingBoxes(elemId) IsNot Nothing Then
+            ' Elements whose box does not hold the point are skipped without the Newton search.
+            If BoundingBoxes IsNot Nothing AndAlso elemId <= BoundingBoxes.GetUpperBound(0) AndAlso BoundingBoxes(elemId).Exists Then
                 If Not BoundingBoxes(elemId).ContainsPoint(point) Then Continue For
             End If
             Dim natural As VectorDouble

@@ -15,4 +15,6 @@ Friend Interface IConfigurationCollection
 
   Function DeepCopyOnce() As IConfigurationCollection
 
+  ReadOnly Property ActiveConfiguration As IConfiguration
+
 End Interface

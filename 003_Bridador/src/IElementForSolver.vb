@@ -5,4 +5,10 @@ Friend Interface IElementForSolver
   ''' </summary>
   Function Dofs() As IList(Of PointLoad.PointLoadType)
 
+  ''' <summary>
+  ''' Number of nodes; Links holds their global ids at 1 to Etype, with slot 0 unused.
+  ''' </summary>
+  ReadOnly Property Etype As Integer
+  ReadOnly Property Links As Integer()
+
 End Interface

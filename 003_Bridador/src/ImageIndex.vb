@@ -17,6 +17,6 @@ Friend Enum ImageIndex
     AssemblyInvisible = 110     'GeometryAssemblyDotted
     Moment = 111                'moment
     LoadsOffsets = 112          'element_offset
-    PropertyAcoustic = 113      'impedance
-    PartImage = 114             'table
+    PropertyAcoustic = 113      'fluid_pressure
+    PartImage = 114             'TableResults
 End Enum

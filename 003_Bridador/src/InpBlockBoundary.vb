@@ -40,17 +40,17 @@ Friend Class InpBlockBoundary
         If rawBlock(ParamTYPE) <> "" AndAlso rawBlock(ParamTYPE) <> "DISPLACEMENT" Then
             _ErrorMessages.Add("Unsupported " & ParamTYPE & "=" & rawBlock(ParamTYPE) & ".")
         End If
-        For Each data In rawBlock.Data
-            If data.Length < 2 Then
+        For Each fields In rawBlock.Data
+            If fields.Length < 2 Then
                 _ErrorMessages.Add("Too few values on a data line.")
                 Continue For
             End If
             Dim line As New BoundaryLine
-            If Not Integer.TryParse(data(0), line.NodeId) Then
-                line.NodeSetLabel = data(0)
+            If Not Integer.TryParse(fields(0), line.NodeId) Then
+                line.NodeSetLabel = fields(0)
             End If
             ' Abaqus also names whole groups of DOFs with a word.
-            Select Case data(1)
+            Select Case fields(1)
                 Case "ENCASTRE"
                     line.FirstDof = 1 : line.LastDof = 6
                 Case "PINNED"
@@ -67,15 +67,15 @@ Friend Class InpBlockBoundary
                     Lines.Add(New BoundaryLine With {.NodeId = line.NodeId, .NodeSetLabel = line.NodeSetLabel, .FirstDof = 3, .LastDof = 3})
                     line.FirstDof = 4 : line.LastDof = 5
                 Case Else
-                    line.FirstDof = CommonUtilities.ValInt(data(1))
+                    line.FirstDof = CommonUtilities.ValInt(fields(1))
                     ' A missing or empty last DOF means the first DOF only.
-                    If data.Length > 2 AndAlso data(2) <> "" Then
-                        line.LastDof = CommonUtilities.ValInt(data(2))
+                    If fields.Length > 2 AndAlso fields(2) <> "" Then
+                        line.LastDof = CommonUtilities.ValInt(fields(2))
                     Else
                         line.LastDof = line.FirstDof
                     End If
-                    If data.Length > 3 AndAlso data(3) <> "" Then
-                        line.Value = CommonUtilities.ValDbl(data(3))
+                    If fields.Length > 3 AndAlso fields(3) <> "" Then
+                        line.Value = CommonUtilities.ValDbl(fields(3))
                     End If
             End Select
             Lines.Add(line)

@@ -32,15 +32,15 @@ Friend Class InpBlockCloadCflux
         IsFlux = tf
         rawBlock.CompleteParameterNames(New String() {ParamAMPLITUDE, ParamOP})
         Amplitude = rawBlock(ParamAMPLITUDE)
-        For Each data In rawBlock.Data
-            If data.Length < 3 Then
+        For Each fields In rawBlock.Data
+            If fields.Length < 3 Then
                 _ErrorMessages.Add("Too few values on a data line.")
                 Continue For
             End If
             Dim line As New CloadLine
-            If Not Integer.TryParse(data(0), line.NodeId) Then line.NodeSetLabel = data(0)
-            line.Dof = CommonUtilities.ValInt(data(1))
-            line.Value = CommonUtilities.ValDbl(data(2))
+            If Not Integer.TryParse(fields(0), line.NodeId) Then line.NodeSetLabel = fields(0)
+            line.Dof = CommonUtilities.ValInt(fields(1))
+            line.Value = CommonUtilities.ValDbl(fields(2))
             Lines.Add(line)
         Next
     End Sub

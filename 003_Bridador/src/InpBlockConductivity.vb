@@ -22,10 +22,10 @@ Friend Class InpBlockConductivity
             Case Else : _ErrorMessages.Add("Unsupported " & ParamTYPE & "=" & rawBlock(ParamTYPE) & ".")
         End Select
         Dim n As Integer = If(IsOrthotropic, 4, 2)
-        For Each data In rawBlock.Data
+        For Each fields In rawBlock.Data
             Dim values(n - 1) As Double
-            For i = 0 To Math.Min(data.Length, n) - 1
-                values(i) = CommonUtilities.ValDbl(data(i))
+            For i = 0 To Math.Min(fields.Length, n) - 1
+                values(i) = CommonUtilities.ValDbl(fields(i))
             Next
             Lines.Add(values)
         Next

@@ -23,6 +23,20 @@ Class InpBlockDensity
     Sub New(ByVal density As Double)
         DataSets.Add(New Double() {density})
     End Sub
+
+    ''' <summary>
+    ''' Each data line is one data set: the density, then the temperature and any field variables
+    ''' named by DEPENDENCIES.
+    ''' </summary>
+    Sub New(ByVal rawBlock As InpRawBlock)
+        _LineNumber = rawBlock.LineNumber
+        rawBlock.CompleteParameterNames(ParamDEPENDENCIES, ParamPOREFLUID)
+        NumDependencies = CommonUtilities.ValInt(rawBlock(ParamDEPENDENCIES))
+        For Each fields In rawBlock.Data
+            DataSets.Add(fields.Select(Function(f) CommonUtilities.ValDbl(f)).ToArray)
+        Next
+        If DataSets.Count > 1 Then _ErrorMessages.Add("Temperature dependent density is not supported.")
+    End Sub
 #Region "Export"
     ''' <summary>
     ''' The enclosing material block collects this block as a material property, so it adds nothing

@@ -35,20 +35,20 @@ Friend Class InpBlockDload
         Me.FaceKeyword = faceKeyword
         rawBlock.CompleteParameterNames(New String() {ParamAMPLITUDE, ParamOP})
         Amplitude = rawBlock(ParamAMPLITUDE)
-        For Each data In rawBlock.Data
-            If data.Length < 2 OrElse data(1) = "" Then
+        For Each fields In rawBlock.Data
+            If fields.Length < 2 OrElse fields(1) = "" Then
                 _ErrorMessages.Add("Too few values on a data line.")
                 Continue For
             End If
-            Dim line As New InpDLoadLine(data(1))
+            Dim line As New InpDLoadLine(fields(1))
             If line.LoadType = InpDLoadLine.typeOfLoad.None Then
-                _ErrorMessages.Add("Load type " & data(1) & " is not supported.")
+                _ErrorMessages.Add("Load type " & fields(1) & " is not supported.")
                 Continue For
             End If
-            If Not Integer.TryParse(data(0), line.ElementId) Then line.ElementSetLabel = data(0)
+            If Not Integer.TryParse(fields(0), line.ElementId) Then line.ElementSetLabel = fields(0)
             Dim values(8) As Double
-            For i = 2 To Math.Min(data.Length - 1, 10)
-                values(i - 2) = CommonUtilities.ValDbl(data(i))
+            For i = 2 To Math.Min(fields.Length - 1, 10)
+                values(i - 2) = CommonUtilities.ValDbl(fields(i))
             Next
             Select Case line.LoadType
                 Case InpDLoadLine.typeOfLoad.Film, InpDLoadLine.typeOfLoad.ForcedConvection

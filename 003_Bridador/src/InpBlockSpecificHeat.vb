@@ -13,10 +13,10 @@ Friend Class InpBlockSpecificHeat
 
     Public Sub New(rawBlock As InpRawBlock)
         _LineNumber = rawBlock.LineNumber
-        For Each data In rawBlock.Data
+        For Each fields In rawBlock.Data
             Dim values(1) As Double
-            For i = 0 To Math.Min(data.Length, 2) - 1
-                values(i) = CommonUtilities.ValDbl(data(i))
+            For i = 0 To Math.Min(fields.Length, 2) - 1
+                values(i) = CommonUtilities.ValDbl(fields(i))
             Next
             Lines.Add(values)
         Next

@@ -231,23 +231,23 @@ Class InpBlockTransform
         If rawBlock.DataCount > 0 Then
             With rawBlock.Data(0)
                 If .Length > 0 Then
-                    PointA.X = CommonUtilities.ValDbl(.Item(0))
+                    PointA.X = CommonUtilities.ValDbl(.ElementAt(0))
                 End If
                 If .Length > 1 Then
-                    PointA.Y = CommonUtilities.ValDbl(.Item(1))
+                    PointA.Y = CommonUtilities.ValDbl(.ElementAt(1))
                 End If
                 If .Length > 2 Then
-                    PointA.Z = CommonUtilities.ValDbl(.Item(2))
+                    PointA.Z = CommonUtilities.ValDbl(.ElementAt(2))
                 End If
 
                 If .Length > 3 Then
-                    PointB.X = CommonUtilities.ValDbl(.Item(3))
+                    PointB.X = CommonUtilities.ValDbl(.ElementAt(3))
                 End If
                 If .Length > 4 Then
-                    PointB.Y = CommonUtilities.ValDbl(.Item(4))
+                    PointB.Y = CommonUtilities.ValDbl(.ElementAt(4))
                 End If
                 If .Length > 5 Then
-                    PointB.Z = CommonUtilities.ValDbl(.Item(5))
+                    PointB.Z = CommonUtilities.ValDbl(.ElementAt(5))
                 End If
             End With
         End If

@@ -6,7 +6,7 @@ Friend Class InpModel
     Public ReadOnly NodeSets As New SetCollection(Of ThingSet)() 'Node and element sets in the AV format
     Public ReadOnly ElemSets As New SetCollection(Of ThingSet)()
     Public ReadOnly Surfaces As New SurfaceCollection()
-    Private Materials As Dictionary(Of String, InpMaterial) = New Dictionary(Of String, InpMaterial)() 'Material definitions in the AV format
+    Public ReadOnly Materials As Dictionary(Of String, InpMaterial) = New Dictionary(Of String, InpMaterial)() 'Material definitions in the AV format
     Private Sections As New List(Of IInpToModelable)() 'Sections
     Private Steps As New List(Of InpStep)() 'Static steps
     Private BoundaryBlocks As New List(Of InpBlockBoundary)() 'Loadcases from pre-defined *BOUNDARY commands

@@ -17,7 +17,7 @@ Friend Class IntegrandMatrixStiffness3D
     ''' applied.
     ''' </summary>
     Public Function Value(ByVal R As Double, ByVal S As Double, ByVal T As Double, _
-        ByVal NR() As Double, ByVal NS() As Double, ByVal NT() As Double, ByVal inverseJacobian(,) As Double) As LittleMatrix Implements IIntegrandMatrix.Value
+        ByVal NR() As Double, ByVal NS() As Double, ByVal NT() As Double, ByVal inverseJacobian As LittleMatrix) As LittleMatrix Implements IIntegrandMatrix.Value
 
         ' Elasticity must be 3 x 3 when there is one dof per node, and 6 x 6 when there are three.
         Dim SIZE As Integer = Elasticity.NumRows

@@ -194,7 +194,7 @@ Friend Class LoadableEigenValue
                         For litDof2 = 1 To matrix.DofsPerNode
                             lelDof2 = (litNode2 - 1) * matrix.DofsPerNode + litDof2
                             gblDof2 = GetGlobalDof(matrix.GlobalNode(litNode2), matrix.Dof(litDof2))
-                            If gblDof2 >= 0 Then Equations.Mass(gblDof1, gblDof2) += matrix.ValueByIndex(lelDof1, lelDof2)
+                            If gblDof2 >= 0 Then Equations.MassReal(gblDof1, gblDof2) += matrix.ValueByIndex(lelDof1, lelDof2)
                         Next
                     End If
                 Next
@@ -377,7 +377,7 @@ Friend Class LoadableEigenValue
                 For i2 = 1 To nrolddofs
                     For j2 = 1 To newNrDofs
                         stiffReal(i2, j2) = Equations.StiffnessReal(oldDofs(i2), newDofs(j2))
-                        massReal(i2, j2) = Equations.Mass(oldDofs(i2), newDofs(j2))
+                        massReal(i2, j2) = Equations.MassReal(oldDofs(i2), newDofs(j2))
                         If Complex Then
                             stiffImag(i2, j2) = Equations.StiffnessImag(oldDofs(i2), newDofs(j2))
                             massImag(i2, j2) = Equations.MassImag(oldDofs(i2), newDofs(j2))
@@ -408,8 +408,8 @@ Friend Class LoadableEigenValue
                             For i3 = 1 To newNrDofs
                                 sum += massReal(i2, i3) * matrix(i3, j2)
                             Next
-                            Equations.Mass(oldDofs(i2), newDofs(j2)) = sum
-                            Equations.Mass(newDofs(j2), oldDofs(i2)) = sum
+                            Equations.MassReal(oldDofs(i2), newDofs(j2)) = sum
+                            Equations.MassReal(newDofs(j2), oldDofs(i2)) = sum
 
                             If Complex Then
                                 sum = 0

@@ -173,7 +173,7 @@ Partial Friend Class ModelToInpConverter
                 'now dirtoindex is the minimal rectangular rotation axes but indexX, indexY, indexZ might not be a right hand system
 
                 Dim dirToVec As New Dictionary(Of AxisType, VectorDouble)
-                For Each dir In {AxisType.X, AxisType.Y, AxisType.Z}
+                For Each dir As AxisType In {AxisType.X, AxisType.Y, AxisType.Z}
                     dirToVec(dir) = conListDirs(dirToIndex(dir))
                 Next
                 'if tripleproduct is negative need to flip one component.. will choose Z dir.
@@ -482,7 +482,7 @@ Partial Friend Class ModelToInpConverter
             Dim errors As New List(Of String)
             pre.ExtrudeLayer(model, warnings, errors)
             'they generally are reported both w and e here but different warnings
-            For Each err In errors
+            For Each err As String In errors
                 ResultingInpModel.AddFatalMessage(CommonUtilities.Capitalize(pre.DefaultName) & ". " & err)
             Next
             For Each warn In warnings

@@ -318,12 +318,12 @@ Partial Class ModelToInpConverter
                     If materialName <> "" Then
                         Dim mat As MaterialProperties = model.Materials.GetByName(materialName)
                         Select Case mat.GeometricType
-                            Case MaterialTypeType.RectangularBeam, MaterialTypeType.IBeam
+                            Case MaterialTypeType.RectangularBar, MaterialTypeType.ISection
                                 ' Scales the pressure by the section area over the a×b rectangle.
-                                ' For example, A1=80, a=10, b=20 gives 0.4.
-                                thicknessScalingFactor = mat.CalcProp(MaterialProp.A1) / (mat.Prop(MaterialProp.Recta) * mat.Prop(MaterialProp.Rectb))
-                            Case MaterialTypeType.RoundBeam, MaterialTypeType.RoundTube
-                                thicknessScalingFactor = mat.CalcProp(MaterialProp.A1) / mat.Prop(MaterialProp.RoundOD) ^ 2
+                                ' For example, an area of 80 with a=10, b=20 gives 0.4.
+                                thicknessScalingFactor = mat.CalcProp(MaterialProp.Area) / (mat.Prop(MaterialProp.Recta) * mat.Prop(MaterialProp.Rectb))
+                            Case MaterialTypeType.CircularBar, MaterialTypeType.CircularTube
+                                thicknessScalingFactor = mat.CalcProp(MaterialProp.Area) / mat.Prop(MaterialProp.RoundOD) ^ 2
                             Case Else
                                 ' For an unsupported section the factor stays 1 and a fatal
                                 ' message is added.
@@ -410,14 +410,14 @@ Partial Class ModelToInpConverter
                             ' If the material is not found, mat is Nothing and Case Else adds a
                             ' fatal message.
                             Select Case mat?.GeometricType
-                                Case MaterialTypeType.RectangularBeam, MaterialTypeType.IBeam
+                                Case MaterialTypeType.RectangularBar, MaterialTypeType.ISection
                                     Select Case axis
                                         Case Y
                                             thicknessScalingFactor = 1 / mat.Prop(MaterialProp.Rectb)
                                         Case Z
                                             thicknessScalingFactor = 1 / mat.Prop(MaterialProp.Recta)
                                     End Select
-                                Case MaterialTypeType.RoundBeam, MaterialTypeType.RoundTube
+                                Case MaterialTypeType.CircularBar, MaterialTypeType.CircularTube
                                     thicknessScalingFactor = 1 / mat.Prop(MaterialProp.RoundOD)
                                 Case Else
                                     ResultingInpModel.AddFatalMessage(loadItem.DefaultName & " load not supported on line element with material """ & materialName & """.")

@@ -49,7 +49,7 @@ Partial Friend Class ModelToInpConverter
                 For i = 1 To model.NumNodes
                     Dim coord = model.Mesh.Coordinates(i)
                     For Each axis In CommonCode.AllAxes
-                        coord(axis, 0) = meshOnlyUnits.Item(QuantityType.First).ConvertToUser(coord(axis, 0))
+                        coord(axis, 0) = meshOnlyUnits(QuantityType.First).ConvertToUser(coord(axis, 0))
                     Next
                     model.Mesh.Coordinates(i) = coord
                 Next
@@ -303,7 +303,7 @@ Partial Friend Class ModelToInpConverter
     Private Function CreateMaterial(name As String) As InpMaterial
         ' Material names are upper-cased and made unique. MaterialNames maps the model's name to
         ' the written one, so later lookups use the original name.
-        Dim nameUnique = CommonUtilities.UniqueName(name.ToUpper, AddressOf ResultingInpModel.Materials.Contains, False)
+        Dim nameUnique = CommonUtilities.UniqueName(name.ToUpper, AddressOf ResultingInpModel.Materials.ContainsKey, False)
         Dim inpMaterial = ResultingInpModel.CreateMaterial(nameUnique)
         MaterialNames(name) = nameUnique
         Return inpMaterial

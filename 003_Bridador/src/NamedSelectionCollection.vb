@@ -548,7 +548,7 @@ Class NamedSelectionCollection
     End Function
 
     Public Function ManagerTreeNode(ByVal theProject As ProjectClass, ByVal model As ModelData) As ManagerCustomTreeNode
-        Dim treeNode = New ManagerCustomTreeNode("Named Selections", New NamedSelectionCollectionOperations(theProject, model, Me), ManagerImage.namedselection, "namedselections")
+        Dim treeNode = New ManagerCustomTreeNode("Named Selections", New NamedSelectionCollectionOperations(theProject, model, Me), ImageIndex.NamedSelection, "namedselections")
         For Each name In VisibleNamesSorted()
             Dim namedSelection = GetByName(name)
             Dim currentNode = namedSelection.ManagerTreeNode(model, Me, "")

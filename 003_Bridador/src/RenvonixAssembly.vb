@@ -451,12 +451,12 @@ Friend Class RenvonixAssembly
         Else
             _Name = OccurrenceName
         End If
-        Dim res As New ManagerCustomTreeNode(_Name, New GeometryAssemblyOperations(Me, geometries, modelermodel, rootAssembly), PngImageIndex.Assembly, "")
+        Dim res As New ManagerCustomTreeNode(_Name, New GeometryAssemblyOperations(Me, geometries, modelermodel, rootAssembly), ImageIndex.Assembly, "")
 
         ' Can only select visible ones.  Shading shows which ones are invisible.
         If Not Visible Then
-            res.ImageIndex = PngImageIndex.AssemblyInvisible
-            res.SelectedImageIndex = PngImageIndex.AssemblyInvisible
+            res.ImageIndex = ImageIndex.AssemblyInvisible
+            res.SelectedImageIndex = ImageIndex.AssemblyInvisible
         End If
 
         For Each geom As GeometryCad In Items.Values

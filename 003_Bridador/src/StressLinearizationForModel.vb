@@ -167,7 +167,7 @@ Class StressLinearizationForModel
     End Function
 
     Function ManagerTreeNode(ByVal solutionModel As ModelData) As TreeNode Implements ISolutionObjectGlobal.ManagerTreeNode
-        Dim out = New ManagerCustomTreeNode("Stress linearization", New SolutionObjectOperations(CommonCode.Project, Me), ImageType.StressLinearization, "")
+        Dim out = New ManagerCustomTreeNode("Stress linearization", New SolutionObjectOperations(CommonCode.Project, Me), ImageIndex.StressLinearization, "")
         SelectionPropertyHelper.ShowSuppressState(out, Suppressed)
         ' Clearing the flag here pairs with DoesItNeedToRefreshManager, so the tree is rebuilt
         ' only after a later change sets it again.

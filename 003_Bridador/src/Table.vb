@@ -105,7 +105,7 @@ Class Table
 
     Public Function ManagerTreeNode(solutionModel As ModelData) As TreeNode Implements ISolutionObjectGlobal.ManagerTreeNode
 
-        Dim node As New ManagerCustomTreeNode(_Name, New SolutionObjectOperations(Project, Me), ImageIndexes.PartImage, "")
+        Dim node As New ManagerCustomTreeNode(_Name, New SolutionObjectOperations(Project, Me), ImageIndex.PartImage, "")
 
         SelectionPropertyHelper.ShowSuppressState(node, Suppressed)
         ' Building the node consumes the refresh flag, so DoesItNeedToRefreshManager returns False

@@ -8,6 +8,9 @@ Friend Class Tests
 
     Public Function Run(ByVal folder As String) As String
         Dim report As New System.Text.StringBuilder
+        ' As for the "solve" command: errors are recorded without message boxes, and the solver
+        ' window closes itself after each run.
+        CommonCode.AutoCloseSolver = True
         Dim fileNames As New List(Of String)(System.IO.Directory.GetFiles(folder, "*.liml"))
         fileNames.Sort(StringComparer.OrdinalIgnoreCase)
         For Each fileName As String In fileNames

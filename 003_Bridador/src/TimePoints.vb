@@ -11,7 +11,7 @@ Friend Class TimePoints
     Sub New()
         'Useful for merging
     End Sub
-    Sub New(ByVal loadComponents As IEnumerable(Of ILoadComponent), ByVal totalTime As Double, Optional position As VectorDouble = Nothing, Optional ByVal exponent As Integer = 1)
+    Sub New(ByVal loadComponents As IEnumerable(Of ILoadComponent), ByVal totalTime As Double, Optional position As VectorDouble = Nothing, Optional ByVal minCountMult As Integer = 1)
         For Each loadComponent In loadComponents
             If TypeOf loadComponent Is LoadComponentTimeList Then
                 For Each timeAndValue In DirectCast(loadComponent, LoadComponentTimeList).NativePairs
@@ -22,7 +22,7 @@ Friend Class TimePoints
 
                 ' Formula loads contribute no points when totalTime is zero or negative.
                 If totalTime > 0.0# Then
-                    temp2 = New FormulaToPiecewise(Function(ByVal time As Double) DirectCast(loadComponent, LoadComponentFormula).NativeValue(time, position), totalTime, exponent).TimePoints
+                    temp2 = New FormulaToPiecewise(Function(ByVal time As Double) DirectCast(loadComponent, LoadComponentFormula).NativeValue(time, position), totalTime, minCountMult).TimePoints
                 Else
                     temp2 = New List(Of Double)
                 End If

@@ -544,27 +544,27 @@ Partial Friend Class frmMain
         RemoveTextBoxOverlay()
 
         'If this click hits a triad then rotate to an axis plane.
-        If UIState.MouseActionPressed(Button, "left") And ClickTriadPoint > DisplayInfo_3d.TriadPoints.None Then
+        If UIState.MouseActionPressed(Button, "left") And ClickTriadPoint > ViewSettings.TriadPoints.None Then
             Select Case ClickTriadPoint
-                Case DisplayInfo_3d.TriadPoints.YZ
+                Case ViewSettings.TriadPoints.YZ
                     Project.DisplayInfo.RotatePreset(ViewSettings.PresetRotations.YZ)
-                Case DisplayInfo_3d.TriadPoints.ZX
+                Case ViewSettings.TriadPoints.ZX
                     Project.DisplayInfo.RotatePreset(ViewSettings.PresetRotations.ZX)
-                Case DisplayInfo_3d.TriadPoints.XY
+                Case ViewSettings.TriadPoints.XY
                     Project.DisplayInfo.RotatePreset(ViewSettings.PresetRotations.XY)
-                Case DisplayInfo_3d.TriadPoints.Iso
+                Case ViewSettings.TriadPoints.Iso
                     Project.DisplayInfo.RotatePreset(Project.DisplayInfo.PresetRotationNameToAxes(ViewSettings.PresetRotationsByName.IsometricFront))
             End Select
 
-        ElseIf UIState.MouseActionPressed(Button, "right") And ClickTriadPoint > DisplayInfo_3d.TriadPoints.None Then
+        ElseIf UIState.MouseActionPressed(Button, "right") And ClickTriadPoint > ViewSettings.TriadPoints.None Then
             Select Case ClickTriadPoint
-                Case DisplayInfo_3d.TriadPoints.YZ
+                Case ViewSettings.TriadPoints.YZ
                     Project.DisplayInfo.RotatePreset(ViewSettings.PresetRotations.ZY)
-                Case DisplayInfo_3d.TriadPoints.ZX
+                Case ViewSettings.TriadPoints.ZX
                     Project.DisplayInfo.RotatePreset(ViewSettings.PresetRotations.XZ)
-                Case DisplayInfo_3d.TriadPoints.XY
+                Case ViewSettings.TriadPoints.XY
                     Project.DisplayInfo.RotatePreset(ViewSettings.PresetRotations.YX)
-                Case DisplayInfo_3d.TriadPoints.Iso
+                Case ViewSettings.TriadPoints.Iso
                     Project.DisplayInfo.RotatePreset(Project.DisplayInfo.PresetRotationNameToAxes(ViewSettings.PresetRotationsByName.IsometricBack))
             End Select
 

@@ -106,7 +106,7 @@ Friend Class spCurrent
 
     Public Overrides Function ManagerTreeNode(container As SelectionPropertyCollection, allowTimeDependence As Boolean, namedSelections As NamedSelectionCollection, model As ModelData) As System.Windows.Forms.TreeNode
         allowTimeDependence = allowTimeDependence And CanAllowTimeDependence
-        Dim ret = New ManagerCustomTreeNode(DisplayName & ScalarValue.SummaryForManager, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), CInt(ImageIndices.ElectricCurrent), "")
+        Dim ret = New ManagerCustomTreeNode(DisplayName & ScalarValue.SummaryForManager, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.ElectricCurrent, "")
         SelectionPropertyHelper.ShowSuppressState(ret, Me.SuppressedSomehow(container))
 
         ' A hidden named selection is not shown as a child node.

@@ -119,7 +119,7 @@ Friend Class spElectricPotential
         Return SelectionType.Nodes Or SelectionType.Faces Or SelectionType.Elements
     End Function
     Public Overrides Sub Render(ByRef Display As ViewSettings, ByVal model As ModelData, ByVal slimDXDevice As Device, ByVal time As Double, ByVal isActive As Boolean)
-        Dim NodeArrows As VertexBufferChGx = CommonCode.VertexBufferCircles(Display, model, slimDXDevice, Me.NamedSelection)
+        Dim NodeArrows As VertexBufferWrapper = CommonCode.VertexBufferCircles(Display, model, slimDXDevice, Me.NamedSelection)
         NodeArrows.Render()
     End Sub
     Public Overloads Shared Function ValidityAnalysisType(ByVal analysisType As AnalysisTypeType, ByVal solver As SolverType) As Boolean

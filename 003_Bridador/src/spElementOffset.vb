@@ -58,7 +58,7 @@ Friend Class spElementOffset
                     description = ""
                 End If
         End Select
-        Dim rColl As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), Enumerations.ImageKey.LoadsOffsets, "")
+        Dim rColl As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.LoadsOffsets, "")
         ShowSuppressState(rColl, SuppressedSomehow(container))
         If Not (NamedSelection Is Nothing) AndAlso Not NamedSelection.Hidden Then
             rColl.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))

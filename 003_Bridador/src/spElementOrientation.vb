@@ -131,7 +131,7 @@ Class spElementOrientation
                                               namedSelections As NamedSelectionCollection, model As ModelData) As TreeNode
         'create the managerTreeNode 
         Dim positionDependence As Boolean = False
-        ManagerTreeNode = New ManagerCustomTreeNode(DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ManagerLoadTreeImages.ElementAxes, "")
+        ManagerTreeNode = New ManagerCustomTreeNode(DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.ElementAxes, "")
         SelectionPropertyHelper.ShowSuppressState(ManagerTreeNode, SuppressedSomehow(container))
 
         'in this selection based load, add the named selection name 

@@ -94,7 +94,7 @@ Friend Class spImpedance
             prettyImagNumber = ""
         End If
         Dim description As String = "<" & prettyRealNumber & prettyImagNumber & " " & aUnit.ToString() & ">"
-        Dim rColl As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), Enumerations.ImageKey.PropertyAcoustic, "")
+        Dim rColl As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.PropertyAcoustic, "")
         ShowSuppressState(rColl, SuppressedSomehow(container))
         If Not (NamedSelection Is Nothing) AndAlso Not NamedSelection.Hidden Then
             rColl.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))

@@ -43,7 +43,7 @@ Friend Class spMoment
         Dim okByDefault = True
         Dim name As String = Me.DisplayName & _Moment.SummaryForManager(False)
 
-        Dim ourNode As ManagerCustomTreeNode = New ManagerCustomTreeNode(name, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), CustomManagerIcon.Moment, "")
+        Dim ourNode As ManagerCustomTreeNode = New ManagerCustomTreeNode(name, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.Moment, "")
         SelectionPropertyHelper.ShowSuppressState(ourNode, Me.SuppressedSomehow(container))
 
         If Me.NamedSelection IsNot Nothing AndAlso Not Me.NamedSelection.Hidden Then

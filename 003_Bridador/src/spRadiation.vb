@@ -113,7 +113,7 @@ Class spRadiation
         Else
             emissivity2 = Emissivity.SummaryForManager
         End If
-        Dim xNode As New ManagerCustomTreeNode(DisplayName & emissivity2, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImgIndex.Radiation)
+        Dim xNode As New ManagerCustomTreeNode(DisplayName & emissivity2, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.Radiation)
         SelectionPropertyHelper.ShowSuppressState(xNode, SuppressedSomehow(container))
         If NamedSelection IsNot Nothing AndAlso NamedSelection.Hidden = False Then
             xNode.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))

@@ -67,7 +67,7 @@ Class spRobin
 
     Overrides Function ManagerTreeNode(ByVal container As SelectionPropertyCollection, ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal model As ModelData) As System.Windows.Forms.TreeNode
         Dim PositionDependence As Boolean = False
-        Dim xNode As New ManagerCustomTreeNode(DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImgIndex.Robin)
+        Dim xNode As New ManagerCustomTreeNode(DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.Robin)
         SelectionPropertyHelper.ShowSuppressState(xNode, SuppressedSomehow(container))
         If NamedSelection IsNot Nothing AndAlso NamedSelection.Hidden = False Then
             xNode.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))

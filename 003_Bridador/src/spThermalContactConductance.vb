@@ -88,7 +88,7 @@ Friend Class spThermalContactConductance
     Public Overrides Function ManagerTreeNode(ByVal container As SelectionPropertyCollection, ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal model As ModelData) As System.Windows.Forms.TreeNode
         ' Building the tree node also runs the error checks, then clears ViewChanges.Manager,
         ' which edits set to True.
-        Dim result As New ManagerCustomTreeNode(DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ManagerImageList.index.SpThermalExt, "")
+        Dim result As New ManagerCustomTreeNode(DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.SpThermalExt, "")
         SelectionPropertyHelper.ShowSuppressState(result, SuppressedSomehow(container))
         If _MasterNamedSelection IsNot Nothing Then
             result.Nodes.Add(_MasterNamedSelection.ManagerTreeNode(model, namedSelections, "Master"))

@@ -176,7 +176,7 @@ Friend Class spVelocity
         End If
 
         description &= ">"
-        Dim n As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageLists.BridadorTreeControl.Velocities, "")
+        Dim n As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.Velocities, "")
         SelectionPropertyHelper.ShowSuppressState(n, SuppressedSomehow(container))
 
         'Make named selection subnode.

@@ -1,0 +1,157 @@
+''' <summary>
+''' The internal solver through ModelData.Solve, called as frmSolver calls it, on small block
+''' models of hex8 elements built through the scripting API.
+''' </summary>
+Public Class SolverTests
+
+    ' Steel beam along X, 1 m long with a 0.1 m square section.
+    Private Const YoungsModulus As Double = 200000000000.0
+    Private Const Density As Double = 7850
+    Private Const Length As Double = 1.0
+    Private Const Side As Double = 0.1
+    Private Const SecondMoment As Double = Side ^ 4 / 12
+
+    ''' <summary>Node ids of a block of nx × ny × nz hex8 elements, indexed (i, j, k) along X, Y, Z.</summary>
+    Private Shared Function Block(mw As Api.Application, nx As Integer, ny As Integer, nz As Integer) As Integer(,,)
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        Dim n(nx, ny, nz) As Integer
+        For k = 0 To nz
+            For j = 0 To ny
+                For i = 0 To nx
+                    n(i, j, k) = model.AddNode(i * Length / nx, j * Side / ny, k * Side / nz)
+                Next
+            Next
+        Next
+        For k = 0 To nz - 1
+            For j = 0 To ny - 1
+                For i = 0 To nx - 1
+                    mw.new_element("hex8", {n(i, j, k), n(i + 1, j, k), n(i + 1, j + 1, k), n(i, j + 1, k),
+                                            n(i, j, k + 1), n(i + 1, j, k + 1), n(i + 1, j + 1, k + 1), n(i, j + 1, k + 1)})
+                Next
+            Next
+        Next
+        Return n
+    End Function
+
+    Private Shared Function NewModel(analysisType As AnalysisTypeType, nx As Integer, ByRef nodes As Integer(,,)) As Api.Application
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Global.Bridador.CommonCode.Project.ModelerModel.AnalysisType = analysisType
+        Dim mw As New Api.Application(True)
+        nodes = Block(mw, nx, 2, 2)
+        Dim steel As String = mw.new_material("steel")
+        mw.set_material_type(steel, "mechanical", "isotropic")
+        mw.set_material_property(steel, "youngsmodulus", YoungsModulus)
+        mw.set_material_property(steel, "poissonratio", 0.3)
+        mw.set_material_type(steel, "density", "simple")
+        mw.set_material_property(steel, "density", Density)
+        mw.set_material_type(steel, "thermal", "isotropic")
+        mw.set_material_property(steel, "thermalconductivity", 50.0)
+        mw.set_material(mw.components()(0), steel)
+        Return mw
+    End Function
+
+    ''' <summary>The nodes at one end of the block, i = 0 or i = nx.</summary>
+    Private Shared Function EndSelection(mw As Api.Application, nodes As Integer(,,), i As Integer, name As String) As INamedSelection
+        Dim selection As String = mw.new_node_selection(name)
+        For j = 0 To nodes.GetUpperBound(1)
+            For k = 0 To nodes.GetUpperBound(2)
+                mw.add_to_named_selection(selection, nodes(i, j, k))
+            Next
+        Next
+        Return Global.Bridador.CommonCode.Project.ModelerModel.NamedSelections.GetByName(selection)
+    End Function
+
+    Private Shared Sub AddProperty(p As ISelectionProperty)
+        Global.Bridador.CommonCode.Project.ModelerModel.SelectionProperties.Add(p)
+    End Sub
+
+    Private Shared Function Configurations() As IConfigurationCollection
+        Return Global.Bridador.CommonCode.Project.ModelerModel.Configurations
+    End Function
+
+    ''' <summary>Solves a solution copy of the modeler model, as frmSolver does; messages collects the log.</summary>
+    Private Shared Function Solve(messages As List(Of String), ByRef solved As Boolean) As ModelData
+        Dim project = Global.Bridador.CommonCode.Project
+        Dim solving As New ModelData(project.ModelerModel, True, False)
+        Dim worker As New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True, .WorkerSupportsCancellation = True}
+        AddHandler worker.ProgressChanged, Sub(sender, e) messages.Add(CType(e.UserState, SolverProgressMessage).Text)
+        solved = solving.Solve(New SolverProgressWindow(worker), project.SolutionObjects, project.UserPathify(), "")
+        Return solving
+    End Function
+
+    ''' <summary>
+    ''' 1 kN down at the free end of a 10-element cantilever: beam theory gives P·L³/(3·E·I) = 0.2 mm;
+    ''' the mesh, with shear, stays within 5 %.
+    ''' </summary>
+    <Fact>
+    Public Sub CantileverTipDeflectionMatchesBeamTheory()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 10, nodes)
+        AddProperty(New spFixedSupport(EndSelection(mw, nodes, 0, "root"), Configurations()))
+        AddProperty(New spForce(EndSelection(mw, nodes, 10, "tip"), New VectorDouble(0, 0, -1000), Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim expected As Double = -1000 * Length ^ 3 / (3 * YoungsModulus * SecondMoment)
+        Dim tip As Double = solution.FieldVariables.NodeValue(FieldVariableType.DisplacementZ, nodes(10, 1, 1))
+        Assert.InRange(tip / expected, 0.95, 1.05)
+    End Sub
+
+    ''' <summary>
+    ''' First bending mode of the free cantilever: (1.875² / 2π)·√(E·I / (ρ·A·L⁴)) ≈ 81.5 Hz.
+    ''' </summary>
+    <Fact>
+    Public Sub CantileverFirstFrequencyMatchesBeamTheory()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Eigen3D, 10, nodes)
+        Global.Bridador.CommonCode.Project.ModelerModel.NumberOfModes = 3
+        AddProperty(New spFixedSupport(EndSelection(mw, nodes, 0, "root"), Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim expected As Double = 1.8751 ^ 2 / (2 * Math.PI) * Math.Sqrt(YoungsModulus * SecondMoment / (Density * Side * Side * Length ^ 4))
+        Assert.InRange(solution.Modes.NativeFrequency(1).Value / expected, 0.95, 1.05)
+    End Sub
+
+    ''' <summary>
+    ''' 0 °C at one end and 100 °C at the other of a bar with no other heat flow: the temperature
+    ''' rises linearly along it at every node.
+    ''' </summary>
+    <Fact>
+    Public Sub SteadyThermalBarHasLinearTemperature()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.ThermalSteady3D, 5, nodes)
+        AddProperty(New spTemperature(EndSelection(mw, nodes, 0, "cold"), 0.0, Configurations()))
+        AddProperty(New spTemperature(EndSelection(mw, nodes, 5, "hot"), 100.0, Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        For i = 0 To 5
+            Assert.Equal(100.0 * i / 5, solution.FieldVariables.NodeValue(FieldVariableType.Temperature, nodes(i, 1, 2)), 6)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A loaded model with no supports can move freely: the solve fails with the solver's
+    ''' "underconstrained" error and the log ends with "Failed".
+    ''' </summary>
+    <Fact>
+    Public Sub ModelWithoutSupportsReportsUnderconstrained()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 2, nodes)
+        AddProperty(New spForce(EndSelection(mw, nodes, 2, "tip"), New VectorDouble(0, 0, -1000), Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Solve(messages, solved)
+
+        Assert.False(solved)
+        Assert.Contains(messages, Function(m) m IsNot Nothing AndAlso m.StartsWith("Error:") AndAlso m.Contains("underconstrained"))
+        Assert.Equal("Failed", messages.Last())
+    End Sub
+End Class
