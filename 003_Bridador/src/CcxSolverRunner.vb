@@ -415,7 +415,7 @@ Class CcxSolverRunner
                 For Each tid In importedModel.TimeSteps.TimeStepIds()
                     importedModel.TimeSteps.FieldVariables(tid).NodeValue(FieldVariableType.ContactState, nid) = cs
                 Next tid
-                For Each mid In importedModel.Modes.ModesNumbers()
+                For Each mid As Integer In importedModel.Modes.ModesNumbers()
                     importedModel.Modes.FieldVariables(mid).NodeValue(FieldVariableType.ContactState, nid) = cs
                 Next mid
                 ' Without time steps or modes the state goes on the model's own field variables.

@@ -574,7 +574,7 @@ Class CodeAsterSolverRunner
             Tuple.Create("TR7", ShapeType.TRI6, {1, 3, 5, 2, 4, 6}),
             Tuple.Create("QU9", ShapeType.QUAD8, {1, 3, 5, 7, 2, 4, 6, 8})
         })
-        For Each shell In shells
+        For Each shell As Tuple(Of String, ShapeType, Integer()) In shells
             Dim steps As List(Of MedResultFile.ElementNodeStep) = MedResultFile.ReadElementNodeField(Me.ResultFileName, fieldName, shell.Item1)
             If steps.Count = 0 Then Continue For
             Dim nodeOrder As Integer() = shell.Item3

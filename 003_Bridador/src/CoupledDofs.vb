@@ -449,6 +449,6 @@ End Interface
 ''' <summary>
 ''' A single result item. Its MaxAndMin object is what the user-limits form receives.
 ''' </summary>
-Public Interface IFieldValueThing
+Friend Interface IFieldValueThing
     ReadOnly Property MaxAndMin() As MaxAndMinClass
 End Interface

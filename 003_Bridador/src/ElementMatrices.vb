@@ -1791,7 +1791,7 @@ Friend Class ElementMatrices
         Next
         ' Each group from ReleasePartitions is condensed separately. Groups share no nonzero
         ' stiffness term, so their blocks cannot interact.
-        For Each partition In ReleasePartitions(unreleasedStiffness, pose, length)
+        For Each partition As BeamReleasePartition In ReleasePartitions(unreleasedStiffness, pose, length)
             Dim retained = partition.Retained
             Dim condensed = partition.Condensed
             For Each dof In condensed
@@ -1845,7 +1845,7 @@ Friend Class ElementMatrices
         ' offset or the L-section cross terms, are merged into one group and condensed together.
         ' The loop walks a copy of groups because matching groups are removed during the walk.
         Dim groups = New List(Of List(Of Integer()))()
-        For Each partition In {p1, p2, t1, t2}
+        For Each partition As Integer() In {p1, p2, t1, t2}
             Dim group = New List(Of Integer())() From {partition}
             For Each existingGroup As List(Of Integer()) In groups.ToArray()
                 If existingGroup.Any(Function(other As Integer()) GroupsCoupled(unreleasedStiffness, partition, other)) Then

@@ -271,7 +271,7 @@ Friend Class ElementMatrix
 		If sameType = False Then
 			' Dofs are compared in order, so the same types in another order also take the
 			' per-entry path.
-			For index = 0 To DofsPerNode - 1
+			For index As Integer = 0 To DofsPerNode - 1
 				If _Dofs(index) <> otherMatrix._Dofs(index) Then sameType = True
 			Next
 		End If

@@ -95,7 +95,7 @@ Friend Class ElementSelection
 #End Region
 
     ' Note these properties are Boolean, even though the Get portions are not actually doing what you might think
-    Public Property ContainsNode(ByVal nodeID As Integer) As Boolean
+    Public Property ContainsNode(ByVal nodeID As Integer) As Boolean Implements INamedSelection.HasNodeID
         Get
             ' An element selection holds no nodes or faces, so these always return False and
             ' the setters ignore the value.

@@ -105,10 +105,11 @@ Friend Class ExternalSolver
     Private Function StoreProject(model As ModelData) As ProjectClass
         Dim projectCopy As New ProjectClass
         projectCopy.FileNameForSaving = Bridador.Project.FileNameForSaving
-        projectCopy.ModelerModel.Materials = model.Materials.DeepCopy()
+        Dim itemMapMaterials As New ObjectDictionary(Of MaterialProperties, MaterialProperties)()
+        projectCopy.ModelerModel.Materials = model.Materials.DeepCopy(itemMapMaterials)
         If Not Reinterpretations.HasLaminates Then
-            projectCopy.ModelerModel.NamedSelections.MergeFrom(model.NamedSelections, 0, 0)
-            projectCopy.ModelerModel.Components = model.Components.DeepCopy()
+            projectCopy.ModelerModel.NamedSelections.MergeFrom(model.NamedSelections, 0, 0, Nothing)
+            projectCopy.ModelerModel.Components = model.Components.DeepCopy(itemMapMaterials)
             projectCopy.ModelerModel.Mesh = model.Mesh.DeepCopy(projectCopy.ModelerModel.DisplayInvalidator)
             Dim orientationsAndOffsets = model.OrientationsAndOffsets(Nothing, Nothing)
             ' Orientations are indexed from 1 to NumElements, matching element IDs.
@@ -119,7 +120,7 @@ Friend Class ExternalSolver
         End If
         projectCopy.SolutionObjects = Bridador.Project.SolutionObjects.DeepCopy
         projectCopy.ModelerModel.AnalysisType = model.AnalysisType
-        projectCopy.ModelerModel.TimeSteps.TimePeriod = model.TimeSteps.TimePeriod
+        projectCopy.ModelerModel.TimeStepSettings.TimePeriodWithUnit = model.TimeStepSettings.TimePeriodWithUnit.DeepCopy()
         Return projectCopy
     End Function
 
@@ -173,7 +174,7 @@ Friend Class ExternalSolver
             ' from the model being edited. LoadSolution maps the results back through this
             ' snapshot.
             Me.StoredProject = StoreProject(farModel)
-            Reinterpretations.HasSectionForces = Bridador.Project.SolutionObjects.HasSectionForces(model.AnalysisType, model.Solver)
+            Reinterpretations.HasSectionForces = Bridador.Project.SolutionObjects.HasSectionForces(model)
             'delete solution files to ensure they are created anew
             Try
                 ' Files from an earlier run are removed first, so the .frd check in Exited and the
@@ -384,7 +385,7 @@ Friend Class ExternalSolver
                 Or originalProject.ModelerModel.AnalysisType = AnalysisTypeType.StaticAxi _
                 Or originalProject.ModelerModel.AnalysisType = AnalysisTypeType.Static3D _
                 Or originalProject.ModelerModel.AnalysisType = AnalysisTypeType.Nonlinear3D) _
-            And originalProject.ModelerModel.TimeSteps.TimePeriod = 0.0 _
+            And originalProject.ModelerModel.TimeStepSettings.TimePeriod = 0.0 _
             And solutionModel.TimeSteps.Count > 0
 
         If Me.Reinterpretations.OutputContactState Then
@@ -432,9 +433,10 @@ Friend Class ExternalSolver
                 End If
             Next
             'Copy named selections, materials and components from the original project
-            solutionModel.NamedSelections.MergeFrom(originalProject.ModelerModel.NamedSelections, 0, 0)
-            solutionModel.Materials = originalProject.ModelerModel.Materials.DeepCopy()
-            solutionModel.Components = originalProject.ModelerModel.Components.DeepCopy()
+            solutionModel.NamedSelections.MergeFrom(originalProject.ModelerModel.NamedSelections, 0, 0, Nothing)
+            Dim itemMapMaterials As New ObjectDictionary(Of MaterialProperties, MaterialProperties)()
+            solutionModel.Materials = originalProject.ModelerModel.Materials.DeepCopy(itemMapMaterials)
+            solutionModel.Components = originalProject.ModelerModel.Components.DeepCopy(itemMapMaterials)
 
             Dim extraComponent As Integer? = Nothing
             If solutionModel.NumElements > originalProject.ModelerModel.NumElements Then

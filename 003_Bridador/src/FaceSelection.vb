@@ -110,7 +110,7 @@ Friend Class FaceSelection
         Next
     End Sub
 
-    Private Property ContainsNode(ByVal nodeID As Integer) As Boolean
+    Private Property ContainsNode(ByVal nodeID As Integer) As Boolean Implements INamedSelection.HasNodeID
         Get
             Return False
         End Get

@@ -27,6 +27,15 @@ Partial Friend MustInherit Class FieldMacroBase
     End Sub
 
     ''' <summary>
+    ''' All field variables of a macro share its one display unit.
+    ''' </summary>
+    Public ReadOnly Property DisplayUnitOnlyOne As UnitClass Implements ISolutionVariableMacro.DisplayUnitOnlyOne
+        Get
+            Return DisplayUnitOnlyOne(FieldVariableType.None)
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Only the active macro draws. It shows the contour of its active field variable and the
     ''' colour key for the range the caller passes in.
     ''' </summary>

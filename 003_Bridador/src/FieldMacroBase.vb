@@ -537,7 +537,7 @@ Partial Friend MustInherit Class FieldMacroBase
     ''' Each get re-checks the request against the given collection. The setter stores the request
     ''' first, then resolves it and invalidates the contour textures so the plot redraws.
     ''' </summary>
-    Public Property ActiveFieldVariableId(fieldVariables As SolutionVariableCollection) As FieldVariableType
+    Public Property ActiveFieldVariableId(fieldVariables As SolutionVariableCollection) As FieldVariableType Implements ISolutionVariableMacro.ActiveFieldVariableId
         Get
             TryToSetActiveFieldVariable(fieldVariables)
             Return _ExistingActiveFieldVariableId

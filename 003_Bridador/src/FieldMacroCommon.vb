@@ -1315,12 +1315,12 @@ Partial Class FieldMacroCommon
                     Case FieldVariableType.BendingMomentV
                         Dim thingTypeId As SolutionVariableCollection.FieldVariableThingType =
                             fieldVariables.PreferredThingId(FieldVariableType.BendingMomentW, SolutionVariableCollection.FieldVariableThingType.ElementValues)
-                        MultiMaxAndMin = MaxAndMinClass.CombineMaxAndMin(fieldVariables, thingTypeId, FieldVariableType.BendingMomentV, FieldVariableType.BendingMomentW)
+                        MultiMaxAndMin = MaxAndMinClass.CombineMaxAndMin(fieldVariables, thingTypeId, {FieldVariableType.BendingMomentV, FieldVariableType.BendingMomentW})
                         FieldVariablesForMultiMaxAndMin = fieldVariables
                     Case FieldVariableType.SectionForceV
                         Dim thingTypeId As SolutionVariableCollection.FieldVariableThingType =
                             fieldVariables.PreferredThingId(FieldVariableType.SectionForceV, SolutionVariableCollection.FieldVariableThingType.ElementValues)
-                        MultiMaxAndMin = MaxAndMinClass.CombineMaxAndMin(fieldVariables, thingTypeId, FieldVariableType.SectionForceV, FieldVariableType.SectionForceW)
+                        MultiMaxAndMin = MaxAndMinClass.CombineMaxAndMin(fieldVariables, thingTypeId, {FieldVariableType.SectionForceV, FieldVariableType.SectionForceW})
                         FieldVariablesForMultiMaxAndMin = fieldVariables
                 End Select
             End If

@@ -130,7 +130,7 @@ Partial Friend Class FieldMacroShellLayers
         Dim r As New List(Of FieldVariableType)
         Dim a = ComponentsStatic(macroId)
         For Each k In a.Keys
-            For Each fv In a(k)
+            For Each fv As FieldVariableType In a(k)
                 r.Add(fv)
             Next
         Next
@@ -572,7 +572,7 @@ Partial Friend Class FieldMacroShellLayers
     ''' Returns True only if every listed component is present at the node.
     ''' </summary>
     Public Shared Function HasAllNodeVariables(ByVal fieldVariables As SolutionVariableCollection, ByVal fieldVariableIds As IEnumerable(Of FieldVariableType), ByVal nodeId As Integer) As Boolean
-        For Each fv In fieldVariableIds
+        For Each fv As FieldVariableType In fieldVariableIds
             ' A component counts as absent only when its value equals this exact constant. Any
             ' other value counts as present, including zero and NaN. An empty id list returns
             ' True.
@@ -581,7 +581,7 @@ Partial Friend Class FieldMacroShellLayers
         Return True
     End Function
     Public Shared Function HasAllElementVariables(ByVal fieldVariables As SolutionVariableCollection, ByVal fieldVariableIds As IEnumerable(Of FieldVariableType), ByVal elemId As Integer) As Boolean
-        For Each fv In fieldVariableIds
+        For Each fv As FieldVariableType In fieldVariableIds
             ' Each component is tested only at point 1 of the element. The callers then read every
             ' point from 1 to el.Etype.
             If fieldVariables.ElementValue(fv, elemId, 1) = 1.0633823966279327E+37 Then Return False
@@ -1525,7 +1525,7 @@ Partial Friend Class FieldMacroShellLayers
                 If model.Femaster Then
                     NodeAveraging(model, fieldVariables)
                     For Each groupIds In {FieldMacroCommon.StressTensorComponents, FieldMacroCommon.StrainVectorComponents, FieldMacroCommon.GreenLagrangeStrainComponents}
-                        For Each fv In groupIds
+                        For Each fv As FieldVariableType In groupIds
                             fieldVariables.GenerateNodalAveragedFieldVariable(model.Mesh, fv)
                         Next
                     Next

@@ -56,7 +56,7 @@ Friend Class GlobalMacro
     ''' <summary>
     ''' units used to display the results when there is only one possibility
     ''' </summary>
-    Public ReadOnly Property DisplayUnitOnlyOne As UnitClass
+    Public ReadOnly Property DisplayUnitOnlyOne As UnitClass Implements ISolutionVariableMacro.DisplayUnitOnlyOne
         Get
             ' Callers must handle Nothing: modal effective mass has a translational and a
             ' rotational unit, so no single unit applies.
@@ -475,7 +475,7 @@ Friend Class GlobalMacro
             Throw New Exception("E572237")
         End Set
     End Property
-    Public Property ActiveFieldVariableId(fieldVariables As SolutionVariableCollection) As FieldVariableType
+    Public Property ActiveFieldVariableId(fieldVariables As SolutionVariableCollection) As FieldVariableType Implements ISolutionVariableMacro.ActiveFieldVariableId
         Get
             Throw New Exception("E572238")
         End Get

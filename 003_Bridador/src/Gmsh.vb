@@ -180,10 +180,9 @@ Class Gmsh
             p = New Process
             p.StartInfo.WorkingDirectory = CommonCode.TempFolder
             p.StartInfo.WindowStyle = ProcessWindowStyle.Normal
-            p.StartInfo.FileName = "cmd.exe"
-            ' cmd /C strips the outer quote pair, leaving the quoted gmsh path and script path
-            ' intact. The trailing "-" tells gmsh to parse the input and exit.
-            p.StartInfo.Arguments = "/C """"" & My.Settings.GmshPath & """ """ & geoFileName & """ -"""
+            p.StartInfo.FileName = My.Settings.GmshPath
+            ' The script path is quoted. The trailing "-" tells gmsh to parse the input and exit.
+            p.StartInfo.Arguments = """" & geoFileName & """ -"
             p.Start()
             ' Waits with no timeout.
             p.WaitForExit()

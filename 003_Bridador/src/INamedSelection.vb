@@ -22,6 +22,7 @@ Friend Interface INamedSelection
   ''' Contains, Add and Remove take Object, so a wrong item type is only caught at run time.
   ''' </summary>
   ReadOnly Property Contains(item As Object) As Boolean
+  Default Property HasNodeID(nodeID As Integer) As Boolean
   ReadOnly Property MatchesType(testSelectionType As SelectionType) As Boolean
 
   Function NodesOrdered() As List(Of Integer)

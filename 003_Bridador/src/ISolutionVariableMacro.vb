@@ -14,6 +14,11 @@ Friend Interface ISolutionVariableMacro
   Sub StoreFieldVarExpandedState(fieldVariableId As FieldVariableType, isExpanded As Boolean)
   Function IsUnique() As Boolean
   ReadOnly Property DisplayUnit(fieldVariableId As FieldVariableType) As UnitClass
+  ''' <summary>
+  ''' The one unit shared by all field variables of the macro, or Nothing when they differ.
+  ''' </summary>
+  ReadOnly Property DisplayUnitOnlyOne As UnitClass
+  Default Property ActiveFieldVariableId(fieldVariables As SolutionVariableCollection) As FieldVariableType
   Sub GraphicsUnitChanger(mouseX As Integer, mouseY As Integer)
   Sub ChangeUnits(newSystem As UnitSystem, convertValues As Boolean)
   Function MacroDisplayName() As String

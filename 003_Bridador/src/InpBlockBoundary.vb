@@ -151,51 +151,60 @@ Friend Class InpBlockBoundary
     End Function
 
     ''' <summary>
-    ''' Each line becomes a node selection with one property per DOF: a displacement along the
-    ''' node's (transformed) axis, a rotation about it, or a temperature.
+    ''' Node sets keep their selection; lines naming single nodes are gathered by DOF, value and
+    ''' node axes into one node selection each. Each DOF becomes a displacement along the node's
+    ''' (transformed) axis, a rotation about it, or a temperature.
     ''' </summary>
     Public Sub ToModel(model As ModelData, inpModel As InpModel, dimensions As Integer, stepObj As InpStep, conversionErrors As IList(Of String)) Implements IInpStepBlock.ToModel
         If Amplitude <> "" Then
             conversionErrors.Add(InpFile.MessageHeader(Me) & "AMPLITUDE=" & Amplitude & " is ignored.")
         End If
+        Dim nodeGroups As New Dictionary(Of Tuple(Of Integer, Double, InpBlockTransform), List(Of Integer))
         For Each line In Lines
-            Dim nsel As INamedSelection = Nothing
-            Dim firstNode As Integer
             If line.NodeId > 0 Then
                 If line.NodeId > model.NumNodes Then
                     conversionErrors.Add(InpFile.MessageHeader(Me) & "Node " & line.NodeId & " does not exist.")
                     Continue For
                 End If
-                nsel = model.NamedSelections.AddNodeSelection(KeyWord() & " " & line.NodeId, False)
-                model.NamedSelections.AddNode(model, nsel, line.NodeId)
-                firstNode = line.NodeId
+                For dof = line.FirstDof To line.LastDof
+                    Dim key = Tuple.Create(dof, line.Value, inpModel.NodeTransformBlock(line.NodeId))
+                    If Not nodeGroups.ContainsKey(key) Then nodeGroups(key) = New List(Of Integer)
+                    nodeGroups(key).Add(line.NodeId)
+                Next
             Else
+                Dim nsel As INamedSelection = Nothing
                 If inpModel.NodeSetMap Is Nothing OrElse Not inpModel.NodeSetMap.TryGetValue(line.NodeSetLabel, nsel) Then
                     conversionErrors.Add(InpFile.MessageHeader(Me) & "Node set " & line.NodeSetLabel & " does not exist.")
                     Continue For
                 End If
-                For Each n In inpModel.NodeSets.GetSet(line.NodeSetLabel).Items
-                    firstNode = n
-                    Exit For
+                Dim firstNode As Integer = inpModel.NodeSets.GetSet(line.NodeSetLabel).Items.FirstOrDefault()
+                For dof = line.FirstDof To line.LastDof
+                    AddProperty(model, inpModel, nsel, firstNode, dof, line.Value, conversionErrors)
                 Next
             End If
-            For dof = line.FirstDof To line.LastDof
-                Dim sp As ISelectionProperty = Nothing
-                Select Case dof
-                    Case 1 To 3
-                        Dim axis = CType(dof, AxisType)
-                        sp = New spDisplacement(nsel, inpModel.NodeAxis(firstNode, axis), line.Value, model.Configurations)
-                    Case 4 To 6
-                        Dim axis = CType(dof - 3, AxisType)
-                        sp = New spNodeRotation(nsel, inpModel.NodeAxis(firstNode, axis), line.Value, model.Configurations)
-                    Case 11
-                        sp = New spTemperature(nsel, line.Value - inpModel.AbsoluteZero, model.Configurations)
-                    Case Else
-                        conversionErrors.Add(InpFile.MessageHeader(Me) & "DOF " & dof & " is not supported.")
-                End Select
-                If sp IsNot Nothing Then model.SelectionProperties.Add(sp, Nothing)
-            Next
         Next
+        For Each key In nodeGroups.Keys
+            Dim nsel As INamedSelection = model.NamedSelections.AddNodeSelection(KeyWord(), False)
+            For Each n In nodeGroups(key)
+                model.NamedSelections.AddNode(model, nsel, n)
+            Next
+            AddProperty(model, inpModel, nsel, nodeGroups(key)(0), key.Item1, key.Item2, conversionErrors)
+        Next
+    End Sub
+
+    Private Sub AddProperty(model As ModelData, inpModel As InpModel, nsel As INamedSelection, firstNode As Integer, dof As Integer, value As Double, conversionErrors As IList(Of String))
+        Dim sp As ISelectionProperty = Nothing
+        Select Case dof
+            Case 1 To 3
+                sp = New spDisplacement(nsel, inpModel.NodeAxis(firstNode, CType(dof, AxisType)), value, model.Configurations)
+            Case 4 To 6
+                sp = New spNodeRotation(nsel, inpModel.NodeAxis(firstNode, CType(dof - 3, AxisType)), value, model.Configurations)
+            Case 11
+                sp = New spTemperature(nsel, value - inpModel.AbsoluteZero, model.Configurations)
+            Case Else
+                conversionErrors.Add(InpFile.MessageHeader(Me) & "DOF " & dof & " is not supported.")
+        End Select
+        If sp IsNot Nothing Then model.SelectionProperties.Add(sp, Nothing)
     End Sub
 
     Public Sub FillRawBlock(rawBlock As InpRawBlock) Implements IInpBlock.FillRawBlock

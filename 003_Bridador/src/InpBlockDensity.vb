@@ -63,7 +63,7 @@ Class InpBlockDensity
     Public Sub ToModel(bridadorMaterial As MaterialProperties, conversionErrors As IList(Of String)) Implements IInpMaterialProperty.ToModel
         ' With zero or several data sets the material's density is left unchanged.
         If DataSets.Count = 1 Then
-            bridadorMaterial.DensityType = MaterialProperties.MaterialTypeType.SimpleDensity
+            bridadorMaterial.DensityType = MaterialTypeType.SimpleDensity
             bridadorMaterial.Prop(MaterialProp.FirstDensity) = DataSets(0)(0)
         End If
     End Sub

@@ -71,11 +71,11 @@ Class IntegrandMatrixStressStiffnessShell
         Return Expr
     End Function
 
-    Function NumberOfColumns(etype As Integer) As Integer Implements IIntegrandMatrix.NumberOfColumns
+    Function NumberOfColumns(etype As Integer) As Integer
         Return etype
     End Function
 
-    Function NumberOfRows(etype As Integer) As Integer Implements IIntegrandMatrix.NumberOfRows
+    Function NumberOfRows(etype As Integer) As Integer
 
         Return etype
     End Function

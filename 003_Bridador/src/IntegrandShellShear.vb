@@ -16,11 +16,11 @@ Class IntegrandShellShear
 
     End Sub
 
-    Function NumberOfColumns(etype As Integer) As Integer Implements IIntegrandMatrix.NumberOfColumns
+    Function NumberOfColumns(etype As Integer) As Integer
         Return 3 * etype
     End Function
 
-    Function NumberOfRows(etype As Integer) As Integer Implements IIntegrandMatrix.NumberOfRows
+    Function NumberOfRows(etype As Integer) As Integer
         Return 3 * etype
     End Function
 

@@ -35,11 +35,11 @@ Class IntegrandShellShearQuad4
     ''' <summary>
     ''' The etype argument is ignored. Sizes always follow the element's own Etype.
     ''' </summary>
-    Function NumberOfColumns(etype As Integer) As Integer Implements IIntegrandMatrix.NumberOfColumns
+    Function NumberOfColumns(etype As Integer) As Integer
         Return DofsPerNode * ThisElement.Etype
     End Function
 
-    Function NumberOfRows(etype As Integer) As Integer Implements IIntegrandMatrix.NumberOfRows
+    Function NumberOfRows(etype As Integer) As Integer
         Return DofsPerNode * ThisElement.Etype
     End Function
 

@@ -60,7 +60,7 @@ Friend Class LoadScalar
         ' Only a constant, uniform value is summarised, as " <value>" in user units. Anything else
         ' gives an empty string.
         If Component.IsConstantUniform Then
-            Return " <" + Value.Unit.PrettyString(Value.Unit.ConvertToUser(Value.NativeValue())) + ">"
+            Return " <" + Value.Unit.PrettyString(Value.Unit.ConvertToUser(Value.NativeValue()), 4) + ">"
         Else
             Return ""
         End If

@@ -146,7 +146,7 @@ Friend Class LoadVector
             End If
             If AxisLabel.Length > 0 Then AxisLabel += " "
 
-            Return " <" + AxisLabel + AllComponent.Unit.PrettyString(AllComponent.Unit.ConvertToUser(AllComponent.NativeValue())) + ">"
+            Return " <" + AxisLabel + AllComponent.Unit.PrettyString(AllComponent.Unit.ConvertToUser(AllComponent.NativeValue()), 4) + ">"
         Else
             Return ""
         End If

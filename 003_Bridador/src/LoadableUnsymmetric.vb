@@ -20,7 +20,7 @@ Friend Class LoadableUnsymmetric
         ReDim _NumberOfDofsOnNode(numberOfNodes)
     End Sub
 
-    Public Sub ApplyMpcs(ByVal mpcs As IEnumerable(Of MpcLowLevel)) Implements ILoadable.ApplyMpcs
+    Public Sub ApplyMpcs(ByVal mpcs As IEnumerable(Of MpcLowLevel))
         For Each Item In mpcs
             ' Only single-term constraints are supported: the unknown is fixed to Constant /
             ' Value, and a zero Value divides by zero. Any constraint with retained terms throws.
@@ -36,7 +36,7 @@ Friend Class LoadableUnsymmetric
         Next
     End Sub
 
-    Default Public Property NumberOfDofsOnNode(ByVal nodeId As Integer) As Integer Implements ILoadable.NumberOfDofsOnNode
+    Default Public Property NumberOfDofsOnNode(ByVal nodeId As Integer) As Integer
         Get
             Return _NumberOfDofsOnNode(nodeId)
         End Get
@@ -45,7 +45,7 @@ Friend Class LoadableUnsymmetric
         End Set
     End Property
 
-    Public Function GetGlobalDof(ByVal nodeId As Integer, ByVal dof As PointLoad.PointLoadType) As Integer Implements ILoadable.GetGlobalDof, IDofKnower.GetGlobalDof
+    Public Function GetGlobalDof(ByVal nodeId As Integer, ByVal dof As PointLoad.PointLoadType) As Integer Implements IDofKnower.GetGlobalDof
         Select Case dof
             Case PointLoad.PointLoadType.VelX
                 Return FirstGlobalDofOfNode(nodeId)
@@ -78,7 +78,7 @@ Friend Class LoadableUnsymmetric
         TotalDofs = FirstGlobalDofOfNode(_NumberOfNodes) + _NumberOfDofsOnNode(_NumberOfNodes) - 1
     End Sub
 
-    Public ReadOnly Property NumberOfDofs() As Integer Implements IGlobalVector.NumberOfDofs
+    Public ReadOnly Property NumberOfDofs() As Integer Implements IDofKnower.NumberOfDofs
         Get
             Return TotalDofs
         End Get
@@ -91,6 +91,9 @@ Friend Class LoadableUnsymmetric
     End Sub
 
     Public Sub ApplyMassMatrix(ByVal matrix As ElementMatrix) Implements ILoadable.ApplyMassMatrix
+    End Sub
+
+    Public Sub ApplyDampingMatrix(ByVal matrixReal As ElementMatrix, ByVal matrixImag As LittleMatrix) Implements ILoadable.ApplyDampingMatrix
     End Sub
 
     Public Sub ApplyNodeTransform(ByVal nodeId As Integer, ByVal matrix As LittleMatrix, ByVal displacements As Boolean) Implements ILoadable.ApplyNodeTransform
@@ -117,7 +120,7 @@ Friend Class LoadableUnsymmetric
         Throw New Exception("E897234")
     End Function
 
-    Public Function GetNodeId(ByVal globaldof As Integer) As Integer
+    Public Function GetNodeId(ByVal globaldof As Integer) As Integer Implements IDofKnower.GetNodeId
         For NodeId As Integer = 1 To _NumberOfNodes
             If FirstGlobalDofOfNode(NodeId) = globaldof Then
                 Return NodeId
@@ -132,7 +135,7 @@ Friend Class LoadableUnsymmetric
         Throw New Exception("E897234")
     End Function
 
-    Public Function SolutionCopy() As GlobalVector Implements IGlobalVector.SolutionCopy
+    Public Function SolutionCopy() As GlobalVector
         Dim result As New GlobalVector(Me)
         ' Indices 1 to TotalDofs, in the numbering built by Initialize.
         For IDOF As Integer = 1 To TotalDofs
@@ -141,7 +144,7 @@ Friend Class LoadableUnsymmetric
         Return result
     End Function
 
-    Public ReadOnly Property NumberOfNodes() As Integer Implements IGlobalVector.NumberOfNodes
+    Public ReadOnly Property NumberOfNodes() As Integer Implements IDofKnower.NumberOfNodes
         Get
             Return _NumberOfNodes
         End Get

@@ -153,7 +153,7 @@ Partial Friend Class MaterialProperties
         Next
         ' Category-level errors come first in the list, ahead of the property checks. Each one is
         ' copied into a new ErrorMessageWithSeverity.
-        For Each err In GenerateCategoryError(categoriesWithFatalErrors, model, shapeCount)
+        For Each err As ErrorMessageWithSeverity In GenerateCategoryError(categoriesWithFatalErrors, model, shapeCount)
             errList.Add(New ErrorMessageWithSeverity(err.Message, err.Severity))
         Next
 

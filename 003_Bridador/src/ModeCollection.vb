@@ -385,12 +385,12 @@ Friend Class ModeCollection
                 ' the mode's own columns start at 3 plus columnOffset.
                 items(modeNo).FillTable(table, columnIndex - 1 + columnOffset, fieldVarInfo)
                 For anyNodeIndex = 1 To Math.Max(table.Options.NumberOfAnyNodes(), 1)
-                    table.ValueAt(rowIndex + anyNodeIndex, 1) = modeNo
-                    If bucklingFactorColumnIndex > 0 Then table.ValueAt(rowIndex + anyNodeIndex, bucklingFactorColumnIndex) = CDbl(items(modeNo).BucklingFactor)
+                    table.ValueAt(rowIndex + anyNodeIndex, 1, True) = modeNo
+                    If bucklingFactorColumnIndex > 0 Then table.ValueAt(rowIndex + anyNodeIndex, bucklingFactorColumnIndex, True) = CDbl(items(modeNo).BucklingFactor)
                     ' Presence is tested on NativeFrequency, but the cell shows UserFrequency.
                     ' Decay rate works the same way.
-                    If frequencyColumnIndex > 0 Then table.ValueAt(rowIndex + anyNodeIndex, frequencyColumnIndex) = CDbl(items(modeNo).UserFrequency)
-                    If decayRateColumnIndex > 0 Then table.ValueAt(rowIndex + anyNodeIndex, decayRateColumnIndex) = CDbl(items(modeNo).UserDecayRate)
+                    If frequencyColumnIndex > 0 Then table.ValueAt(rowIndex + anyNodeIndex, frequencyColumnIndex, True) = CDbl(items(modeNo).UserFrequency)
+                    If decayRateColumnIndex > 0 Then table.ValueAt(rowIndex + anyNodeIndex, decayRateColumnIndex, True) = CDbl(items(modeNo).UserDecayRate)
                 Next
             End If
         Next

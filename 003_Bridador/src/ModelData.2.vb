@@ -472,7 +472,7 @@ Partial Class ModelData
                 Dim elements As New Dictionary(Of Integer, Integer)
                 For Each nodeId As Integer In ns
                     If fieldVariable.ThingType = FieldVariableThingTypeEnum.Node Then
-                        foundValues = foundValues Or minAndMax.AddingValue(CType(fieldVariable, NodeFieldVariable)(nodeId))
+                        foundValues = foundValues Or minAndMax.AddingValue(CType(fieldVariable, NodeFieldVariable)(nodeId), MaxAndMinClass.NoComponent)
                     End If
                     For Each elementId In Mesh.ElementsConnectedToNode(nodeId)
                         elements(elementId) = 0 '(must set some value) this allows assignment.
@@ -483,7 +483,7 @@ Partial Class ModelData
                         ' Only the element-based values at nodes inside the selection are
                         ' included. Other nodes of the same element are skipped.
                         If ns(Mesh.Element(elementId)(nodeLocalId)) Then
-                            foundValues = foundValues Or minAndMax.AddingValue(fieldVariable(Mesh, elementId, nodeLocalId))
+                            foundValues = foundValues Or minAndMax.AddingValue(fieldVariable(Mesh, elementId, nodeLocalId), Mesh.Element(elementId).ComponentId)
                         End If
                     Next
                 Next
@@ -492,7 +492,7 @@ Partial Class ModelData
                 For Each aFace As AFace In ns.FacesOrdered
                     Dim face As FaceWrapper = [Element](aFace.ElemID).Face(aFace.FaceID)
                     For faceNodeId = 1 To face.NumFaceNodes
-                        foundValues = foundValues Or minAndMax.AddingValue(fieldVariable(Mesh, aFace.ElemID, face.LocalNode(faceNodeId)))
+                        foundValues = foundValues Or minAndMax.AddingValue(fieldVariable(Mesh, aFace.ElemID, face.LocalNode(faceNodeId)), Mesh.Element(aFace.ElemID).ComponentId)
                     Next
                 Next
                 ' ExtremaFinder may widen the range but does not set foundValues. The range is
@@ -503,7 +503,7 @@ Partial Class ModelData
                 'Elements
                 For Each elementId As Integer In ns
                     For nodeLocalId = 1 To Mesh.Element(elementId).EType
-                        foundValues = foundValues Or minAndMax.AddingValue(fieldVariable(Mesh, elementId, nodeLocalId))
+                        foundValues = foundValues Or minAndMax.AddingValue(fieldVariable(Mesh, elementId, nodeLocalId), Mesh.Element(elementId).ComponentId)
                     Next
                 Next
                 Dim finder As New ExtremaFinder(Me, CType(ns, ElementSelection))
@@ -524,7 +524,7 @@ Partial Class ModelData
     Public Sub AddSelectedElementsToNewComponent_Click(sender As Object, e As EventArgs)
         ' The undo state is saved before the new component is created and elements are reassigned.
         CommonCode.Project.SaveForUndo()
-        Dim newComponentId As Integer = Components.Add()
+        Dim newComponentId As Integer = Components.Add("")
         Dim sharedMaterial As MaterialProperties
         For Each elementId In SelectedElements(False, True)
             ' The first non-empty material is remembered. A later element with a different

@@ -510,7 +510,7 @@ Partial Friend Class ModelData
         Next
 
 
-        For Each spc In SelectionProperties.UnsuppressedItems(Of spConstraintEquation)
+        For Each spc As spConstraintEquation In SelectionProperties.UnsuppressedItems(Of spConstraintEquation)
             Dim comb As New MpcCombiner
             spc.ApplyMpcs(Me, comb, poses)
             For Each nodeDof In comb.GetDofs

@@ -149,7 +149,7 @@ Partial Friend Class ModelToInpConverter
                 Case TypeGroupType.Damper
                     inpModel.ModelBlocks.Add(New InpBlockDashpot(setName, material.Prop(MaterialProp.DampingCoefficient)))
                 Case TypeGroupType.Gap
-                    inpModel.AddSection(New InpBlockGap(setName, 0.0, Direction1, material.Prop(MaterialProp.GapStiffness), material.Prop(MaterialProp.GapForce)))
+                    inpModel.AddSection(New InpBlockGap(setName, material.Prop(MaterialProp.InitialClearance), Direction1, material.Prop(MaterialProp.GapStiffness), material.Prop(MaterialProp.GapForce)))
                 Case TypeGroupType.Network
                     inpModel.AddSection(New InpBlockFluidSection(setName, materialName))
                 Case TypeGroupType.SixDofSpring

@@ -954,7 +954,7 @@ Class NamedSelectionCollection
         menu.Items.Add("Fit contour plot max/min to selection", Nothing, AddressOf model.FitScaleToSelection_Click)
         Dim ft = FieldVariableType.None
         Dim macro = CommonCode.Project.SolutionObjects.ActiveFieldMacro
-        If macro IsNot Nothing Then ft = macro.FieldVariableType(model.FieldVariableGroup.ActiveFieldVariables)
+        If macro IsNot Nothing Then ft = macro.ActiveFieldVariableId(model.FieldVariableGroup.ActiveFieldVariables)
         ' The item is enabled only when the field variable type differs from the enum's default
         ' value.
         menu.Items(menu.Items.Count - 1).Enabled = ft <> Nothing

@@ -66,7 +66,7 @@ Friend Class NodeSelection
         Return Nodes.Keys.GetEnumerator
     End Function
 
-    Public Property ContainsNode(ByVal nodeID As Integer) As Boolean
+    Public Property ContainsNode(ByVal nodeID As Integer) As Boolean Implements INamedSelection.HasNodeID
         Get
             Return Nodes.ContainsKey(nodeID)
         End Get

@@ -366,7 +366,7 @@ Friend Class ProjectClass
     ''' Only solution models are accepted. Units of the macros and of the solution data are
     ''' converted to the default unit system before the model is attached to conf.
     ''' </summary>
-    Public WriteOnly Property SolutionModel(conf As ConfigurationClass, Optional createDefaultMacros As Boolean = False) As ModelData
+    Default Public WriteOnly Property SolutionModel(conf As ConfigurationClass, Optional createDefaultMacros As Boolean = False) As ModelData
         Set(value As ModelData)
             If Not value.IsSolution Then Throw New Exception("E822345")
 

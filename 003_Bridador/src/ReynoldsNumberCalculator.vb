@@ -28,6 +28,6 @@ Friend Class ReynoldsNumberCalculator
             maxFlow = Math.Max(maxFlow, flowPerNode.Magnitude())
         Next
         ' The three maxima may come from different materials and nodes.
-        Return maxDensity * maxFlow * model.LongestDimension(True)
+        Return maxDensity * maxFlow * model.LongestDimension()
     End Function
 End Class

@@ -106,11 +106,13 @@ Class SanityCheck
         Dim ModelFinish As VectorDouble
         ' The model size is the straight-line distance between the two opposite corners of the
         ' bounding box.
-        model.BoundingBox(ModelStart, ModelFinish, True)
+        Dim modelBox As AxisAlignedBoundingBox = model.BoundingBox(True)
+        ModelStart = modelBox.Min()
+        ModelFinish = modelBox.Max()
         Size = FindComparison("model size", ModelStart.DistanceFrom(ModelFinish), SizeObjects, SizeValues)
         ' Without time steps, TimePeriod stays Nothing and UsedProportions leaves it out.
         If model.HasTime() Then
-            TimePeriod = FindComparison("time period", model.TimeSteps.TimePeriod, TimeObjects, TimeValues)
+            TimePeriod = FindComparison("time period", model.TimeStepSettings.TimePeriod, TimeObjects, TimeValues)
         End If
 
         For Each m In model.Materials.GetItems()

@@ -526,7 +526,7 @@ Class spPinnedSupport
 					Dim face As FaceWrapper = model.Element(f.ElemId).Face(f.FaceId)
 					Dim area As LittleMatrix = ElementMatrices.FaceIntegral(face, _
 						ElementMatrices.IntegralMode.Fs_X_Fs, Nothing, False, Nothing, Function(position) 1, _
-						Nothing, Nothing, model.AnalysisType, , , poses(f.ElemId))
+						Nothing, Nothing, model.AnalysisType, True, False, poses(f.ElemId))
 					' Row i of the integral belongs to face node i. Nodes shared between faces
 					' add up their contributions, e.g. 0.25 from one face and 0.5 from another
 					' gives 0.75.

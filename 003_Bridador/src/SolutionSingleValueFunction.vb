@@ -245,10 +245,10 @@ Friend MustInherit Class SolutionSingleValueFunction
     Protected Shared Function Elements(model As ModelData, componentNames As IEnumerable(Of String), namedSelectionNames As IEnumerable(Of String)) As IEnumerable(Of Integer)
         Dim elems As New Dictionary(Of Integer, Integer)
         For Each componentName In componentNames
-            Dim componentId = model.Components().GetIdByName(componentName)
+            Dim componentId = model.Components.GetIdByName(componentName)
             If componentId >= 0 Then
                 For IElem = 1 To model.NumElements
-                    If model.Mesh(IElem).ComponentId = componentId Then
+                    If model.Mesh.Element(IElem).ComponentId = componentId Then
                         elems(IElem) = 0
                     End If
                 Next
@@ -293,10 +293,10 @@ Friend MustInherit Class SolutionSingleValueFunction
     Protected Shared Function Nodes(model As ModelData, componentNames As IEnumerable(Of String), namedSelectionNames As IEnumerable(Of String)) As IEnumerable(Of Integer)
         Dim nodeSet As New Dictionary(Of Integer, Integer)
         For Each componentName In componentNames
-            Dim componentId = model.Components().GetIdByName(componentName)
+            Dim componentId = model.Components.GetIdByName(componentName)
             If componentId >= 0 Then
                 For IElem = 1 To model.NumElements
-                    Dim element = model.Mesh(IElem)
+                    Dim element = model.Mesh.Element(IElem)
                     If element.ComponentId = componentId Then
                         ' EType is used here as the element's node count, indexed from 1.
                         For i = 1 To element.EType

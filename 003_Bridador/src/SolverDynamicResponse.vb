@@ -88,7 +88,7 @@ Module SolverDynamicResponse
         ' Displacement and velocity start at zero, so solving mass times a0 = F(0) gives the
         ' initial acceleration.
         Model.SelectionProperties.ApplyLoadsAtTime(Model, equationsK, 0.0R, Nothing, Nothing, poses)
-        equationsK.Solve(CommonCode.TempFolder())
+        equationsK.Solve(CommonCode.TempFolder)
         pAcceleration = New GlobalVector(equations)
         pAcceleration = pAcceleration.Plus(equationsK.SolutionCopy())
 
@@ -156,7 +156,7 @@ Module SolverDynamicResponse
             equations.ApplyMpcs(mpcsLowLevel)
 
             If progress.AddMessage("Solving matrix") Then Return False
-            equations.Solve(CommonCode.TempFolder())
+            equations.Solve(CommonCode.TempFolder)
 
             If progress.AddMessage("+") Then Return False
             equations.UnApplyMpcs(mpcsLowLevel)
@@ -266,7 +266,7 @@ Module SolverDynamicResponse
         equations.ApplyMpcs(combiner.MpcsForSolver())
 
         If progress.AddMessage("Solving matrices") Then Return False
-        equations.Solve(0.0, progress, False, CommonCode.TempFolder(), Model.SelectionProperties, userPathify)
+        equations.Solve(0.0, progress, False, CommonCode.TempFolder, Model.SelectionProperties, userPathify)
         If progress.AddMessage(".") Then Return False
 
         equations.UnApplyMpcs(combiner.MpcsForSolver())

@@ -7,7 +7,7 @@ Friend Class StarterBlock
     Private LinePosition As Integer = 0
     Private _NumLines As Integer = 0
 
-    Public Sub New(ByVal keyword As String, ByVal keywordSuffix As String)
+    Public Sub New(ByVal keyword As String, Optional ByVal keywordSuffix As String = Nothing)
         Me.Keyword = keyword
         Me.KeywordSuffix = keywordSuffix
     End Sub

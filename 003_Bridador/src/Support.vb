@@ -57,7 +57,7 @@ Friend Class SolutionVariableMacroOperations
         ' chooser, taken from DisplayUnit of its own field variable.
         If Not LevelMacro Then If LevelFieldVar And displayUnit Is Nothing Then displayUnit = FieldMacro.DisplayUnit(OnlyFieldVariableId) Else displayUnit = Nothing
         If displayUnit IsNot Nothing Then
-            Dim unitChooser As New UnitChooserControl(displayUnit)
+            Dim unitChooser As UnitChooserControl = displayUnit.UIEditControl
             AddHandler unitChooser.SelectedIndexChanged, Sub() UnitSelectedHandler(unitChooser, displayUnit)
             Dim controlHost As New ToolStripControlHost(unitChooser)
             ' Makes the chooser four times as wide as it is tall, e.g. 80 pixels for a height of
@@ -141,7 +141,7 @@ Friend Class SolutionVariableMacroOperations
         If LevelFieldVar Then
             FieldMacro(FieldVariables) = OnlyFieldVariableId
             ' The time graph needs exactly one selected node.
-            If thisModel.SelectedNodes.Count = 1 Then thisModel.TimeSteps.ShowTimeGraph(_Project.Configurations.ActiveConfiguration, thisModel.SelectedNodes(False)(0), FieldMacro(thisModel.FieldVariableGroup.ActiveFieldVariables()), FieldMacro)
+            If thisModel.SelectedNodes(False, False).Count = 1 Then thisModel.TimeSteps.ShowTimeGraph(_Project.Configurations.ActiveConfiguration, thisModel.SelectedNodes(False, False)(0), FieldMacro(thisModel.FieldVariableGroup.ActiveFieldVariables()), FieldMacro)
         End If
         For Each config In _Project.Configurations.Configurations
             config.SolutionModel.GraphicsLabels.Clear()

@@ -1,5 +1,5 @@
 Class TemperatureDependentProperty
-    Private Values As New InterpolationTable
+    Private Values As New InterpolationTable(0)
     Private TemperatureUnit As New UnitClass(QuantityType.Temperature)
     Private ValueUnit As UnitClass
     Public Sub New(ByVal quantityId As QuantityType)
@@ -13,7 +13,7 @@ Class TemperatureDependentProperty
         Values.FinishAddingUnsortedPairs()
     End Sub
     Public Sub ReadLimlFile(ByVal xpiter As System.Xml.XPath.XPathNodeIterator, ByVal name As String)
-        Values = New InterpolationTable
+        Values = New InterpolationTable(0)
         If xpiter.Current.MoveToChild(name, "") Then
             Dim nativeT As Double
             Dim nativeV As Double

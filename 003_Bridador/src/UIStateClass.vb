@@ -174,7 +174,7 @@ Class UIStateClass
         modelerForm.lblMouseCoordinates.Text = StatusBarMouseInfo
     End Sub
 
-    Public Function ShowForm(ByVal formToShow As Form, ByVal modal As Boolean, Optional ByVal preferredLocation As Point? = Nothing) As DialogResult
+    Public Function ShowForm(ByVal formToShow As Form, Optional ByVal modal As Boolean = True, Optional ByVal preferredLocation As Point? = Nothing) As DialogResult
         ' Invoke runs the placement and display on the main form's thread, so this may be called
         ' from other threads. The result is cast back from the Object that Invoke returns.
         Return CType(frmMain.Invoke(Function() ShowForm3(formToShow, modal, preferredLocation)), DialogResult)

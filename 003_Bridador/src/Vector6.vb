@@ -18,7 +18,7 @@ Friend Structure Vector6
   ''' The array must hold at least seven elements, and element 0 is ignored. The result is boxed as
   ''' Object, so callers have to cast it back to Vector6.
   ''' </summary>
-  Shared Function From1BasedArray(ByVal values As Double()) As Object '1-indexed array for the 6 values
+  Shared Function From1BasedArray(ByVal ParamArray values As Double()) As Object '1-indexed array for the 6 values
     Dim result As New Vector6
     result.c11 = values(1)
     result.c22 = values(2)

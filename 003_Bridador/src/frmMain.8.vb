@@ -131,7 +131,7 @@ Partial Friend Class frmMain
 
 
     Private Sub APIReferenceToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles APIReferenceToolStripMenuItem.Click
-        CommonCode.UIState.ShowForm(FrmApiReference)
+        CommonCode.UIState.ShowForm(FrmApiReference, False)
     End Sub
 
     Public Function CoordinateSystemComboBox(locator As Control) As ComboBox
@@ -189,7 +189,7 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub SelectElementsByToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectElementsByToolStripMenuItem.Click
-        CommonCode.UIState.ShowForm(FrmSelectElementsBy)
+        CommonCode.UIState.ShowForm(FrmSelectElementsBy, False)
     End Sub
 
     Private Sub ComplexDisplacementAnimationForCyclicSymmetryCCXToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComplexDisplacementAnimationForCyclicSymmetryCCXToolStripMenuItem.Click

@@ -51,13 +51,13 @@ Friend Class frmProjectNodesOntoSurface
     ''' </summary>
     Private Sub DeleteNamedSelection(ByRef namedSelection As INamedSelection)
         If namedSelection IsNot Nothing Then
-            Project.ModelerModel.NamedSelections().Delete(namedSelection)
+            Project.ModelerModel.NamedSelections.Delete(namedSelection)
             namedSelection = Nothing
         End If
     End Sub
 
     Private Sub CmdNodes_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdNodes.Click
-        With Project.ModelerModel.NamedSelections()
+        With Project.ModelerModel.NamedSelections
             ' The source is deleted and recreated rather than cleared because its type can switch
             ' between nodes and faces; a current selection of any other type changes nothing.
             If .Current.MatchesType(SelectionType.Nodes) Then

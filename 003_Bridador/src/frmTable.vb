@@ -68,14 +68,14 @@ Partial Class frmTable
         Dim fieldVariableInfoInModel As New Dictionary(Of FieldVariableType, FieldVariableTitles)
 
         'get information about currently available field variables
-        For Each fv In CommonCode.Project.FieldVariableInfo(True)
+        For Each fv As FieldVariableTitles In CommonCode.Project.FieldVariableInfo(True)
             fieldVariableInfoInModel(fv.FieldVariableId) = fv
             FieldVariableUnitControls(fv.FieldVariableId) = fv.Unit.UIEditControl
 
         Next
 
         'add information about field variables that are NOT available in the current model but are in the stored table options
-        For Each fv In options.GetFieldVariables
+        For Each fv As FieldVariableType In options.GetFieldVariables
             Dim fvt As New FieldVariableTitles
             fvt.FieldVariableId = fv
             If fieldVariableInfoInModel.ContainsKey(fv) Then
@@ -96,7 +96,7 @@ Partial Class frmTable
         'fill in the variable names
         pnlFieldVariables.Controls.Clear()
         Dim CheckboxTop As Integer = 0
-        For Each fv In fieldVariableInfoInModel.Keys
+        For Each fv As FieldVariableType In fieldVariableInfoInModel.Keys
             Dim fvc As New CheckBox
             fvc.Text = fieldVariableInfoInModel(fv).DisplayName
             fvc.Tag = fv
@@ -135,7 +135,7 @@ Partial Class frmTable
         Else : txtTimeTo.Text = CStr(options.EndTime)
         End If
 
-        For Each fv In options.GetFieldVariables
+        For Each fv As FieldVariableType In options.GetFieldVariables
             ' Every variable in the options was added to fieldVariableInfoInModel above, so it
             ' always has a checkbox here.
             FieldVariableCheckBoxes(fv).Checked = True
@@ -342,7 +342,7 @@ Partial Class frmTable
             End If
         Next
 
-        For Each fv In FieldVariableCheckBoxes.Keys
+        For Each fv As FieldVariableType In FieldVariableCheckBoxes.Keys
             If FieldVariableCheckBoxes(fv).Checked Then
                 toOut.AddFieldVariable(fv, FieldVariableUnitControls(fv).GetUnit)
             End If
@@ -371,7 +371,7 @@ Partial Class frmTable
     ''' Changing single checkboxes does not update this "All" box.
     ''' </summary>
     Private Sub chkFieldVariablesAll_CheckedChanged(sender As Object, e As EventArgs) Handles chkFieldVariablesAll.CheckedChanged
-        For Each fv In FieldVariableCheckBoxes.Keys
+        For Each fv As FieldVariableType In FieldVariableCheckBoxes.Keys
             FieldVariableCheckBoxes(fv).Checked = chkFieldVariablesAll.Checked
         Next
     End Sub

@@ -37,7 +37,7 @@ Friend Class spAcceleration
         ' A hidden selection gets no child node, but it is still error-checked below.
         If NamedSelection IsNot Nothing AndAlso Not NamedSelection.Hidden Then result.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))
         If Not SuppressedSomehow(container) Then
-            SelectionPropertyHelper.ErrorCheck(result, AllowedSelectionTypes, NamedSelection, ValidityAnalysisType(model.AnalysisType, model.Solver))
+            SelectionPropertyHelper.ErrorCheck(model, result, AllowedSelectionTypes, NamedSelection, ValidityAnalysisType(model.AnalysisType, model.Solver))
             SelectionPropertyHelper.ComponentErrorCheck(result, allowTimeDependence And isconstant, False, ValidityAnalysisType(model.AnalysisType, model.Solver), Nothing, Nothing, ScalarValue, Nothing)
             ' One zero-area face is enough. The error is reported once and the scan stops.
             For Each item As AFace In model.NamedSelections.FacesInSelection(NamedSelection)
@@ -101,26 +101,26 @@ Friend Class spAcceleration
         Writer.WriteEndElement()
     End Sub
 
-    Private Sub ApplyToSelection(ByVal model As ModelData, ByVal equations As ILoadable, ByVal acceleration As Double)
+    Private Sub ApplyToSelection(ByVal model As ModelData, ByVal equations As ILoadable, ByVal acceleration As Double, ByVal poses As List(Of ElementPose))
         For Each item As AFace In model.NamedSelections.FacesInSelection(NamedSelection)
             ' Uniform over each face: both functions ignore position, the first returns zero and
             ' the second the negated acceleration. The term is applied on the VelX unknown.
-            ElementMatrices.ApplyRobinBoundary(equations, PointLoad.PointLoadType.VelX, 0, model.Element(item.ElemID).Face(item.FaceID), Function(position As VectorDouble) 0.0, Function(position As VectorDouble) -acceleration)
+            ElementMatrices.ApplyRobinBoundary(equations, PointLoad.PointLoadType.VelX, 0, model.Element(item.ElemID).Face(item.FaceID), Function(position As VectorDouble) 0.0, Function(position As VectorDouble) -acceleration, poses(item.ElemID))
         Next
     End Sub
 
-    Public Overrides Sub ApplyLoads(ByVal model As ModelData, ByVal equations As ILoadable, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal elementOrientations As List(Of ElemOrientation))
-        ApplyToSelection(model, equations, ScalarValue.NativeValueTimeless)
+    Public Overrides Sub ApplyLoads(ByVal model As ModelData, ByVal equations As ILoadable, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of ElementPose))
+        ApplyToSelection(model, equations, ScalarValue.NativeValueTimeless, poses)
     End Sub
 
-    Public Overrides Sub ApplyLoadsAtTime(ByVal model As ModelData, ByVal equations As ILoadable, ByVal time As Double, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal elementOrientations As List(Of ElemOrientation))
+    Public Overrides Sub ApplyLoadsAtTime(ByVal model As ModelData, ByVal equations As ILoadable, ByVal time As Double, ByVal nodalTemperatures() As Double, ByVal displacements As IGlobalVector, ByVal poses As List(Of ElementPose))
         ' The time-dependent path samples the value at the given time, while ApplyLoads uses the
         ' timeless value.
-        ApplyToSelection(model, equations, ScalarValue.NativeValueAtTime(time))
+        ApplyToSelection(model, equations, ScalarValue.NativeValueAtTime(time), poses)
     End Sub
 
     Public Overrides Sub ShowGraph()
-        ScalarValue.ShowGraph(DefaultName, 0, Double.PositiveInfinity)
+        ScalarValue.ShowGraph(Me, DefaultName, 0, Double.PositiveInfinity)
     End Sub
 
     Public Shared Function AllowedSelectionTypes() As SelectionType

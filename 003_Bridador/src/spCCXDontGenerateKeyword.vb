@@ -92,7 +92,7 @@ Friend Class spCCXDontGenerateKeyword
         ' The label is the keyword with an asterisk in front. An empty keyword shows only the
         ' asterisk.
         Dim newNode As New ManagerCustomTreeNode("don't generate *" & _Keyword, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), "don't generate keyword")
-        SelectionPropertyHelper.ShowSuppressState(newNode, Suppressed)
+        SelectionPropertyHelper.ShowSuppressState(newNode, SuppressedSomehow(container))
         ViewChanges.Manager = False
         Return newNode
     End Function
@@ -104,7 +104,7 @@ Friend Class spCCXDontGenerateKeyword
     Public Overrides Sub WriteLimlFile(ByVal Writer As XmlWriter)
         Writer.WriteStartElement(Me.TypeName)
         ' Written only when true, so unsuppressed items carry no suppressed attribute.
-        If Me.Suppressed Then
+        If Me.SuppressedSelf() Then
             Writer.WriteAttributeString("suppressed", CommonUtilities.BoolToWord(True))
         End If
         Writer.WriteAttributeString("keyword", _Keyword)

@@ -74,11 +74,11 @@ Friend Class spStressStiffening
 
     Public Overrides Function ManagerTreeNode(ByVal container As SelectionPropertyCollection, ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal model As ModelData) As TreeNode
         Dim newNode As New ManagerCustomTreeNode(DefaultName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), "")
-        SelectionPropertyHelper.ShowSuppressState(newNode, Suppressed)
+        SelectionPropertyHelper.ShowSuppressState(newNode, SuppressedSomehow(container))
         ' The validity check runs only when the item is not suppressed, so a suppressed item in an
         ' unsuitable analysis shows no error.
-        If Not Suppressed Then
-            SelectionPropertyHelper.ErrorCheck(newNode, SelectionType.None, Nothing, ValidityAnalysisType(model.AnalysisType, model.Solver))
+        If Not SuppressedSomehow(container) Then
+            SelectionPropertyHelper.ErrorCheck(model, newNode, SelectionType.None, Nothing, ValidityAnalysisType(model.AnalysisType, model.Solver))
         End If
         ViewChanges.Manager = False
         Return newNode

@@ -4,12 +4,14 @@
  * The original library is not available. This is a small replacement, built as
  * libmecwayh.so, which Mono finds beside Bridador.exe for Declare ... Lib "mecwayh.dll".
  * It holds the entry points CurvedShellDll.vb has callers for (CurvedShell.vb,
- * LittleMatrix.vb, IncompatibleHex8.vb); each computes what its managed twin computes:
+ * LittleMatrix.vb, IncompatibleHex8.vb, CurvedShell6.vb); each computes what its managed
+ * twin computes, or for MITC6a, which has none, the standard scheme:
  *   Shell_Create, Shell_Delete                 keep a shell's node coordinates and directors
  *   MidsurfaceNormal                           CurvedShell.MidsurfaceNormal
  *   CovariantBasis                             CurvedShell.CovariantBasis
  *   CovariantStrainDirectInterpolation         CurvedShell.CovariantStrainDirectInterpolation
  *   TransformStrainDisplacementAndDoubleShear  CurvedShell.TransformStrainDisplacementAndDoubleShear
+ *   StrainDisplacementShearMitc6a              transverse shear rows of CurvedShell6 (MITC6a tying)
  *   AddMatrixTimesScalar                       M += s O
  *   BTDB6                                      K += s B^T D B (CurvedShell.StiffnessMatrix)
  *
@@ -225,6 +227,72 @@ void CovariantStrainDirectInterpolation(void *value, double r, double s, double 
                 }
             }
         }
+    }
+}
+
+/*
+ * Transverse shear rows 23 and 13 (rows 5 and 6) of the 6-node triangle at (r, s) by the
+ * MITC6a tying. The covariant e_rt (row 13) and e_st (row 23) are taken from the direct
+ * interpolation at t = 0 at the tying points and interpolated with the assumed fields
+ *   e_rt = a1 + b1 r + c1 s + s (d r + e s)
+ *   e_st = a2 + b2 r + c2 s - r (d r + e s)
+ * whose eight coefficients are fixed by e_rt at the two edge points of s = 0, e_st at those of
+ * r = 0, e_st - e_rt (the tangential strain) at those of r + s = 1, all at 1/2 -+ 1/(2 sqrt 3)
+ * along the edge, and e_rt and e_st at the centroid. The other rows stay zero.
+ */
+void StrainDisplacementShearMitc6a(void *value, double r, double s, double h, double *result)
+{
+    const Shell *shell = value;
+    int columns = 6 * shell->numNodes;
+    const double root3 = sqrt(3.0);
+    const double lo = 0.5 - 0.5 / root3, hi = 0.5 + 0.5 / root3;
+    /* tying points: s = 0 edge, r = 0 edge, r + s = 1 edge (by s), centroid */
+    double pointR[7], pointS[7];
+    double B[7][36 * MAX_NODES];
+    int point, col;
+
+    pointR[0] = lo;  pointS[0] = 0;
+    pointR[1] = hi;  pointS[1] = 0;
+    pointR[2] = 0;   pointS[2] = lo;
+    pointR[3] = 0;   pointS[3] = hi;
+    pointR[4] = hi;  pointS[4] = lo;
+    pointR[5] = lo;  pointS[5] = hi;
+    pointR[6] = 1.0 / 3; pointS[6] = 1.0 / 3;
+    for (point = 0; point < 7; point++) {
+        CovariantStrainDirectInterpolation(value, pointR[point], pointS[point], 0.0, h, 5, 6, B[point]);
+    }
+
+    for (col = 0; col < 6 * columns; col++) result[col] = 0.0;
+    for (col = 1; col <= columns; col++) {
+        double rtLo = AT(B[0], 6, 6, col), rtHi = AT(B[1], 6, 6, col);
+        double stLo = AT(B[2], 6, 5, col), stHi = AT(B[3], 6, 5, col);
+        double qLo = AT(B[4], 6, 5, col) - AT(B[4], 6, 6, col);
+        double qHi = AT(B[5], 6, 5, col) - AT(B[5], 6, 6, col);
+        double rtCentre = AT(B[6], 6, 6, col), stCentre = AT(B[6], 6, 5, col);
+        double a1, b1, c1, a2, b2, c2, d, e, q0, q1, p1, p2, k1, k2, sumDE;
+
+        /* e_rt along s = 0 and e_st along r = 0 */
+        b1 = root3 * (rtHi - rtLo);
+        a1 = 0.5 * (rtLo + rtHi) - 0.5 * b1;
+        c2 = root3 * (stHi - stLo);
+        a2 = 0.5 * (stLo + stHi) - 0.5 * c2;
+        /* e_st - e_rt along r + s = 1 is q0 + q1 s */
+        q1 = root3 * (qHi - qLo);
+        q0 = 0.5 * (qLo + qHi) - 0.5 * q1;
+        /* centroid: c1 / 3 + (d + e) / 9 = p1 and b2 / 3 - (d + e) / 9 = p2 */
+        p1 = rtCentre - a1 - b1 / 3;
+        p2 = stCentre - a2 - c2 / 3;
+        /* edge r + s = 1: b2 - d = k1 and d - e - c1 - b2 = k2 */
+        k1 = q0 - a2 + a1 + b1;
+        k2 = q1 - c2 - b1;
+        sumDE = 9 * (p2 - p1) - 6 * k1 - 3 * k2;
+        c1 = 3 * p1 - sumDE / 3;
+        b2 = 3 * p2 + sumDE / 3;
+        d = b2 - k1;
+        e = sumDE - d;
+
+        AT(result, 6, 6, col) = a1 + b1 * r + c1 * s + s * (d * r + e * s);
+        AT(result, 6, 5, col) = a2 + b2 * r + c2 * s - r * (d * r + e * s);
     }
 }
 

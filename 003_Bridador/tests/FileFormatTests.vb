@@ -1,0 +1,157 @@
+''' <summary>
+''' Reading and writing model files through the program's own open and save code, and a CalculiX
+''' solve of a model the program writes.
+''' </summary>
+Public Class FileFormatTests
+
+    ' Steel beam along X, 1 m long with a 0.1 m square section, made of hex8 elements.
+    Private Const YoungsModulus As Double = 200000000000.0
+    Private Const Length As Double = 1.0
+    Private Const Side As Double = 0.1
+
+    Private Shared Function DataFile(name As String) As String
+        Return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", name)
+    End Function
+
+    Private Shared Function Meters() As UnitSystem
+        Dim units As New UnitSystem
+        units(QuantityType.First) = UnitClass.UnitOfPrefinedSystem(PredefinedSystemType.SI, QuantityType.First)
+        Return units
+    End Function
+
+    ''' <summary>
+    ''' A cantilever of nx × 2 × 2 hex8 elements in a new project: steel, fixed at x = 0 and loaded
+    ''' with 1 kN down at x = L. Returns the node ids indexed (i, j, k).
+    ''' </summary>
+    Private Shared Function Cantilever(nx As Integer) As Integer(,,)
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.AnalysisType = AnalysisTypeType.Static3D
+        Dim n(nx, 2, 2) As Integer
+        For k = 0 To 2
+            For j = 0 To 2
+                For i = 0 To nx
+                    n(i, j, k) = model.AddNode(i * Length / nx, j * Side / 2, k * Side / 2)
+                Next
+            Next
+        Next
+        For k = 0 To 1
+            For j = 0 To 1
+                For i = 0 To nx - 1
+                    model.AddElement(ShapeType.HEX8, n(i, j, k), n(i + 1, j, k), n(i + 1, j + 1, k), n(i, j + 1, k),
+                                     n(i, j, k + 1), n(i + 1, j, k + 1), n(i + 1, j + 1, k + 1), n(i, j + 1, k + 1))
+                Next
+            Next
+        Next
+        Dim steel As MaterialProperties = model.Materials.Add("steel")
+        steel.MechanicalType = MaterialTypeType.Isotropic
+        steel.Prop(MaterialProp.YoungsModulus) = YoungsModulus
+        steel.Prop(MaterialProp.PoissonRatio) = 0.3
+        model.Components.Material(0) = steel
+
+        Dim root = model.NamedSelections.AddNodeSelection("root")
+        Dim tip = model.NamedSelections.AddNodeSelection("tip")
+        For j = 0 To 2
+            For k = 0 To 2
+                model.NamedSelections.AddNode(model, root, n(0, j, k))
+                model.NamedSelections.AddNode(model, tip, n(nx, j, k))
+            Next
+        Next
+        model.SelectionProperties.Add(New spFixedSupport(root, model.Configurations))
+        model.SelectionProperties.Add(New spForce(tip, New VectorDouble(0, 0, -1000), model.Configurations))
+        Return n
+    End Function
+
+    Private Shared Function WriteInp(fileName As String) As InpModel
+        Dim project = Global.Bridador.CommonCode.Project
+        Dim inp As InpModel = (New ModelToInpConverter).Convert(project.ModelerModel, project.SolutionObjects, Nothing, Nothing)
+        Assert.Empty(inp.ToInpErrors.Where(Function(e) Not e.Warning))
+        inp.ToInpFile().WriteInpFile(fileName)
+        Return inp
+    End Function
+
+    ''' <summary>
+    ''' A model saved as .inp and opened again keeps its nodes, elements, material, load and
+    ''' support.
+    ''' </summary>
+    <Fact>
+    Public Sub InpFileRoundTripKeepsModel()
+        Dim nodes = Cantilever(4)
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_roundtrip.inp")
+        WriteInp(fileName)
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Assert.Equal(45, model.NumNodes)
+        Assert.Equal(16, model.NumElements)
+        Assert.Equal(AnalysisTypeType.Static3D, model.AnalysisType)
+        Assert.Equal(YoungsModulus, model.Element(1).MaterialNeverNone.Prop(MaterialProp.YoungsModulus))
+        Dim forceZ As Double = model.SelectionProperties.AllItems(Of spForce).Sum(Function(f) f.ForceLoadVector(AxisType.Z).NativeValue())
+        Assert.Equal(-1000.0, forceZ, 6)
+        Dim supported As New HashSet(Of Integer)
+        For Each d In model.SelectionProperties.AllItems(Of spDisplacement)
+            supported.UnionWith(model.NamedSelections.NodesInSelection(model, False, d.GetNamedSelection))
+        Next
+        Assert.Equal(9, supported.Count)
+        Assert.All(supported, Sub(n) Assert.Equal(0.0, model.Mesh.X(n)))
+    End Sub
+
+    ''' <summary>
+    ''' A Universal file with eight nodes and one hex8 opens as a unit cube.
+    ''' </summary>
+    <Fact>
+    Public Sub UnvFileOpensAsHex()
+        Dim model As ModelData = New ProjectClass(DataFile("cube.unv"), True, Meters()).ModelerModel
+
+        Assert.Equal(8, model.NumNodes)
+        Assert.Equal(1, model.NumElements)
+        Assert.Equal(ShapeType.HEX8, model.Element(1).Shape)
+        Assert.Equal(1.0, model.Mesh.X(7))
+        Assert.Equal(1.0, model.Mesh.Z(7))
+    End Sub
+
+    ''' <summary>
+    ''' An ASCII STL of a tetrahedron's four faces opens as four triangles sharing four corners.
+    ''' </summary>
+    <Fact>
+    Public Sub StlFileOpensAsSharedTriangles()
+        Dim model As ModelData = New ProjectClass(DataFile("tetra.stl"), True, Meters()).ModelerModel
+
+        Assert.Equal(4, model.NumElements)
+        Assert.Equal(4, model.NumNodes)
+        Assert.Equal(ShapeType.TRI3, model.Element(1).Shape)
+    End Sub
+
+    ''' <summary>
+    ''' CalculiX solves the cantilever as the program writes it, and the .frd results read back give
+    ''' the beam-theory tip deflection P·L³/(3·E·I) = 0.2 mm within 5 %.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculixCantileverTipDeflection()
+        Dim nodes = Cantilever(10)
+        Dim directory As String = Path.Combine(Path.GetTempPath(), "bridador_ccx")
+        IO.Directory.CreateDirectory(directory)
+        Dim inp = WriteInp(Path.Combine(directory, "cantilever.inp"))
+        File.Delete(Path.Combine(directory, "cantilever.frd"))
+
+        Using ccx As New Process
+            ccx.StartInfo.FileName = Global.Bridador.My.Settings.CCXSolverPath
+            ccx.StartInfo.Arguments = "cantilever"
+            ccx.StartInfo.WorkingDirectory = directory
+            ccx.StartInfo.UseShellExecute = False
+            ccx.StartInfo.RedirectStandardOutput = True
+            ccx.Start()
+            Dim output As String = ccx.StandardOutput.ReadToEnd()
+            ccx.WaitForExit()
+            Assert.True(ccx.ExitCode = 0, output)
+        End Using
+
+        Dim solution As ModelData = FrdFile.Read(Path.Combine(directory, "cantilever.frd"), inp.Reinterpretations)
+        Dim results As SolutionVariableCollection = solution.FieldVariables
+        If solution.TimeSteps.Count > 0 Then results = solution.TimeSteps.FieldVariables(solution.TimeSteps.TimeStepIds().Last())
+        Dim secondMoment As Double = Side ^ 4 / 12
+        Dim expected As Double = -1000 * Length ^ 3 / (3 * YoungsModulus * secondMoment)
+        Assert.InRange(results.NodeValue(FieldVariableType.DisplacementZ, nodes(10, 1, 1)) / expected, 0.95, 1.05)
+    End Sub
+
+End Class
