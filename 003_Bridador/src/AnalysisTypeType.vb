@@ -29,4 +29,17 @@ Public Enum AnalysisTypeType
 
   BeamSection2D = 16
 
+  ''' <summary>
+  ''' Analysis types named by some load and solver files but not offered by this program: they lie
+  ''' outside MinCode to MaxCode, have no file code, and no model has them, so the cases that test
+  ''' for them never apply.
+  ''' </summary>
+  Eigen2D = 17
+  Modal2D = 18
+  Buckling2D = 19
+  FrequencySweep2D = 20
+  AcousticModalResponse3D = 21
+  HeatTransferSteady3DThenStructuralStatic = 22
+  NonNewtonianVelocity = 23
+
 End Enum

@@ -112,17 +112,17 @@ Friend Class CenterOfMass
                                     Function(faceNode As Integer) As Double
                                        Return nodeCoordinates(faceNode).X
                                     End Function,
-                                    , , , nodeCoordinates)(1, 1)
+                                    Nothing, Nothing, False, nodeCoordinates)(1, 1)
          result.Y = ElementMatrices.EdgeIntegral(thisElement.Face(1), ElementMatrices.IntegralMode.ScalarPerNodeToSingleScalar,
                                     Function(faceNode As Integer) As Double
                                        Return nodeCoordinates(faceNode).Y
                                     End Function,
-                                    , , , nodeCoordinates)(1, 1)
+                                    Nothing, Nothing, False, nodeCoordinates)(1, 1)
          result.Z = ElementMatrices.EdgeIntegral(thisElement.Face(1), ElementMatrices.IntegralMode.ScalarPerNodeToSingleScalar,
                                     Function(faceNode As Integer) As Double
                                        Return nodeCoordinates(faceNode).Z
                                     End Function,
-                                    , , , nodeCoordinates)(1, 1)
+                                    Nothing, Nothing, False, nodeCoordinates)(1, 1)
          Dim length As Double = thisElement.Length(nodeCoordinates)
 
          result = result.Times(1 / length)

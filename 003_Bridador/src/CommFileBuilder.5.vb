@@ -256,7 +256,7 @@ Partial Class CommFileBuilder
 
         For Each Item As spNodeSurfaceCoupling In Model.SelectionProperties.UnsuppressedItems(Of spNodeSurfaceCoupling)
             ' Only rigid and RBE3 couplings are accepted. Any other subtype stops the export.
-            If Item.SubType <> spNodeSurfaceCoupling.CouplingType.Rigid And Item.SubType <> spNodeSurfaceCoupling.CouplingType.RBE3 Then
+            If Item.SubType <> spNodeSurfaceCoupling.CouplingType.RBE2 And Item.SubType <> spNodeSurfaceCoupling.CouplingType.RBE3 Then
                 Throw New InvalidOperationException(CommonUtilities.Capitalize(Item.DisplayName) & " is " & Item.SubTypeName & ". Only rigid (RBE2) and distributing (RBE3) node-surface coupling can be exported to code_aster.")
             End If
             If Not Item.Valid(Model) Then

@@ -196,7 +196,7 @@ Partial Friend Class CommFileBuilder
                 End If
 
                 If shellLoadNeeded Then
-                    forceLoads.AddRange(WriteShellNodalLoads(force.DisplayName, force.ForceLoadVector, AddressOf AddShellPressureNodalLoadComponent, Nothing, "csf_", "fsf_", "fshell_", nextLoadNumber, "# Forces", headerWritten))
+                    forceLoads.AddRange(WriteShellNodalLoads(force.DisplayName, force.ForceLoadVector, Sub(loadable, load) AddShellPressureNodalLoadComponent(loadable, load, selection, ShellForceFactors(selection)), Nothing, "csf_", "fsf_", "fshell_", nextLoadNumber, "# Forces", headerWritten))
                 End If
             End If
         Next
@@ -444,7 +444,7 @@ Partial Friend Class CommFileBuilder
             ' A non-face selection goes wholly to shell nodal loads with area fractions from
             ' faces, and no beam load is written for it.
             If selection.MatchesType(SelectionType.Faces) = False Then
-                tractionLoads.AddRange(WriteShellNodalLoads(traction.DisplayName, traction.XYZPressureLoad(), AddressOf AddShellPressureNodalLoadComponent, AddressOf AreaFractionsFromFaces, "cst_", "fst_", "tshell_", nextLoadNumber, "# Tractions", headerWritten))
+                tractionLoads.AddRange(WriteShellNodalLoads(traction.DisplayName, traction.XYZPressureLoad(), Sub(loadable, load) AddShellPressureNodalLoadComponent(loadable, load, selection, Nothing), Function() AreaFractionsFromFaces(selection), "cst_", "fst_", "tshell_", nextLoadNumber, "# Tractions", headerWritten))
                 Continue For
             End If
 
@@ -531,7 +531,7 @@ Partial Friend Class CommFileBuilder
             End If
 
             If shellLoadNeeded Then
-                tractionLoads.AddRange(WriteShellNodalLoads(traction.DisplayName, loadVector, AddressOf AddShellPressureNodalLoadComponent, AddressOf AreaFractionsFromFaces, "cst_", "fst_", "tshell_", nextLoadNumber, "# Tractions", headerWritten))
+                tractionLoads.AddRange(WriteShellNodalLoads(traction.DisplayName, loadVector, Sub(loadable, load) AddShellPressureNodalLoadComponent(loadable, load, selection, Nothing), Function() AreaFractionsFromFaces(selection), "cst_", "fst_", "tshell_", nextLoadNumber, "# Tractions", headerWritten))
             End If
         Next
 

@@ -176,7 +176,7 @@ Partial Friend Class CommFileBuilder
             If beamLoad IsNot Nothing Then loads.Add(beamLoad)
 
             If hasShellFaces Then
-                loads.AddRange(WriteShellNodalLoads(pi.DisplayName, pi.LinePressureVector, AddressOf ApplyLinePressureFactor, Nothing, "csl_", "fsl_", "lpshell_", loadNumber, "# Line pressures", writtenHeader))
+                loads.AddRange(WriteShellNodalLoads(pi.DisplayName, pi.LinePressureVector, Sub(loadable, load) ApplyLinePressureFactor(loadable, load, pi), Nothing, "csl_", "fsl_", "lpshell_", loadNumber, "# Line pressures", writtenHeader))
             End If
         Next
         Return loads

@@ -390,7 +390,7 @@ Partial Friend Class CommFileBuilder
         End If
         Sb.AppendLine(")")
         ' All time steps, or every nth of them, are output.
-        If Model.TimeStepSettings.OutputTimes = TimeStepSettingsClass.OutputTimesType.AllTimeSteps Then
+        If Model.TimeStepSettings.OutputTimes = TimeStepSettingsClass.OutputTimesType.EveryN Then
             ' Settings of 0 or less still archive every step.
             Return "PAS_ARCH=" & Math.Max(1, Model.TimeStepSettings.KeepEveryNthTimeStep)
         End If

@@ -151,7 +151,7 @@ Partial Friend Class CommFileBuilder
         WriteBeamSections(beamSectionGroups, beamOrientationGroups, trussSectionGroups,
                           springSectionGroups, sixDofSpringGroups, shellGroups,
                           referenceNodeGroupName, pointMasses)
-        Dim temperatureFiles As Dictionary(Of String, String) = WriteTemperatures(shellGroups)
+        Dim temperatureFiles As TemperatureVariable = WriteTemperatures(shellGroups)
         WriteMaterials(beamSectionGroups, trussSectionGroups, springSectionGroups, sixDofSpringGroups,
                        shellGroups, temperatureFiles, WritePretensionTemperature(springSectionGroups))
         ' Each writer appends its own commands and returns the loads it defined. The order of

@@ -962,6 +962,13 @@ Module CommonCode
         control.ReadOnly = True
     End Sub
 
+    ''' <summary>
+    ''' The editor starts in the default unit of the quantity.
+    ''' </summary>
+    Public Sub AddValueEditorControl(container As System.Windows.Forms.Control.ControlCollection, ByRef control As ValueEditor, locator As Windows.Forms.Control, quantityId As QuantityType, Optional initialNativeValue As Double = 0.0, Optional doublePrecision As Boolean = True)
+        AddValueEditorControl(container, control, locator, DefaultUnitSystem(quantityId), initialNativeValue, doublePrecision)
+    End Sub
+
     Public Sub AddValueEditorControl(container As System.Windows.Forms.Control.ControlCollection, ByRef control As ValueEditor, locator As Windows.Forms.Control, unit As UnitClass, Optional initialNativeValue As Double = 0.0, Optional doublePrecision As Boolean = True)
         ' The new control replaces the old one and copies the locator's position and tab order.
         If control IsNot Nothing Then container.Remove(control)

@@ -105,7 +105,7 @@ Friend Class ElementFieldVariable
     End Property
 
     'This property is identical to the item with param mesh of same name in Gauss variables.  The mesh is ignored.
-    Default Friend ReadOnly Property Value(ByVal mesh As MeshClass, ByVal elemID As Integer, ByVal localNode As Integer) As Double
+    Default Friend ReadOnly Property Value(ByVal mesh As MeshClass, ByVal elemID As Integer, ByVal localNode As Integer) As Double Implements IFieldVariableClass.Value
         Get
             Return Value(elemID, localNode)
         End Get

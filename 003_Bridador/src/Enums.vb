@@ -184,6 +184,20 @@ Public Enum ShapeType
   WEDGE15
   HEX8
   HEX20
+  ''' <summary>
+  ''' An element whose shape was never set (e.g. an id skipped in a file).
+  ''' </summary>
+  UNKNOWN = None
+  ''' <summary>
+  ''' Passed as the shape to use in shape-function calls: the element's own shape.
+  ''' </summary>
+  Normal = None
+  ''' <summary>
+  ''' Shapes of older versions that no element of this program has: files with quad9 elements
+  ''' are converted to quad8 on reading. They lie above MaxShape.
+  ''' </summary>
+  QUAD9 = 15
+  TET10Advanced = 16
 End Enum
 
 ''' <summary>
@@ -209,6 +223,19 @@ Public Enum SolverType
   CodeAster
   Mystran
   Radioss
+  ''' <summary>
+  ''' No solver chosen. A model always has one of the solvers above.
+  ''' </summary>
+  None = -1
+  ''' <summary>
+  ''' Other names some files use for the solvers above: the program's own solver (its 64- and
+  ''' 32-bit builds, its default) and CalculiX.
+  ''' </summary>
+  [Default] = Internal
+  Mecsol = Internal
+  Bridador64 = Internal
+  Bridador86 = Internal
+  Calculix = CCX
 End Enum
 
 ''' <summary>

@@ -230,4 +230,23 @@ Public Enum FieldVariableType
   ''' </summary>
   StressVonMisesTop = 170
 
+  ''' <summary>
+  ''' Another name of None, for "no variable" tests such as DeformXFieldVariable &gt; Nothing.
+  ''' </summary>
+  [Nothing] = None
+  ''' <summary>
+  ''' Shell stresses at the upper surface, mid-surface (membrane) and bottom surface, as results of
+  ''' older versions named them. The upper von Mises stress is StressVonMisesTop ("vonmisesu"); no
+  ''' solver of this version writes the others.
+  ''' </summary>
+  StressVonMisesUpper = StressVonMisesTop
+  StressVonMisesMembrane = 172
+  StressVonMisesBottom = 173
+  StressPrincipal1US = 174
+  StressPrincipal1Membrane = 175
+  StressPrincipal1BS = 176
+  StressPrincipal2US = 177
+  StressPrincipal2Membrane = 178
+  StressPrincipal2BS = 179
+
 End Enum

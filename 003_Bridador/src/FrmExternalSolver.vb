@@ -484,7 +484,7 @@ Friend Class FrmExternalSolver
             .XAxis.Scale.FormatAuto = True
 
             .YAxis.IsVisible = False    'Leave a bit more area available for the graph
-            .YAxis.Type = AxisType.Log
+            .YAxis.Type = ZedGraph.AxisType.Log
             .YAxis.MinorTic.IsAllTics = False
             .YAxis.Scale.MinAuto = True
             .YAxis.Scale.MaxAuto = True

@@ -12,20 +12,20 @@ Public Class FrmSelectElementsBy
       ' Indexed by shape value, so every shape in the mesh must be 0 to 14 or the loop below
       ' throws. Unlisted shapes stay False.
       Dim ticked As Boolean() = New Boolean(14) {}
-      ticked(ElementShape.LINE2) = ChkLine2.Checked
-      ticked(ElementShape.TRI3) = ChkTri3.Checked
-      ticked(ElementShape.QUAD4) = ChkQuad4.Checked
-      ticked(ElementShape.TET4) = ChkTet4.Checked
-      ticked(ElementShape.PYR5) = ChkPyr5.Checked
-      ticked(ElementShape.WEDGE6) = ChkWedge6.Checked
-      ticked(ElementShape.HEX8) = ChkHex8.Checked
-      ticked(ElementShape.LINE3) = ChkLine3.Checked
-      ticked(ElementShape.TRI6) = ChkTri6.Checked
-      ticked(ElementShape.QUAD8) = ChkQuad8.Checked
-      ticked(ElementShape.TET10) = ChkTet10.Checked
-      ticked(ElementShape.PYR13) = ChkPyr13.Checked
-      ticked(ElementShape.WEDGE15) = ChkWedge15.Checked
-      ticked(ElementShape.HEX20) = ChkHex20.Checked
+      ticked(ShapeType.LINE2) = ChkLine2.Checked
+      ticked(ShapeType.TRI3) = ChkTri3.Checked
+      ticked(ShapeType.QUAD4) = ChkQuad4.Checked
+      ticked(ShapeType.TET4) = ChkTet4.Checked
+      ticked(ShapeType.PYR5) = ChkPyr5.Checked
+      ticked(ShapeType.WEDGE6) = ChkWedge6.Checked
+      ticked(ShapeType.HEX8) = ChkHex8.Checked
+      ticked(ShapeType.LINE3) = ChkLine3.Checked
+      ticked(ShapeType.TRI6) = ChkTri6.Checked
+      ticked(ShapeType.QUAD8) = ChkQuad8.Checked
+      ticked(ShapeType.TET10) = ChkTet10.Checked
+      ticked(ShapeType.PYR13) = ChkPyr13.Checked
+      ticked(ShapeType.WEDGE15) = ChkWedge15.Checked
+      ticked(ShapeType.HEX20) = ChkHex20.Checked
 
       ' Adds to the numbered elements, so the result is their union rather than elements matching
       ' both.

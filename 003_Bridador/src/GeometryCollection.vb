@@ -276,7 +276,7 @@ Friend Class GeometryCollection
         Next
     End Sub
 
-    Public Property SurfaceSelected(geomSurfaceId As GeometrySurfaceId) As Boolean
+    Default Public Property SurfaceSelected(geomSurfaceId As GeometrySurfaceId) As Boolean
         Get
             Return GetByGeomId(geomSurfaceId.GeomId)(geomSurfaceId.SurfaceId)
         End Get

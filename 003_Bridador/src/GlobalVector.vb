@@ -43,7 +43,7 @@ Friend Class GlobalVector
     End Function
 
     'Get the value of a specified global vector entry
-    Public Property Value(nodeId As Integer, dof As PointLoad.PointLoadType) As Double
+    Default Public Property Value(nodeId As Integer, dof As PointLoad.PointLoadType) As Double Implements IGlobalVector.Value
         Get
             ' A dof absent from the numbering reads as 0.0, and writes to it are dropped.
             If DofMeaningProvider.GetGlobalDof(nodeId, dof) >= 0 Then

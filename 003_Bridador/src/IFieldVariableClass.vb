@@ -5,4 +5,5 @@ Friend Interface IFieldVariableClass
   ReadOnly Property MaxAndMin As MaxAndMinClass
   ReadOnly Property FieldVariableId As FieldVariableType
   ReadOnly Property ThingType As SolutionVariableCollection.FieldVariableThingType
+  Default ReadOnly Property Value(mesh As MeshClass, elemID As Integer, localNode As Integer) As Double
 End Interface

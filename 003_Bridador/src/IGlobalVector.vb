@@ -11,4 +11,6 @@ Friend Interface IGlobalVector
 
   ReadOnly Property ValueByGlobalDof(globalDof As Integer) As Double
 
+  Default Property Value(nodeId As Integer, dof As PointLoad.PointLoadType) As Double
+
 End Interface

@@ -86,6 +86,7 @@ Friend Interface ISelectionProperty
   ''' Takes the whole collection, so suppression can depend on other properties.
   ''' </summary>
   ReadOnly Property SuppressedSomehow(selectionProperties As SelectionPropertyCollection) As Boolean
+  Property SuppressedSelf(Optional allConfigurations As Boolean = False) As Boolean
   Sub ChangeUnits(newSystem As UnitSystem, convertValues As Boolean)
   Sub UpdateUnitSystem(system As UnitSystem)
   Property FromV4or5 As Boolean

@@ -90,7 +90,7 @@ Friend Class InpBlockSolidSection
         For Each elem In elset.Items
             If elem <= model.NumElements Then
                 model.SetElementComponent(elem, newComponent)
-                If isLine Then model.Element(elem).Truss = True
+                If isLine Then model.Mesh.Element(elem).Truss = True
                 If orientation IsNot Nothing Then orientation.ApplyToElement(model, elem, conversionErrors)
             End If
         Next

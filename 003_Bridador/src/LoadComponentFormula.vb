@@ -135,12 +135,10 @@ Friend Class LoadComponentFormula
     ''' </summary>
     Public Function UserValue(nativeTime As Double, nativePosition As VectorDouble) As Double Implements ILoadComponent.UserValue
         If Expression.HasError Then Return 0
-        Dim x, y, z As Double
-        If nativePosition IsNot Nothing Then
-            x = _PositionUnit.ConvertToUser(nativePosition.X)
-            y = _PositionUnit.ConvertToUser(nativePosition.Y)
-            z = _PositionUnit.ConvertToUser(nativePosition.Z)
-        End If
+        ' VectorDouble is a structure, so a position passed as Nothing is the origin.
+        Dim x = _PositionUnit.ConvertToUser(nativePosition.X)
+        Dim y = _PositionUnit.ConvertToUser(nativePosition.Y)
+        Dim z = _PositionUnit.ConvertToUser(nativePosition.Z)
         Return Expression.Evaluate(_TimeUnit.ConvertToUser(nativeTime), x, y, z)
     End Function
 

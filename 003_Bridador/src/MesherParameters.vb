@@ -50,6 +50,10 @@ Friend Class MesherParameters
         Netgen
         Netgen6
         Gmsh
+        ''' <summary>
+        ''' The mesher a new geometry starts with (Mesher's initial value).
+        ''' </summary>
+        [Default] = Netgen
     End Enum
 
     Public Mesher As MesherType = MesherType.Netgen

@@ -101,7 +101,7 @@ Partial Friend Class ModelData
             DisableLoadsMenuItem(item, validfunc, spCompressionOnlySupport.AllowedSelectionTypes, selType, EnableAll)
         End If
 
-        validfunc = AddressOf spDisplacement.ValidityAnalysisType
+        validfunc = Function(analysisType, solver) spDisplacement.ValidityAnalysisType(analysisType, solver, False)
         If ShowLoadsAndConstraintsItem(validfunc) Then
             item = New ToolStripMenuItem(CommonUtilities.Capitalize(spDisplacement.DefaultNameShared), My.Resources.displacement, clickhandler)
             items.Add(item)
@@ -118,7 +118,7 @@ Partial Friend Class ModelData
             DisableLoadsMenuItem(item, validfunc, spNodeRotation.AllowedSelectionTypes, selType, EnableAll)
         End If
 
-        validfunc = AddressOf spVelocity.ValidityAnalysisType
+        validfunc = Function(analysisType, solver) spVelocity.ValidityAnalysisType(analysisType, solver, False)
         If ShowLoadsAndConstraintsItem(validfunc) Then
             item = New ToolStripMenuItem(CommonUtilities.Capitalize(spVelocity.DefaultNameShared), My.Resources.velocity, clickhandler)
             items.Add(item)
@@ -223,7 +223,7 @@ Partial Friend Class ModelData
             DisableLoadsMenuItem(item, validfunc, spRotationalInertia.AllowedSelectionTypes, selType, EnableAll)
         End If
 
-        validfunc = AddressOf spTemperature.ValidityAnalysisType
+        validfunc = Function(analysisType, solver) spTemperature.ValidityAnalysisType(analysisType, solver, False)
         If ShowLoadsAndConstraintsItem(validfunc) Then
             item = New ToolStripMenuItem(CommonUtilities.Capitalize(spTemperature.DefaultNameShared), My.Resources.thermometer, clickhandler)
             items.Add(item)
@@ -232,7 +232,7 @@ Partial Friend Class ModelData
 
         End If
 
-        validfunc = AddressOf spNodeTemperature.ValidityAnalysisType
+        validfunc = Function(analysisType, solver) spNodeTemperature.ValidityAnalysisType(analysisType, solver, False)
         If ShowLoadsAndConstraintsItem(validfunc) Then
             item = New ToolStripMenuItem(CommonUtilities.Capitalize(spNodeTemperature.DefaultNameShared), My.Resources.node_temperature, clickhandler)
             items.Add(item)
@@ -373,7 +373,7 @@ Partial Friend Class ModelData
         ' This reuses the node temperature validity check, so the entry shows exactly when node
         ' temperature is allowed. Its caption and Tag are the literal constant, not a capitalized
         ' DefaultNameShared.
-        validfunc = AddressOf spNodeTemperature.ValidityAnalysisType
+        validfunc = Function(analysisType, solver) spNodeTemperature.ValidityAnalysisType(analysisType, solver, False)
         If ShowLoadsAndConstraintsItem(validfunc) Then
             item = New ToolStripMenuItem(TransferTemperaturesMenuName, My.Resources.transfer_temperatures, clickhandler)
             items.Add(item)

@@ -74,7 +74,7 @@ Class NodeFieldVariable
         End Set
     End Property
 
-    Default Public ReadOnly Property Value(mesh As MeshClass, elemID As Integer, localNode As Integer) As Double
+    Default Public ReadOnly Property Value(mesh As MeshClass, elemID As Integer, localNode As Integer) As Double Implements IFieldVariableClass.Value
         Get
             Return Value(mesh.Element(elemID)(localNode))
         End Get

@@ -415,7 +415,7 @@ Friend Class ProjectClass
             _ModelerModel.ViewChanges.Manager = True
             Me.Timeline.PreProcessorTimeSteps = _ModelerModel.TimeSteps
             Me.Timeline.PreProcessorTimeStepSettings = _ModelerModel.TimeStepSettings
-            Configurations.ModelerDisplayInvalidator() = _ModelerModel.DisplayInvalidator
+            Configurations.ModelerDisplayInvalidator = _ModelerModel.DisplayInvalidator
         End Set
     End Property
 

@@ -159,7 +159,7 @@ Friend MustInherit Class SelectionPropertyBase0
     ''' The getter reads only the current configuration, and asking for all configurations throws.
     ''' The setter's change check also compares only the current configuration.
     ''' </summary>
-    Public Overridable Property SuppressedSelf(Optional ByVal allConfigurations As Boolean = False) As Boolean
+    Public Overridable Property SuppressedSelf(Optional ByVal allConfigurations As Boolean = False) As Boolean Implements ISelectionProperty.SuppressedSelf
         Get
             If allConfigurations Then
                 Throw New Exception("E043732")

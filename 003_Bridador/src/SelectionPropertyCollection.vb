@@ -525,7 +525,7 @@ Friend Class SelectionPropertyCollection
             Do
                 Dim fs As ISelectionProperty
                 fs = New spFixedSupport(xpiter, namedSelections, configurations)
-                fs(False) = CommonUtilities.WordToBool(xpiter.Current.GetAttribute("suppressed", ""))
+                fs.SuppressedSelf(False) = CommonUtilities.WordToBool(xpiter.Current.GetAttribute("suppressed", ""))
                 Add(fs)
                 ConvertVersion123FixedSupport(model, fs, namedSelections)
             Loop While xpiter.Current.MoveToNext("fix", "")
@@ -637,7 +637,7 @@ Friend Class SelectionPropertyCollection
                             ' last non-matching configuration is left active afterwards.
                             If config.Name <> lastName Then
                                 cc.SetActiveConfiguration(config)
-                                _Items(newSP)(False) = True
+                                _Items(newSP).SuppressedSelf(False) = True
                             End If
                         Next
                     Next
@@ -707,15 +707,15 @@ Friend Class SelectionPropertyCollection
             Dim newSP As ISelectionProperty
             If model.Is3D Then
                 newSP = New spNodeRotation(FixedSupportNewSelection(model, namedSelections, newNodeOrientations.Keys), VectorDouble.UnitAxis(AxisType.X), 0R, model.Configurations)
-                newSP(False) = newFixedSupport.SuppressedSomehow(Me)
+                newSP.SuppressedSelf(False) = newFixedSupport.SuppressedSomehow(Me)
                 Add(newSP)
 
                 newSP = New spNodeRotation(FixedSupportNewSelection(model, namedSelections, newNodeOrientations.Keys), VectorDouble.UnitAxis(AxisType.Y), 0R, model.Configurations)
-                newSP(False) = newFixedSupport.SuppressedSomehow(Me)
+                newSP.SuppressedSelf(False) = newFixedSupport.SuppressedSomehow(Me)
                 Add(newSP)
             End If
             newSP = New spNodeRotation(FixedSupportNewSelection(model, namedSelections, newNodeOrientations.Keys), VectorDouble.UnitAxis(AxisType.Z), 0R, model.Configurations)
-            newSP(False) = newFixedSupport.SuppressedSomehow(Me)
+            newSP.SuppressedSelf(False) = newFixedSupport.SuppressedSomehow(Me)
             Add(newSP)
         End If
     End Sub

@@ -200,7 +200,7 @@ Module SolverEigenvalue
 
             For modeNumber = 1 To equations.ActualNumberOfModes
                 Select Case model.AnalysisType
-                    Case AnalysisTypeType.Modal2l, AnalysisTypeType.Eigen3D
+                    Case AnalysisTypeType.Modal2D, AnalysisTypeType.Eigen3D
                         ' f = √λ / 2π. For example, λ = 394784 gives ω ≈ 628.3 rad/s, which is 100
                         ' Hz.
                         model.Modes.NativeFrequency(modeNumber) = Math.Sqrt(equations.Eigenvalue(modeNumber)) / (2 * Math.PI)

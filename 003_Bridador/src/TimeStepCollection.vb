@@ -208,7 +208,7 @@ Friend Class TimeStepCollection
             Dim rowIndex = table.NumberOfRows
             s.FieldVariables.FillTable(table, columnIndex - 1 + columnOffset, fieldVarInfo)
             For anyNodeIndex = 1 To Math.Max(table.Options.NumberOfAnyNodes(), 1)
-                table.ValueAt(rowIndex + anyNodeIndex, 1) = s.Time.UserValue
+                table.ValueAt(rowIndex + anyNodeIndex, 1, True) = s.Time.UserValue
             Next
         Next
         Return columnIndex

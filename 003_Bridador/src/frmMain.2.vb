@@ -572,7 +572,7 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub mnuUnrefineX2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim SelectedElements As ElementSelection
+        Dim SelectedElements As List(Of Integer)
 
         SelectedElements = Project.ModelerModel.SelectedElements(True, True)
 

@@ -209,7 +209,7 @@ Partial Friend Class frmMain
 
     Private Sub mnuColorKeyMinMax_Click(sender As Object, e As EventArgs)
         'load form
-        frmFieldVariableLimits.LoadSettings(MaxAndMinForSliders, CommonCode.Project.SolutionObjects.ActiveFieldMacro.DisplayUnit(CommonCode.Project.ActiveSolutionModel.FieldVariableGroup.ActiveFieldVariables), CommonCode.Project.ActiveSolutionModel.Components, CommonCode.Project.ActiveSolutionModel.ThisSolutionDoublePrecision)
+        frmFieldVariableLimits.LoadSettings(MaxAndMinForSliders, CommonCode.Project.SolutionObjects.ActiveFieldMacro.DisplayUnitOnlyOne, CommonCode.Project.ActiveSolutionModel.Components, CommonCode.Project.ActiveSolutionModel.ThisSolutionDoublePrecision)
         'show form
         CommonCode.UIState.ShowForm(frmFieldVariableLimits, True)
     End Sub

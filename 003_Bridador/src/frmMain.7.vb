@@ -485,11 +485,14 @@ Partial Friend Class frmMain
             Exit Sub
         End If
         Dim selectedElements As List(Of Integer) = model.SelectedElements(True, True)
+        Dim selectedNodes As List(Of Integer) = model.SelectedNodes(True, True)
+        ' As for the deformed volume, the deformed shape counts only in post-processing without modes.
+        Dim deformed As Boolean = Project.PostProActive And model.Modes.Count = 0
         Dim coMFinder As CenterOfMass
         ' CenterOfMass is built on the worker thread. The completion callback reads coMFinder and
         ' opens the result form. The selection is read on the UI thread before the worker starts.
         SlowThread.Run(
-            Sub(st As SlowThread) coMFinder = New CenterOfMass(model, selectedElements, st),
+            Sub(bgw As SlowThreadBgw) coMFinder = New CenterOfMass(model, selectedElements, selectedNodes, deformed, bgw),
             Sub() CenterOfMassOnExit(coMFinder, model),
             False)
     End Sub

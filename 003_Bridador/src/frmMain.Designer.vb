@@ -614,7 +614,7 @@ Partial Class frmMain
         '
         Me.SavedViewToolStripMenuItem.Name = "SavedViewToolStripMenuItem"
         Me.SavedViewToolStripMenuItem.Size = New System.Drawing.Size(255, 22)
-        Me.SavedViewToolStripMenuItem.Text = "Save view"
+        Me.SavedViewToolStripMenuItem.Text = "Saved view"
         '
         'mnuNewConfiguration
         '
@@ -893,7 +893,7 @@ Partial Class frmMain
         '
         Me.FEMasterToolStripMenuItem.Name = "FEMasterToolStripMenuItem"
         Me.FEMasterToolStripMenuItem.Size = New System.Drawing.Size(255, 22)
-        Me.FEMasterToolStripMenuItem.Text = "FEMaster solver"
+        Me.FEMasterToolStripMenuItem.Text = "FEMaster"
         '
         'GalnelinToolStripMenuItem
         '
@@ -905,7 +905,7 @@ Partial Class frmMain
         '
         Me.COUPLINGOptionsInNodesurfaceCouplingToolStripMenuItem.Name = "COUPLINGOptionsInNodesurfaceCouplingToolStripMenuItem"
         Me.COUPLINGOptionsInNodesurfaceCouplingToolStripMenuItem.Size = New System.Drawing.Size(255, 22)
-        Me.COUPLINGOptionsInNodesurfaceCouplingToolStripMenuItem.Text = "*COUPLING options in node-surface coupling"
+        Me.COUPLINGOptionsInNodesurfaceCouplingToolStripMenuItem.Text = "COUPLING options in node-surface coupling"
         '
         'ComplexDisplacementAnimationForCyclicSymmetryCCXToolStripMenuItem
         '
@@ -1565,7 +1565,7 @@ Partial Class frmMain
         '
         Me.CycleTimeToolStripMenuItem.Name = "CycleTimeToolStripMenuItem"
         Me.CycleTimeToolStripMenuItem.Size = New System.Drawing.Size(255, 22)
-        Me.CycleTimeToolStripMenuItem.Text = "Speed..."
+        Me.CycleTimeToolStripMenuItem.Text = "Cycle time..."
         '
         'mnuSaveVideoToFile
         '
@@ -2022,7 +2022,7 @@ Partial Class frmMain
         '
         Me.mnuAnimationDuration.Name = "mnuAnimationDuration"
         Me.mnuAnimationDuration.Size = New System.Drawing.Size(255, 22)
-        Me.mnuAnimationDuration.Text = "Speed..."
+        Me.mnuAnimationDuration.Text = "Animation duration..."
         '
         'SaveVideoToFileToolStripMenuItem
         '

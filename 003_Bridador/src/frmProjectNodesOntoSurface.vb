@@ -62,7 +62,7 @@ Friend Class frmProjectNodesOntoSurface
             ' between nodes and faces; a current selection of any other type changes nothing.
             If .Current.MatchesType(SelectionType.Nodes) Then
                 DeleteNamedSelection(SourceNamedSelection)
-                SourceNamedSelection = .AddNodeSelection("", True, False)
+                SourceNamedSelection = .AddNodeSelection("", True)
                 .AddCurrentToSelection(SourceNamedSelection)
                 RefreshForm()
             ElseIf .Current.MatchesType(SelectionType.Faces) Then

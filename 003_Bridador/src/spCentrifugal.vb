@@ -57,7 +57,7 @@ Class spCentrifugal
                 For Each k In m.Dofs
                     ' The mass vector tracks only DisplX, so that one value fills all three
                     ' diagonal terms.
-                    m(1, k, 1, k) = mass.Vector(i, PointLoad.PointLoadType.DisplX)
+                    m.Value(1, k, 1, k) = mass.Vector(i, PointLoad.PointLoadType.DisplX)
                 Next
                 ConvertMassToSpinSoftening(m)
                 If model.AnalysisType = AnalysisTypeType.Eigen3D Then
@@ -120,17 +120,17 @@ Class spCentrifugal
                 ' Cross-direction terms keep their value.
                 Select Case Axis
                     Case AxisType.X
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplX, k, PointLoad.PointLoadType.DisplX) = 0
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplY, k, PointLoad.PointLoadType.DisplY) *= w
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplZ, k, PointLoad.PointLoadType.DisplZ) *= w
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplX, k, PointLoad.PointLoadType.DisplX) = 0
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplY, k, PointLoad.PointLoadType.DisplY) *= w
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplZ, k, PointLoad.PointLoadType.DisplZ) *= w
                     Case AxisType.Y
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplX, k, PointLoad.PointLoadType.DisplX) *= w
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplY, k, PointLoad.PointLoadType.DisplY) = 0
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplZ, k, PointLoad.PointLoadType.DisplZ) *= w
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplX, k, PointLoad.PointLoadType.DisplX) *= w
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplY, k, PointLoad.PointLoadType.DisplY) = 0
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplZ, k, PointLoad.PointLoadType.DisplZ) *= w
                     Case AxisType.Z
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplX, k, PointLoad.PointLoadType.DisplX) *= w
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplY, k, PointLoad.PointLoadType.DisplY) *= w
-                        spinSofteningMatrix(i, PointLoad.PointLoadType.DisplZ, k, PointLoad.PointLoadType.DisplZ) = 0
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplX, k, PointLoad.PointLoadType.DisplX) *= w
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplY, k, PointLoad.PointLoadType.DisplY) *= w
+                        spinSofteningMatrix.Value(i, PointLoad.PointLoadType.DisplZ, k, PointLoad.PointLoadType.DisplZ) = 0
                 End Select
             Next
         Next

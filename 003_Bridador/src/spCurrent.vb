@@ -40,7 +40,7 @@ Friend Class spCurrent
             ' The density is the total current divided by the summed area, so 10 A over faces
             ' totalling 2 m² gives 5 A/m² on every face, and each face's integral becomes nodal
             ' currents.
-            Dim fIF As VectorDouble = ElementMatrices.FaceIntegral(face, ElementMatrices.IntegralMode.NoPartialDer, Nothing, False, Nothing, Function(position As VectorDouble) ScalarValue.NativeValueTimeless() / totalArea, Nothing, Nothing, Nothing, True, False, poses(face3.ElemID)).Column(1)
+            Dim fIF As Double() = ElementMatrices.FaceIntegral(face, ElementMatrices.IntegralMode.NoPartialDer, Nothing, False, Nothing, Function(position As VectorDouble) ScalarValue.NativeValueTimeless() / totalArea, Nothing, Nothing, Nothing, True, False, poses(face3.ElemID)).Column(1)
             For i As Integer = 1 To face.NumFaceNodes
                 equations.ApplyLoad(face.NodeId(i), PointLoad.PointLoadType.Current, fIF(i))
             Next

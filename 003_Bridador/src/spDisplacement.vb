@@ -131,7 +131,7 @@ Friend Class spDisplacement
         If UIState.ShowForm(frm) = DialogResult.OK Then
             Me.ViewChanges.Manager = True
             SelectionPropertyHelper.ChangeNamedSelection(Me.NamedSelection, namedSelections, frm.cboNS)
-            Me.VectorValue = New LoadVector(QuantityType.Dimensionless, frm.LoadControls())
+            Me.VectorValue = New LoadVector(QuantityType.Dimensionless, frm.LoadControls)
             Me.ScalarValue = New LoadScalar(QuantityType.First, frm.LoadControls(3))
             Return True
         End If

@@ -101,7 +101,7 @@ Friend Class spElectricPotential
         If Me.SuppressedSomehow(container) = False Then
             SelectionPropertyHelper.ErrorCheck(model, ret, AllowedSelectionTypes(), Me.NamedSelection, ValidityAnalysisType(model.AnalysisType, model.Solver))
             ' Time dependence is always passed as off here, matching the editor.
-            SelectionPropertyHelper.ComponentErrorCheck(ret, allowTimeDependence And CanAllowTimeDependence, False, ValidityAnalysisType(model.AnalysisType, model.Solver), , , Me.ScalarValue, )
+            SelectionPropertyHelper.ComponentErrorCheck(ret, allowTimeDependence And CanAllowTimeDependence, False, ValidityAnalysisType(model.AnalysisType, model.Solver), Nothing, Nothing, Me.ScalarValue, Nothing)
         End If
         If ManagerNodeExpanded Then ret.Expand()
         Me.ViewChanges.Manager = False

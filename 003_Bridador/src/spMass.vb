@@ -105,7 +105,7 @@ Class spMass
 
                 SelectionPropertyHelper.ChangeNamedSelection(Me.NamedSelection, namedSelections, .cboNS)
                 ' The editor was given a single scalar control, so only index 0 exists.
-                Me.ScalarValue = New LoadScalar(QuantityType.Mass, .LoadControls()(0))
+                Me.ScalarValue = New LoadScalar(QuantityType.Mass, .LoadControls(0))
                 res = True
             End If
         End With

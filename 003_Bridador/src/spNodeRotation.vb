@@ -117,7 +117,7 @@ Class spNodeRotation
 
                 SelectionPropertyHelper.ChangeNamedSelection(Me.NamedSelection, namedSelections, .cboNS)
                 Me.VectorValue = New LoadVector(QuantityType.Dimensionless, .LoadControls)
-                Me.ScalarValue = New LoadScalar(QuantityType.Angle, .LoadControls()(3))
+                Me.ScalarValue = New LoadScalar(QuantityType.Angle, .LoadControls(3))
                 res = True
             End If
         End With

@@ -266,7 +266,7 @@ Friend Class spPretensionSection
         For Each faceId In faceIds
             Dim face = New FaceWrapper(model, faceId)
             Dim elem As ElementWrapper = face.Element
-            Dim xyzNodes As VectorDouble = elem.GetAllCoordinatesNonDeformed(Nothing)
+            Dim xyzNodes As VectorDouble() = elem.GetAllCoordinatesNonDeformed(Nothing)
             Dim areaNormal As VectorDouble = face.AreaNormalApprox(xyzNodes)
             Dim area As Double = areaNormal.Dot(thePrism.Orientation)
             totalArea += area
@@ -280,7 +280,7 @@ Friend Class spPretensionSection
         For Each faceId In faceIds
             Dim face = New FaceWrapper(model, faceId)
             Dim elem As ElementWrapper = face.Element
-            Dim xyzNodes As VectorDouble = elem.GetAllCoordinatesNonDeformed(Nothing)
+            Dim xyzNodes As VectorDouble() = elem.GetAllCoordinatesNonDeformed(Nothing)
             Dim areaNormal As VectorDouble = face.AreaNormalApprox(xyzNodes)
             Dim area As Double = areaNormal.Dot(thePrism.Orientation)
             totalArea += area

@@ -184,7 +184,7 @@ Class spSymmetry
             Throw New SolverException(CommonUtilities.Capitalize(DefaultName) & " constraint failed")
         End If
         For Each nid In dirs.Keys
-            If dirs(nid).HasNormal Then
+            If dirs(nid).HasNormal(0) Then
                 ' The translation along the plane normal is fixed to 0, which keeps the nodes in
                 ' the symmetry plane.
                 target.AddTranslation(nid, dirs(nid).Normal, 0, timeTableIndex)

@@ -1,0 +1,90 @@
+''' <summary>
+''' The main window's menus reach their commands, user settings persist, and the options dialog
+''' writes what it shows. Run under Xvfb: the forms are real WinForms windows.
+''' </summary>
+Public Class MainWindowTests
+
+    ''' <summary>
+    ''' Closes every form but keep once the modal loop of a dialog is running, so a command that
+    ''' asks for a file returns as if the user cancelled.
+    ''' </summary>
+    Private Shared Function CancelDialogs(keep As Form) As Timer
+        Dim closer As New Timer With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each openForm In Application.OpenForms.Cast(Of Form)().ToList()
+                                        If openForm IsNot keep Then openForm.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Return closer
+    End Function
+
+    <Fact>
+    Public Sub FileOpenAsksForAFileOfTheSupportedTypes()
+        Using main As New frmMain
+            Assert.Contains(main.mnuOpen, main.mnuFile.DropDownItems.Cast(Of ToolStripItem)())
+            main.OpenDialog.Filter = "None|*.none"
+            main.OpenDialog.Multiselect = True
+
+            Dim closer = CancelDialogs(main)
+            main.mnuOpen.PerformClick()
+            closer.Stop()
+
+            Assert.StartsWith("All Supported Files|", main.OpenDialog.Filter)
+            Assert.Contains("*.liml", main.OpenDialog.Filter)
+            ' Only Import opens several files at once.
+            Assert.False(main.OpenDialog.Multiselect)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub RecentFileSurvivesSaveAndReload()
+        Dim settings = Global.Bridador.My.Settings
+        Dim fileName = "recent-" & Guid.NewGuid().ToString() & ".liml"
+        Dim solverPath = "ccx-" & Guid.NewGuid().ToString()
+        settings.CCXSolverPath = solverPath
+        Global.Bridador.CommonCode.UpdateFileMenu(fileName)
+        settings.Save()
+
+        settings.CCXSolverPath = "changed"
+        settings.RecentFiles.Clear()
+        settings.Reload()
+
+        Assert.Equal(solverPath, settings.CCXSolverPath)
+        Assert.Equal(fileName, settings.RecentFiles(0))
+        ' A setting never assigned keeps its default through the save.
+        Assert.Equal(CInt(settings.Properties("OutineTreeSize").DefaultValue), settings.OutineTreeSize)
+    End Sub
+
+    <Fact>
+    Public Sub OptionsOkWritesTheValuesItShows()
+        If Global.Bridador.CommonCode.UIState Is Nothing Then Global.Bridador.CommonCode.UIState = New UIStateClass
+        Dim display As New ViewSettings
+        Dim gmshShown As String
+        Using options As New frmOptions
+            options.LoadSettings(display, True, False)
+            Assert.Equal(CStr(display.NumberOfColors), options.lblNumColors.Text)
+
+            options.txtCcxSolverPath.Text = "ccx-from-options"
+            options.TrackBar1.Value = 7
+            options.optSmooth.Checked = True
+            options.CmdMeshColor.BackColor = Color.Red
+            options.OptMiddleRotate.Checked = True
+            gmshShown = options.txtGmshPath.Text
+
+            options.Show()
+            options.cmdOK.PerformClick()
+
+            Assert.Equal(DialogResult.OK, options.DialogResult)
+        End Using
+        Dim settings = Global.Bridador.My.Settings
+        Assert.Equal("ccx-from-options", settings.CCXSolverPath)
+        Assert.Equal(Color.Red.ToArgb(), settings.MeshColor.ToArgb())
+        Assert.Equal("rotate", settings.MouseMiddle)
+        Assert.Equal(gmshShown, settings.GmshPath)
+        Assert.Equal(7, display.NumberOfColors)
+        Assert.True(display.SmoothContours)
+        Assert.True(settings.SmoothContours)
+    End Sub
+
+End Class
