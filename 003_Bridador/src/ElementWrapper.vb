@@ -600,11 +600,11 @@ Partial Friend Class ElementWrapper
     ''' Mesh coordinates of a node. With a pose, the node's offset (beam offsets) is added; Nothing
     ''' gives the bare mesh position.
     ''' </summary>
-    Public Function GetCoordinatesNonDeformed(ByVal localNode As Integer, ByVal pose As ElementPose) As VectorDouble
+    Public Function GetCoordinatesNonDeformed(ByVal localNode As Integer, Optional ByVal pose As ElementPose = Nothing) As VectorDouble
         Return mesh.Coordinates(Node(localNode)).Plus(NodeOffset(localNode, pose))
     End Function
 
-    Public Function GetAllCoordinatesNonDeformed(ByVal pose As ElementPose) As VectorDouble()
+    Public Function GetAllCoordinatesNonDeformed(Optional ByVal pose As ElementPose = Nothing) As VectorDouble()
         Dim result(EType) As VectorDouble
         For localNode As Integer = 1 To EType
             result(localNode) = GetCoordinatesNonDeformed(localNode, pose)
@@ -616,7 +616,7 @@ Partial Friend Class ElementWrapper
     ''' Position of a node as it is drawn: the displayed (possibly deformed) node position plus the
     ''' offset from the pose, if one is given.
     ''' </summary>
-    Public Function GetCoordinatesForDisplay(ByVal localNode As Integer, ByVal pose As ElementPose) As VectorDouble
+    Public Function GetCoordinatesForDisplay(ByVal localNode As Integer, Optional ByVal pose As ElementPose = Nothing) As VectorDouble
         Dim position As VectorDouble
         If model IsNot Nothing Then
             position = model.NodeCoordinatesDisplay(Node(localNode))
@@ -626,7 +626,7 @@ Partial Friend Class ElementWrapper
         Return position.Plus(NodeOffset(localNode, pose))
     End Function
 
-    Public Function GetAllCoordinatesForDisplay(ByVal pose As ElementPose) As VectorDouble()
+    Public Function GetAllCoordinatesForDisplay(Optional ByVal pose As ElementPose = Nothing) As VectorDouble()
         Dim result(EType) As VectorDouble
         For localNode As Integer = 1 To EType
             result(localNode) = GetCoordinatesForDisplay(localNode, pose)

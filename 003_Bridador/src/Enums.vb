@@ -154,6 +154,42 @@ Public Enum MaterialTypeType
   CcxCustom = 52
   NoRadiossMaterialType = 53
   RadiossCustom = 54
+  ''' <summary>
+  ''' Older names of section types above.
+  ''' </summary>
+  UniformCircularTube = CircularTube
+  RoundTube = CircularTube
+  RoundBeam = CircularBar
+  RectangularBeam = RectangularBar
+  IBeam = ISection
+End Enum
+
+''' <summary>
+''' The geometric (section) types by their older names, as MaterialTypeType values so they compare
+''' with MaterialProperties.GeometricType.
+''' </summary>
+Public NotInheritable Class GeometricPropertiesType
+  Public Const Plate As MaterialTypeType = MaterialTypeType.Plate
+  Public Const CSection As MaterialTypeType = MaterialTypeType.CSection
+  Public Const TSection As MaterialTypeType = MaterialTypeType.TSection
+  Public Const LSection As MaterialTypeType = MaterialTypeType.LSection
+  Public Const ISection As MaterialTypeType = MaterialTypeType.ISection
+  Public Const RectangularBar As MaterialTypeType = MaterialTypeType.RectangularBar
+  Public Const RectangularTube As MaterialTypeType = MaterialTypeType.RectangularTube
+  Public Const CircularBar As MaterialTypeType = MaterialTypeType.CircularBar
+  Public Const UniformCircularTube As MaterialTypeType = MaterialTypeType.CircularTube
+  Public Const UniformGeneralSection As MaterialTypeType = MaterialTypeType.UniformGeneralSection
+  Private Sub New()
+  End Sub
+End Class
+
+''' <summary>
+''' ModelDataBase.ShellNormalPreset: 0 means no preset, so 3D shell normals come from the
+''' elements (CurvedShell.DefaultNormals); other values are the presets of CurvedShell.NormalPreset.
+''' </summary>
+Public Enum ShellNormalPresetType
+  None = 0
+  [Default] = None
 End Enum
 
 Public Enum OrientationType
@@ -478,5 +514,43 @@ Public Enum MaterialProp
   TangentModulus
   RambergOsgoodExponent
   RambergOsgoodAlpha
+
+  ''' <summary>
+  ''' Other names some files use for the properties above. They share the values, so CalcProp and
+  ''' Prop treat them alike: e.g. CrossSectionalArea is Area, ElasticModulus is YoungsModulus and
+  ''' the radii of gyration are asked for as the second moments Iyy and Izz (the files multiply
+  ''' them by density for the torsional inertia). Second to Fourth geometric are the area's
+  ''' companions I22, I33 and J of beam sections.
+  ''' </summary>
+  CrossSectionalArea = Area
+  CrossSecArea = Area
+  CrossSection = Area
+  BeamArea = Area
+  SectionArea = Area
+  CrossSectionalPerimeter = Perimeter
+  CrossSectionalRadiusGyrationU = Iyy
+  CrossSectionalRadiusGyrationV = Izz
+  SecondGeometric = Iyy
+  ThirdGeometric = Izz
+  FourthGeometric = TorsionConstant
+  Ir1 = Iyy
+  Ir2 = Izz
+  ThicknessNoPly = Thickness
+  shellthick1 = Thickness
+  ElasticModulus = YoungsModulus
+  ELASTIC_MODULUS = YoungsModulus
+  stiffness_E = YoungsModulus
+  stiffness_G = ShearModulusUV
+  MassDensity = Density
+  BeamDensity = Density
+  ThermalExpansionCoeff1 = ThermalExpansionCoeffU
+  ThermalExpansionCoeff2 = ThermalExpansionCoeffV
+  ThermalExpansionCoeff3 = ThermalExpansionCoeffW
+  ThermalExpansionCoeff_x = ThermalExpansionCoeffU
+  ThermalExpansionCoeff_y = ThermalExpansionCoeffV
+  ThermalExpansionCoeff_z = ThermalExpansionCoeffW
+  ThermalExpansionX = ThermalExpansionCoeffU
+  ThermalExpansionY = ThermalExpansionCoeffV
+  ThermalExpansionZ = ThermalExpansionCoeffW
 
 End Enum

@@ -461,7 +461,7 @@ Friend Class ExternalSolver
         If originalProject.ModelerModel.Is3D Then
             Dim orders = originalProject.ModelerModel.OrientationsAndOffsets(Nothing, Nothing)
             For i = 1 To originalProject.ModelerModel.NumElements
-                Dim order As OrientationAndOffset = orders(i)
+                Dim order As ElementPose = orders(i)
 
                 ' Reinterpretations(i) is the solution element for original element i, or 0 when
                 ' there is none. Those with 0 are skipped.
@@ -470,14 +470,14 @@ Friend Class ExternalSolver
                     Dim elementInOriginal = originalProject.ModelerModel.Element(i)
                     If elementInOriginal.IsLine AndAlso solutionModel.Element(t).IsVolume Then
                         Dim localBeamBasis = ElementMatrices.OrientationTransformMatrixLineNoOffset(elementInOriginal, originalProject.ModelerModel.Is3D, order)
-                        order = New OrientationAndOffset()
+                        order = New ElementPose()
                         ' The beam basis rows become explicit U and V vectors with angle 0, since
                         ' the volume element has no beam axis to orient from.
                         order.SetOrientation(OrientationType.VectorUV, localBeamBasis.RowVector(1), localBeamBasis.RowVector(2), 0)
                     End If
                     If elementInOriginal.IsFlat AndAlso solutionModel.Element(t).IsVolume Then
                         Dim centeredBasis = CurvedShell.Create(elementInOriginal, order, Nothing).CartesianLocalBasisAtMidpoint
-                        order = New OrientationAndOffset()
+                        order = New ElementPose()
                         order.SetOrientation(OrientationType.VectorUV, centeredBasis(1), centeredBasis(2), 0)
                     End If
                     ' Elements not expanded into volumes receive the original orientation
@@ -550,7 +550,7 @@ Friend Class ExternalSolver
             Catch ex As Exception
                 'Failure to read .cel file can just mean there are no closed nodes, but we don't
                 'know for sure that's wrong.
-                DebugLog.AppendLine("Exception reading .cel file " & ex.ToString(), True)
+                DebugLog.GetInstance.AppendLine("Exception reading .cel file " & ex.ToString(), DebugLog.LogLevel.Warn)
                 ' Returning leaves no node closed from this pass. The flag keeps unknown nodes
                 ' from being turned Open later.
                 mayHaveMissedClosedNodes = True
@@ -730,7 +730,7 @@ Friend Class ExternalSolver
 
         ' Zero is treated as unparseable, since generation numbers start at 1.
         If i = 0 Or j = 0 Or k = 0 Or l = 0 Then
-            DebugLog.AppendLine("Error parsing elset name from .cel file: " & elsetName, True)
+            DebugLog.GetInstance.AppendLine("Error parsing elset name from .cel file: " & elsetName, DebugLog.LogLevel.Warn)
             Return Nothing
         End If
         Return New FourDigitBaseAny(i, j, k, l)

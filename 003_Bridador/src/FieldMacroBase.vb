@@ -568,7 +568,7 @@ Partial Friend MustInherit Class FieldMacroBase
     Public Sub ChangeUnits(newSystem As UnitSystem, convertValues As Boolean) Implements ISolutionVariableMacro.ChangeUnits
         'Change the unit to the unit system used in the new model
         'Mesh must be updated first since groups change
-        _DisplayUnit = newSystem.Item(UnitQuantity)
+        _DisplayUnit = newSystem.UnitOf(UnitQuantity)
     End Sub
     Public Overridable Function MacroDisplayName() As String Implements ISolutionVariableMacro.MacroDisplayName
         'Add text in derived classes

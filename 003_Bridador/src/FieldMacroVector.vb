@@ -183,8 +183,8 @@ Partial Friend Class FieldMacroVector
     Private Function MakeReactionSumText(ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal displayUnit As UnitClass, ByVal fieldVariable As NodeFieldVariable) As VertexBufferWrapper
         Dim sum As Double = 0
         For n As Integer = 1 To fieldVariable.Count
-            If fieldVariable.item(n) <> SolutionVariableCollection.NotCalculated Then
-                sum += fieldVariable.item(n)
+            If fieldVariable(n) <> NoValue Then
+                sum += fieldVariable(n)
             End If
         Next
         sum = displayUnit.ConvertToUser(sum)
@@ -641,14 +641,14 @@ Partial Friend Class FieldMacroVector
             Dim u As Double = fieldVariables.NodeValue(XLocation, n)
             Dim v As Double = fieldVariables.NodeValue(YLocation, n)
             Dim w As Double = fieldVariables.NodeValue(ZLocation, n)
-            If u <> SolutionVariableCollection.NotCalculated Or v <> SolutionVariableCollection.NotCalculated Or w <> SolutionVariableCollection.NotCalculated Then
-                If u = SolutionVariableCollection.NotCalculated Then
+            If u <> NoValue Or v <> NoValue Or w <> NoValue Then
+                If u = NoValue Then
                     u = 0
                 End If
-                If v = SolutionVariableCollection.NotCalculated Then
+                If v = NoValue Then
                     v = 0
                 End If
-                If w = SolutionVariableCollection.NotCalculated Then
+                If w = NoValue Then
                     w = 0
                 End If
                 fieldVariables.NodeValue(magLocation, n) = Math.Sqrt(u ^ 2 + v ^ 2 + w ^ 2)
@@ -661,14 +661,14 @@ Partial Friend Class FieldMacroVector
                 Dim u As Double = fieldVariables.ElementValue(XLocation, n, n2)
                 Dim v As Double = fieldVariables.ElementValue(YLocation, n, n2)
                 Dim w As Double = fieldVariables.ElementValue(ZLocation, n, n2)
-                If u <> SolutionVariableCollection.NotCalculated Or v <> SolutionVariableCollection.NotCalculated Or w <> SolutionVariableCollection.NotCalculated Then
-                    If u = SolutionVariableCollection.NotCalculated Then
+                If u <> NoValue Or v <> NoValue Or w <> NoValue Then
+                    If u = NoValue Then
                         u = 0
                     End If
-                    If v = SolutionVariableCollection.NotCalculated Then
+                    If v = NoValue Then
                         v = 0
                     End If
-                    If w = SolutionVariableCollection.NotCalculated Then
+                    If w = NoValue Then
                         w = 0
                     End If
                     fieldVariables.ElementValue(magLocation, n, n2) = Math.Sqrt(u ^ 2 + v ^ 2 + w ^ 2)

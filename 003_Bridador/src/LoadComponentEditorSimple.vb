@@ -22,6 +22,7 @@ Partial Friend Class LoadComponentEditorSimple
     Private _PositionUnitControl As UnitChooserControl
     Private PreviousUnit As UnitClass
     Private _DisplayStyle As StyleType = StyleType.HalfTitle
+    Private StyleChosen As Boolean
     Private ReadOnly AllowPositionDependence As Boolean
 
     ''' <summary>
@@ -40,7 +41,7 @@ Partial Friend Class LoadComponentEditorSimple
         lblTitle.Text = label
         rtbData.Text = text
         UnitControl = unit.UIEditControl()
-        _TimeUnitControl = New UnitChooserControl(QuantityType.Time)
+        _TimeUnitControl = DefaultUnitSystem(QuantityType.Time).UIEditControl()
         If allowPositionDependence Then _PositionUnitControl = DefaultUnitSystem(QuantityType.First).UIEditControl()
         ' A label given to the constructor is shown above the box; without one the box starts at
         ' the left edge.
@@ -53,6 +54,7 @@ Partial Friend Class LoadComponentEditorSimple
         End Get
         Set(value As StyleType)
             _DisplayStyle = value
+            StyleChosen = True
             LayoutControls(True)
         End Set
     End Property
@@ -87,6 +89,13 @@ Partial Friend Class LoadComponentEditorSimple
             Me.Width = rtbData.Right
         End If
         Me.Height = rtbData.Bottom + 2
+    End Sub
+
+    ''' <summary>
+    ''' Callers often set the title after choosing the style, so the row is laid out again.
+    ''' </summary>
+    Private Sub lblTitle_TextChanged(sender As Object, e As EventArgs) Handles lblTitle.TextChanged
+        LayoutControls(StyleChosen)
     End Sub
 
     Public Property UnitControl As UnitChooserControl Implements ILoadComponentEditor.UnitControl

@@ -176,7 +176,7 @@ Partial Class MaterialProperties
             If Not densitySameAsMechanical Then
                 If UCase(mechanicalType) = "ANISOTROPICPLATE" Then
                     ' mechanical type is no longer available, instead use Stiffness matrix with solid
-                    MechanicalType = MaterialTypeType.NoMechanicalType
+                    Me.MechanicalType = MaterialTypeType.NoMechanicalType
                     ' The mechanical type is cleared and the user is told, so the material loads
                     ' without a mechanical definition.
                     FileReadError("Anisotropic 2D material type is not longer available. Please use Stiffness matrix with solid elements or Orthotropic.")
@@ -214,7 +214,7 @@ Partial Class MaterialProperties
                         End If
 
                     End If
-                    MechanicalType = TypeFromNameMech(mechanicalType)
+                    Me.MechanicalType = TypeFromNameMech(mechanicalType)
 
 
                     For iProp As MaterialProp = MaterialProp.FirstMechanical To MaterialProp.LastMechanical
@@ -228,7 +228,7 @@ Partial Class MaterialProperties
                     ' preload is read as an integer flag. Only when it is non-zero is the
                     ' freelength attribute read into springPreload, and only for Spring or Damper
                     ' materials.
-                    If (MechanicalType = MaterialTypeType.Spring Or MechanicalType = MaterialTypeType.Damper) AndAlso ValInt(xpiter.Current.GetAttribute("preload", "")) <> 0 Then
+                    If (Me.MechanicalType = MaterialTypeType.Spring Or Me.MechanicalType = MaterialTypeType.Damper) AndAlso ValInt(xpiter.Current.GetAttribute("preload", "")) <> 0 Then
                         springPreload = New ValueWithUnit(QuantityType.First)
                         springPreload.FromLimlFileString(xpiter.Current.GetAttribute("freelength", ""))
                     End If

@@ -225,7 +225,7 @@ Partial Friend Class MeshTools
         Else
             ExtrudeCreateElementsFromFaces(model, OriginatingFaceList, OriginatingNodes, normalDirection, NumberOfElements, True, preserveNamedSelections)
             ExtrudeDeleteOriginatingElements(model, OriginatingFaceList)
-            CorrectCollapsed(model, Nothing)
+            CorrectCollapsed(model)
         End If
 
         ' Maps each originating node to its last new node, the far end of the extrusion.
@@ -367,7 +367,7 @@ Partial Friend Class MeshTools
         ' Nodes are deleted only after all elements are rewired. Welding can leave an element
         ' with the same node in more than one slot before CorrectCollapsed runs.
         DeleteNodes(model, weldNodes)
-        CorrectCollapsed(model, Nothing)
+        CorrectCollapsed(model)
     End Sub
 
     ''' <summary>
@@ -487,7 +487,7 @@ Partial Friend Class MeshTools
             End If
         Next
 
-        CorrectCollapsed(model, Nothing)
+        CorrectCollapsed(model)
 
     End Sub
 

@@ -166,7 +166,7 @@ Partial Class MeshTools
             End If
         End If
 
-        CorrectCollapsed(model, Nothing)
+        CorrectCollapsed(model)
     End Sub
 
     ''' <summary>

@@ -51,7 +51,7 @@ Partial Class ModelData
                 Next
                 Dim shellOffsetProperty As New spElementOffset(newElementSelection, Configurations)
                 shellOffsetProperty.CoordSystem = spElementOffset.CoordinatesType.Element
-                shellOffsetProperty.ComponentsByName()("w") = New LoadComponentFormula(shellOffsetNativeValue, unit.Unit(UnitClass.QuantityType.First))
+                shellOffsetProperty.ComponentsByName()("w") = New LoadComponentFormula(shellOffsetNativeValue, unit.Unit(QuantityType.First))
                 SelectionProperties.Add(shellOffsetProperty)
             Next shellOffsetNativeValue
         Next unit
@@ -471,7 +471,7 @@ Partial Class ModelData
                 'Nodes
                 Dim elements As New Dictionary(Of Integer, Integer)
                 For Each nodeId As Integer In ns
-                    If fieldVariable.ThingType = FieldVariableThingTypeEnum.Node Then
+                    If fieldVariable.ThingType = SolutionVariableCollection.FieldVariableThingType.NodeValues Then
                         foundValues = foundValues Or minAndMax.AddingValue(CType(fieldVariable, NodeFieldVariable)(nodeId), MaxAndMinClass.NoComponent)
                     End If
                     For Each elementId In Mesh.ElementsConnectedToNode(nodeId)

@@ -5,8 +5,8 @@ Partial Friend Class ModelData
     ''' active load is drawn highlighted and the loads, not the initial conditions, are shown.
     ''' </summary>
     Public Sub ActivateLoadsNode()
+        DeActivateAllNodes()
         LoadsActive = True
-        _InitialConditionsActive = False
     End Sub
 
     ''' <summary>
@@ -14,8 +14,8 @@ Partial Friend Class ModelData
     ''' initial conditions are drawn instead of the loads.
     ''' </summary>
     Public Sub ActivateInitialConditionsNode()
+        DeActivateAllNodes()
         _InitialConditionsActive = True
-        LoadsActive = False
     End Sub
 
 End Class

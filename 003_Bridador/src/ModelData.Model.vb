@@ -13,11 +13,19 @@ Partial Friend Class ModelData
     End Sub
 
     ''' <summary>
+    ''' An empty solution model without configurations, e.g. what a solver run installs when its
+    ''' results can't be read.
+    ''' </summary>
+    Public Sub New()
+        Me.New(True)
+    End Sub
+
+    ''' <summary>
     ''' An empty model without configurations: a solution model (results in double precision) or,
     ''' with forPostPro False, a scratch model for readers and meshers.
     ''' </summary>
     Public Sub New(forPostPro As Boolean)
-        MyBase.New(Nothing, forPostPro, Nothing)
+        MyBase.New(CType(Nothing, IConfigurationCollection), forPostPro, Nothing)
     End Sub
 
     ''' <summary>
@@ -26,7 +34,7 @@ Partial Friend Class ModelData
     ''' False, and double (the default) when it is Nothing, e.g. unknown before the file says.
     ''' </summary>
     Public Sub New(singlePrecision As Boolean?, forPreProcessing As Boolean)
-        MyBase.New(Nothing, Not forPreProcessing, If(forPreProcessing OrElse Not singlePrecision.HasValue, CType(Nothing, Boolean?), CType(Not singlePrecision.Value, Boolean?)))
+        MyBase.New(CType(Nothing, IConfigurationCollection), Not forPreProcessing, If(forPreProcessing OrElse Not singlePrecision.HasValue, CType(Nothing, Boolean?), CType(Not singlePrecision.Value, Boolean?)))
     End Sub
 
     ''' <summary>

@@ -16,7 +16,7 @@ Partial Friend Class ModelData
 
     Private _FieldVariableGroup As IFieldVariableGroup
 
-    Public Sub ReadLimlFile(ByVal xpiter As XPath.XPathNodeIterator, ByVal fileFormatVersion As Integer, ByVal CreateFieldMacrosFromFieldVariables As DelegateFieldVariableTypes, ByVal v33Strain As V33StrainConverter.Meaning, ByVal solutionLoadCaseName As String)
+    Public Sub ReadLimlFile(ByVal xpiter As Xml.XPath.XPathNodeIterator, ByVal fileFormatVersion As Integer, ByVal CreateFieldMacrosFromFieldVariables As DelegateFieldVariableTypes, ByVal v33Strain As V33StrainConverter.Meaning, ByVal solutionLoadCaseName As String)
         Dim ConvertV20ToEigen3DWithSpringConstraint As Boolean = False
         If xpiter.Current.MoveToChild("analysis", "") Then
             If Not SetAnalysisTypeByCode(xpiter.Current.GetAttribute("type", "")) Then

@@ -874,7 +874,7 @@ Class NamedSelectionCollection
             End If
         End If
 
-        If CBool(allowedTypes And SelectionType.Model) Then
+        If CBool(allowedTypes And SelectionType.WholeModel) Then
             count = target.Items.Add(New NamedSelectionProvider(True))
             ' The whole-model entry is chosen when nothing is chosen yet or no selection is
             ' attached.

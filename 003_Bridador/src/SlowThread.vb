@@ -15,7 +15,7 @@ Friend Class SlowThread
         Me.OnExit = onExit
         ' The interface is locked before the worker starts. RunWorkerCompleted is the only place
         ' that unlocks it.
-        frmMain.LockUI(If(savingFile, frmMain.SlowThreadTask.Saving, frmMain.SlowThreadTask.BlockEdit))
+        frmMain.LockUI(If(savingFile, frmMain.SlowThreadTask.SavingFile, frmMain.SlowThreadTask.SomethingElse))
         StartProgress.Start()
         Bgw = New System.ComponentModel.BackgroundWorker
         Bgw.WorkerReportsProgress = True

@@ -515,7 +515,7 @@ Module SolverEigenvalue
             If model.CyclicMasterSlavePair(0, masterIndex) <> model.CyclicMasterSlavePair(1, masterIndex) Then
                 masterNode = nodesPerSegment * (masterSegment - 1) + model.CyclicMasterSlavePair(0, masterIndex)
                 slaveNode = nodesPerSegment * (slaveSegment - 1) + model.CyclicMasterSlavePair(1, masterIndex)
-                For Each fv In vec
+                For Each fv As FieldVariableType In vec
                     If model.Modes(modeNo, fv, masterNode) <> 1.0633823966279327E+37 Then
                         model.Modes(modeNo, fv, slaveNode) = model.Modes(modeNo, fv, masterNode)
                     End If

@@ -36,7 +36,7 @@ Friend Class StlFile
         Next
         Dim tol As Double = modelData.AutoMergeTolerance() ' useful tolerance for merging nodes, seems to work better than one based on radius.
         ' The dummy SlowThreadBgw means the merge reports no progress.
-        MergeNearbyNodes(modelData, tol, modelData.AllNodeIds(), False, False, New SlowThreadBgw())
+        MeshTools.MergeNearbyNodes(modelData, tol, modelData.AllNodeIds(), False, False, New SlowThreadBgw())
 
         Return modelData
     End Function
@@ -77,7 +77,7 @@ Friend Class StlFile
         file.Close()
 
         ' Merge nodes that are identical (or very close).
-        MergeNearbyNodes(modelData, 0.0, modelData.AllNodeIds(), False, False, New SlowThreadBgw())
+        MeshTools.MergeNearbyNodes(modelData, 0.0, modelData.AllNodeIds(), False, False, New SlowThreadBgw())
 
         Return modelData
     End Function

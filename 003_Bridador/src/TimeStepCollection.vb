@@ -97,6 +97,19 @@ Friend Class TimeStepCollection
         Return GetOrCreate(timeStepId).FieldVariables
     End Function
 
+    ''' <summary>
+    ''' A node's value in one step. Setting creates the step; reading a missing step throws, as in
+    ''' ModeCollection.
+    ''' </summary>
+    Default Public Property NodeValue(timeStepId As Integer, fieldVariable As FieldVariableType, nodeId As Integer) As Double
+        Get
+            Return Items(timeStepId).FieldVariables.NodeValue(fieldVariable, nodeId)
+        End Get
+        Set(value As Double)
+            GetOrCreate(timeStepId).FieldVariables.NodeValue(fieldVariable, nodeId) = value
+        End Set
+    End Property
+
     Public Property ElementValue(timeStepId As Integer, fieldVariable As FieldVariableType, elemId As Integer, localNode As Integer) As Double
         Get
             Return Items(timeStepId).FieldVariables.ElementValue(fieldVariable, elemId, localNode)

@@ -283,11 +283,11 @@ Friend Class frmEquationCurve
                     If Z.Magnitude = 0 Then
                         If StartPt.Z - Center.Z > Math.Sqrt((StartPt.X - Center.X) ^ 2 + (StartPt.Y - Center.Y) ^ 2) * 10 Then
                             'Circle is in YZ plane
-                            Z = VectorDouble.UnitAxis(CommonCode.AxisType.X)
+                            Z = VectorDouble.UnitAxis(AxisType.X)
                         Else
 
                             'Circle is in XY plane
-                            Z = VectorDouble.UnitAxis(CommonCode.AxisType.Z)
+                            Z = VectorDouble.UnitAxis(AxisType.Z)
                         End If
                     End If
                     X = StartPt.Minus(Center).Normalized()

@@ -161,7 +161,7 @@ Partial Friend Class frmMain
 
         'close any running solvers
         Select Case DoingSlowThread
-            Case SlowThreadTask.Idle
+            Case SlowThreadTask.None
                 Project.PromptSaveChanges(AddressOf ExitUnconditionally)
             Case Else
                 ExitUnconditionally()

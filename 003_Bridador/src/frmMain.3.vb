@@ -87,7 +87,7 @@ Partial Friend Class frmMain
     Private Sub tmrAnimation_Tick(sender As Object, e As EventArgs)
         ' Animation pauses while a slow thread runs. Timeline animation takes priority; UI
         ' animation advances only when the timeline reported no update.
-        If Me.DoingSlowThread = SlowThreadRunning.None Then
+        If Me.DoingSlowThread = SlowThreadTask.None Then
             If Project.Timeline.AnimateUpdate(-1.0) = True Then
                 WindowView.RefreshAll(False, False, Nothing, False)
             ElseIf UIState.AnimateUpdate(-1.0) = True Then

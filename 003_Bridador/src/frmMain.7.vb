@@ -160,7 +160,7 @@ Partial Friend Class frmMain
                 ' Nodal results give one value per node. Otherwise each connected element's value
                 ' at this node is compared on its own, without averaging, so a node reports the
                 ' most extreme element value.
-                If fieldVariable.ThingType = SolutionVariableCollection.FieldVariableThingType.NodalResults Then
+                If fieldVariable.ThingType = SolutionVariableCollection.FieldVariableThingType.NodeValues Then
                     Dim value As Double = CType(fieldVariable, NodeFieldVariable)(node)
                     If value <> 1.0633823966279327E+37 Then
                         ' Strict comparison keeps the first node found when values tie.
@@ -354,7 +354,7 @@ Partial Friend Class frmMain
         ' Solver messages cannot be added while a solve is running.
         theMenu.Add(SolverMessages.DisplayNameStatic, My.Resources.SolverMessages, Sub() NewSolutionObjectHelper(New SolverMessages, Nothing)).Enabled = Not IsSolving()
         theMenu.Add(TitleBlock.DisplayNameStatic, Nothing, Sub() NewSolutionObjectHelper(New TitleBlock(Project.Configurations), Nothing))
-        theMenu.Add(FieldMacroFormula.DefaultDisplayNameStatic.Capitalize, My.Resources.formula, Sub() NewFieldMacro(FieldVariableType.None, True))
+        theMenu.Add(CommonUtilities.Capitalize(FieldMacroFormula.DefaultDisplayNameStatic), My.Resources.formula, Sub() NewFieldMacro(FieldVariableType.None, True))
         theMenu.Add("Table", My.Resources.TableResults, AddressOf btnTable_Click)
         theMenu.Add("Stress linearization", My.Resources.StressLinearization, Sub() NewSolutionObjectHelper(New StressLinearizationForModel(Project.Configurations), Nothing))
         theMenu.Add("Volume mean", My.Resources.xbarVolume, Sub() NewSingleValueHelper(Function(id As Integer) New SolutionMean(id)))
@@ -393,7 +393,7 @@ Partial Friend Class frmMain
             subMenu(fieldMacroItems(coType).Text) = fieldMacroItems(coType)
             fieldMacroItems.Remove(coType)
         Next
-        Dim menuitem1 As New ToolStripMenuItem(title.Capitalize)
+        Dim menuitem1 As New ToolStripMenuItem(CommonUtilities.Capitalize(title))
         parentMenu.Add(menuitem1)
         Dim activeFound As Boolean = False
         For Each val As ToolStripMenuItem In subMenu.Values

@@ -424,7 +424,6 @@ Partial Class frmMain
         'mnuCopy
         '
         Me.mnuCopy.Name = "mnuCopy"
-        Me.mnuCopy.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.C), System.Windows.Forms.Keys)
         Me.mnuCopy.Size = New System.Drawing.Size(255, 22)
         Me.mnuCopy.Text = "&Copy image"
         '
@@ -475,7 +474,6 @@ Partial Class frmMain
         'mnuSelectAll
         '
         Me.mnuSelectAll.Name = "mnuSelectAll"
-        Me.mnuSelectAll.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.A), System.Windows.Forms.Keys)
         Me.mnuSelectAll.Size = New System.Drawing.Size(255, 22)
         Me.mnuSelectAll.Text = "Select &all"
         '

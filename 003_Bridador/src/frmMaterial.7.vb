@@ -26,11 +26,11 @@ Partial Friend Class frmMaterial
         ' subset of controls exists.
         If ControlHyperelasticC10NeoHooke IsNot Nothing AndAlso ControlHyperelasticD1NeoHooke IsNot Nothing Then
             ' Neo-Hooke has no C01 term, so zero is passed for it.
-            Dim PoissonsRatio As Double = frmMaterial.PoissonsRatioFromCandD(ControlHyperelasticC10NeoHooke.NativeValue, 0, ControlHyperelasticD1NeoHooke.NativeValue)
+            Dim PoissonsRatio As Double = PoissonsRatioFromCandD(ControlHyperelasticC10NeoHooke.NativeValue, 0, ControlHyperelasticD1NeoHooke.NativeValue)
             txtNeoHookeNu.Text = PoissonRatioText(PoissonsRatio)
         End If
         If ControlHyperelasticC10MooneyRivlin IsNot Nothing AndAlso ControlHyperelasticC01MooneyRivlin IsNot Nothing AndAlso ControlHyperelasticD1MooneyRivlin IsNot Nothing Then
-            Dim PoissonsRatio As Double = frmMaterial.PoissonsRatioFromCandD(ControlHyperelasticC10MooneyRivlin.NativeValue, ControlHyperelasticC01MooneyRivlin.NativeValue, ControlHyperelasticD1MooneyRivlin.NativeValue)
+            Dim PoissonsRatio As Double = PoissonsRatioFromCandD(ControlHyperelasticC10MooneyRivlin.NativeValue, ControlHyperelasticC01MooneyRivlin.NativeValue, ControlHyperelasticD1MooneyRivlin.NativeValue)
             txtMooneyRivlinNu.Text = PoissonRatioText(PoissonsRatio)
         End If
     End Sub

@@ -23,7 +23,7 @@ Class spExportDofOrdering
         ' because the base loading constructor does not run this one.
         _Path = "<f> dof.csv"
     End Sub
-    Sub New(ByVal xpiter As XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
+    Sub New(ByVal xpiter As Xml.XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
         MyBase.New(xpiter, configurations)
     End Sub
 
@@ -136,7 +136,7 @@ Class spExportLoadVector
         MyBase.New(configurations)
         _Path = "<f> load.csv"
     End Sub
-    Sub New(ByVal xpiter As XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
+    Sub New(ByVal xpiter As Xml.XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
         MyBase.New(xpiter, configurations)
     End Sub
 
@@ -232,7 +232,7 @@ Class spExportMassMatrix
         MyBase.New(configurations)
         _Path = "<f> mass.csv"
     End Sub
-    Sub New(ByVal xpiter As XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
+    Sub New(ByVal xpiter As Xml.XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
         MyBase.New(xpiter, configurations)
     End Sub
 
@@ -327,7 +327,7 @@ Class spExportStiffnessMatrix
         MyBase.New(configurations)
         _Path = "<f> stiffness.csv"
     End Sub
-    Sub New(ByVal xpiter As XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
+    Sub New(ByVal xpiter As Xml.XPath.XPathNodeIterator, ByVal configurations As IConfigurationCollection)
         MyBase.New(xpiter, configurations)
     End Sub
 

@@ -127,7 +127,7 @@ Class spNodeRotation
     Public Overrides Function ManagerTreeNode(container As SelectionPropertyCollection, allowTimeDependence As Boolean,
             namedSelections As NamedSelectionCollection, model As ModelData) As TreeNode
         Dim s As String
-        If Me.VectorValue.EffectiveAxis <> CommonCode.Axis.None Then s = " <" & CommonCode.AxisName(Me.VectorValue.EffectiveAxis)
+        If Me.VectorValue.EffectiveAxis <> AxisType.None Then s = " <" & CommonCode.AxisName(Me.VectorValue.EffectiveAxis)
         Dim fv As ILoadComponent = Me.ScalarValue.Component()
         ' A constant zero angle adds no angle text. A formula shows its short text, and a time
         ' list shows a marker.

@@ -42,7 +42,7 @@ Class spSymmetry
         Dim axisText As String = Nothing
         ' The axis is shown only for a manual normal that lies along a coordinate axis. Automatic
         ' planes are known only once the nodes are read.
-        If Not AutomaticOrientation AndAlso VectorValue.EffectiveAxis <> CoordinateAxis.Unused Then
+        If Not AutomaticOrientation AndAlso VectorValue.EffectiveAxis <> AxisType.None Then
             axisText = " <" & CommonCode.AxisName(VectorValue.EffectiveAxis) & ">"
         End If
 

@@ -22,7 +22,7 @@ Public Class MainWindowTests
     <Fact>
     Public Sub FileOpenAsksForAFileOfTheSupportedTypes()
         Using main As New frmMain
-            Assert.Contains(main.mnuOpen, main.mnuFile.DropDownItems.Cast(Of ToolStripItem)())
+            Assert.Contains(CType(main.mnuOpen, ToolStripItem), main.mnuFile.DropDownItems.Cast(Of ToolStripItem)())
             main.OpenDialog.Filter = "None|*.none"
             main.OpenDialog.Multiselect = True
 
@@ -46,14 +46,12 @@ Public Class MainWindowTests
         Global.Bridador.CommonCode.UpdateFileMenu(fileName)
         settings.Save()
 
-        settings.CCXSolverPath = "changed"
-        settings.RecentFiles.Clear()
-        settings.Reload()
-
-        Assert.Equal(solverPath, settings.CCXSolverPath)
-        Assert.Equal(fileName, settings.RecentFiles(0))
+        ' A new settings object reads what was saved.
+        Dim reloaded As New Global.Bridador.My.MySettings
+        Assert.Equal(solverPath, reloaded.CCXSolverPath)
+        Assert.Equal(fileName, reloaded.RecentFiles(0))
         ' A setting never assigned keeps its default through the save.
-        Assert.Equal(CInt(settings.Properties("OutineTreeSize").DefaultValue), settings.OutineTreeSize)
+        Assert.Equal(CInt(reloaded.Properties("OutineTreeSize").DefaultValue), reloaded.OutineTreeSize)
     End Sub
 
     <Fact>

@@ -1,0 +1,152 @@
+''' <summary>
+''' Dialogs and model-tree menus edit the model as their commands ask, and refuse harmless
+''' mistakes with a message. Run under Xvfb: the dialogs are real WinForms windows, answered by a
+''' timer while their modal loop runs.
+''' </summary>
+Public Class DialogTests
+
+    ''' <summary>A project whose modeler model holds one unit tetrahedron, with a view to refresh.</summary>
+    Private Shared Function TetProject() As ProjectClass
+        Dim project As New ProjectClass
+        Global.Bridador.CommonCode.Project = project
+        If Global.Bridador.CommonCode.UIState Is Nothing Then Global.Bridador.CommonCode.UIState = New UIStateClass
+        If Global.Bridador.CommonCode.WindowView Is Nothing Then Global.Bridador.CommonCode.WindowView = New ViewPort
+        ' UIState.ShowForm runs dialogs through the main window, which needs a handle.
+        Dim mainHandle = Global.Bridador.My.MyProject.Forms.frmMain.Handle
+        Dim model = project.ModelerModel
+        model.AddNode(0, 0, 0)
+        model.AddNode(1, 0, 0)
+        model.AddNode(0, 1, 0)
+        model.AddNode(0, 0, 1)
+        model.Mesh.AddElement(ShapeType.TET4, {1, 2, 3, 4})
+        Return project
+    End Function
+
+    ''' <summary>
+    ''' Calls answer on the first open form of type T, from a timer that runs inside the modal loop
+    ''' of whichever dialog is showing. Other forms (message boxes) are recorded and closed.
+    ''' </summary>
+    Private Shared Function Answer(Of T As Form)(answerForm As Action(Of T), Optional others As List(Of String) = Nothing) As Timer
+        Dim answered = False
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   For Each openForm In Application.OpenForms.Cast(Of Form)().ToList()
+                                       If TypeOf openForm Is T AndAlso Not answered Then
+                                           answered = True
+                                           answerForm(DirectCast(openForm, T))
+                                       ElseIf openForm.Modal AndAlso TypeOf openForm IsNot T Then
+                                           others?.Add(openForm.Text)
+                                           openForm.Close()
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
+    Private Shared Function MenuItem(items As ToolStripItemCollection, text As String) As ToolStripItem
+        Return items.Cast(Of ToolStripItem)().First(Function(i) i.Text = text OrElse CStr(i.Tag) = text)
+    End Function
+
+    <Fact>
+    Public Sub ForceDialogAddsForceToNamedFace()
+        Dim model = TetProject().ModelerModel
+        Dim top = model.NamedSelections.AddFaceSelection("Top")
+        top.Add(New AFace(1, model.Element(1).FaceIDs()(0)))
+        Dim menu = New NamedSelectionOperations(model, model.NamedSelections, top).GetMenu()
+        Dim loads = DirectCast(MenuItem(menu.Items, "Loads && constraints"), ToolStripMenuItem)
+
+        Dim timer = Answer(Of frmSelectionPropertyEditor)(Sub(editor)
+                                                              CType(editor.LoadControls(2), LoadComponentEditor).rtbData.Text = "-100"
+                                                              editor.cmdOK.PerformClick()
+                                                          End Sub)
+        MenuItem(loads.DropDownItems, spForce.DefaultNameShared).PerformClick()
+        timer.Stop()
+
+        Dim force = Assert.Single(model.SelectionProperties.AllItems(Of spForce)())
+        Assert.Contains(CType(top, INamedSelection), force.NamedSelections())
+        Assert.Equal(-100.0, force.ForceLoadVector.NativeZtimeless, 9)
+        Assert.Equal(0.0, force.ForceLoadVector.NativeXtimeless, 9)
+    End Sub
+
+    <Fact>
+    Public Sub RotateCopiesSelectedElementsByTheAngle()
+        Dim model = TetProject().ModelerModel
+        model.NamedSelections.CurrentType(model) = SelectionType.Elements
+        model.NamedSelections.CurrentSelectionHasElement(1) = True
+        Using rotate As New frmRotate
+            rotate.Show()
+            Dim angle = rotate.Controls.OfType(Of LoadComponentEditorSimple)().First(Function(c) c.lblTitle.Text = "Angle")
+            angle.NativeValueConstant = Math.PI / 2
+            rotate.optZ.Checked = True
+            rotate.chkCopy.Checked = True
+            rotate.cmdApply.PerformClick()
+        End Using
+
+        Assert.Equal(2, model.NumElements)
+        Assert.Equal(8, model.NumNodes)
+        ' The original stays; the copy's nodes are the originals turned 90° about Z.
+        Assert.Equal(1.0, model.Mesh.Coordinates(2).X, 9)
+        Dim copied = Enumerable.Range(5, 4).Select(Function(n) model.Mesh.Coordinates(n)).ToList()
+        For Each expected In {New VectorDouble(0, 0, 0), New VectorDouble(0, 1, 0), New VectorDouble(-1, 0, 0), New VectorDouble(0, 0, 1)}
+            Assert.Contains(copied, Function(c) c.Minus(expected).Magnitude < 0.000000001)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub RotateWithoutAnAngleIsRefusedWithAMessage()
+        Dim project = TetProject()
+        Dim model = project.ModelerModel
+        model.NamedSelections.CurrentType(model) = SelectionType.Elements
+        model.NamedSelections.CurrentSelectionHasElement(1) = True
+        Dim messages As New List(Of String)
+        Using rotate As New frmRotate
+            rotate.Show()
+            rotate.Controls.OfType(Of LoadComponentEditorSimple)().First(Function(c) c.lblTitle.Text = "Angle").rtbData.Text = ""
+            Dim timer = Answer(Of frmRotate)(Sub(f)
+                                             End Sub, messages)
+            rotate.cmdApply.PerformClick()
+            timer.Stop()
+        End Using
+
+        Assert.NotEmpty(messages)
+        Assert.Equal(1, model.NumElements)
+        Assert.Equal(4, model.NumNodes)
+    End Sub
+
+    <Fact>
+    Public Sub SupportMenuDeletesItAndUndoBringsItBack()
+        Dim project = TetProject()
+        Dim model = project.ModelerModel
+        Dim support As ISelectionProperty = New spFixedSupport(Nothing, model.Configurations)
+        model.SelectionProperties.Add(support)
+        Dim menu = New SelectionPropertyOperations(model.SelectionProperties, support, False, model.NamedSelections, model).GetMenu()
+
+        MenuItem(menu.Items, "Delete").PerformClick()
+        Assert.Equal(0, model.SelectionProperties.Count)
+
+        project.Undo()
+        Assert.Single(project.ModelerModel.SelectionProperties.AllItems(Of spFixedSupport)())
+    End Sub
+
+    <Fact>
+    Public Sub ModifyKeywordNeedsTheParameterName()
+        Using dialog As New frmModifyKeyword
+            dialog.PopulateList(True, "static")
+            Assert.Equal("STATIC", frmModifyKeyword.SelectedKeyword(dialog.lstKeywords))
+            dialog.RdoSetParameter.Checked = True
+            dialog.Show()
+            Dim messages As New List(Of String)
+            Dim timer = Answer(Of frmModifyKeyword)(Sub(f)
+                                                    End Sub, messages)
+            dialog.cmdOK.PerformClick()
+            timer.Stop()
+            Assert.NotEmpty(messages)
+            Assert.Equal(DialogResult.None, dialog.DialogResult)
+
+            dialog.TxtParameterName.Text = "SOLVER"
+            dialog.cmdOK.PerformClick()
+            Assert.Equal(DialogResult.OK, dialog.DialogResult)
+        End Using
+    End Sub
+End Class
