@@ -50,7 +50,7 @@ Partial Friend Class ModelData
         ElseIf namedSelection IsNot Nothing Then
             ' The lambda captures namedSelection and groupName, so a click uses the values given
             ' when the menu was built.
-            clickhandler = Sub(sender, e) AddLoad(sender, namedSelection, groupName)
+            clickhandler = Sub(sender, e) NewSelectionPropertyHelper(sender, namedSelection, groupName)
         Else
             clickhandler = Sub(sender, e)
                                NewSelectionPropertyHelper(sender, Nothing, groupName)

@@ -152,7 +152,7 @@ Partial Friend Class ModelData
         For Each elemId As Integer In shellElemIds
             ' Only flat element shapes get shell normals, one per vertex from 1 to Etype.
             If ElementWrapper.IsFlat(Mesh.Element(elemId).Shape) Then
-                Dim element As ElementWrapper = [Element](elemId)
+                Dim element As ElementWrapper = Me.Element(elemId)
                 If Is3D() Then
                     If ShellNormalPreset = ShellNormalPresetType.Default Then
                         Dim normals As VectorDouble()

@@ -8,7 +8,7 @@ Partial Friend Class frmFormula
     Private ReadOnly UnitChoosers As New Dictionary(Of QuantityType, UnitChooserControl)
     Private Units As Dictionary(Of QuantityType, UnitClass)
 
-    Public Sub SetupForm(variables As IList(Of VariableData), formula As String, units As Dictionary(Of QuantityType, UnitClass))
+    Public Sub SetupForm(variables As IList(Of FieldMacroFormula.VariableData), formula As String, units As Dictionary(Of QuantityType, UnitClass))
         Me.Units = units
         VariableNames = (From v In variables Select v.Symbol).ToArray
         lstVariables.Items.Clear()

@@ -534,9 +534,7 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub mnuFitSurface_Click(eventSender As Object, eventArgs As EventArgs) Handles BtnProjectOntoSurface.Click
-        ' The form is initialised before each showing.
-        FrmProjectOntoSurface.InitializeBeforeShow()
-        CommonCode.UIState.ShowForm(FrmProjectOntoSurface, False)
+        CommonCode.UIState.ShowForm(frmProjectNodesOntoSurface, False)
     End Sub
 
     Private Sub mnuMerge_Click(eventSender As Object, eventArgs As EventArgs)

@@ -132,7 +132,7 @@ Inherits SelectionPropertyBaseWithNamedSelection
                End If
                If AFace.FaceID = 1 Then
                   ' A beam counts as offset when either pose item 1 or pose item 2 is nonzero.
-                  If Not (model.DisplayCache.Pose(AFace.ElemID).Item(1).IsZero And model.DisplayCache.Pose(AFace.ElemID).Item(2).IsZero) Then
+                  If Not (model.DisplayCache.Pose(AFace.ElemID)(1).IsZero And model.DisplayCache.Pose(AFace.ElemID)(2).IsZero) Then
                      ReturnNode.ReportError("This " & DefaultNameShared & " is applied to the edge face of an offset beam element.", ErrorSeverity.Fatal)
                   End If
                End If
@@ -535,11 +535,11 @@ Inherits SelectionPropertyBaseWithNamedSelection
            ((rot And E.IsBeam) Or (Not rot)) Then
 				'**************************************************************************************** Line of edge elements
 
-			Dim wv As VectorDouble = p.Item(1)
+			Dim wv As VectorDouble = p(1)
 				' Only lines whose pose has both Item(1) and Item(2) zero are collected. These are
 				' the same pose items that mark an offset beam as an error in ManagerTreeNode.
 				If wv.IsZero Then
-              wv = p.Item(2)
+              wv = p(2)
               If wv.IsZero Then
               'only nodes on edges of elems along line should be constrainted, but not nodes on link
               'elems along the line, since rotations about the line axis should be inhibited

@@ -101,7 +101,7 @@ Friend Class spPressure
 
     Private Sub ApplyToFaces(ByVal model As ModelData, ByVal equations As ILoadable, ByVal namedSelection As INamedSelection, ByVal displacements As IGlobalVector, ByVal loadFunction As DelegateVectorToDouble, ByVal forCcx As Boolean, ByVal poses As System.Collections.Generic.List(Of ElementPose))
         For Each aface In model.NamedSelections.FacesInSelection(namedSelection)
-            Dim elem As ElementWrapper = model(aface.ElemID)
+            Dim elem As ElementWrapper = model.Element(aface.ElemID)
             Dim face As FaceWrapper = elem.Face(aface.FaceID)
             Dim elemPositions() As VectorDouble = elem.DeformedCoordinates(displacements)
             ' Point and line faces belong to beams, trusses or shell edges. They use a per-area
@@ -168,7 +168,7 @@ Friend Class spPressure
         Dim hasNonShell2dFace As Boolean = False
         Dim hasNonShellFaces As Boolean = False
         For Each aface As AFace In model.NamedSelections.FacesInSelection(namedSelection)
-            Dim face As FaceWrapper = model(aface.ElemID).Face(aface.FaceID)
+            Dim face As FaceWrapper = model.Element(aface.ElemID).Face(aface.FaceID)
             If face.Element.IsLine AndAlso aface.FaceID = 1 Then hasEdgeLineFaces = True
             ' On shells, only faces 5 and 6 count as surface faces; any other face ID is an edge
             ' and is rejected for code_aster.
@@ -210,7 +210,7 @@ Friend Class spPressure
         If FromV1to6 AndAlso ScalarValue.Component.DependsOnPosition() Then
             Dim shellInvolved As Boolean = False
             For Each aface As AFace In model.NamedSelections.FacesInSelection(namedSelection)
-                Dim elem As ElementWrapper = model(aface.ElemID)
+                Dim elem As ElementWrapper = model.Element(aface.ElemID)
                 If elem.IsShell Then shellInvolved = True
             Next
             If shellInvolved Then outlineNode.ReportError("Pressure as a function of position on shell faces now includes the offset between the face and the nodal plane to determine the position. Bridador version 6 and earlier ignored this distance.", ErrorSeverity.Warning)
@@ -278,10 +278,10 @@ Friend Class spPressure
                     faces.Add(aface)
                     ' One value is taken per face, at its approximate centre in the undeformed
                     ' display pose and at the given time.
-                    Dim value As Double = ScalarValue.Component.NativeValue(time, model(aface.ElemID).FaceCenterApproxNonDeformed(aface.FaceID, model.DisplayCache.Pose(aface.ElemID)))
+                    Dim value As Double = ScalarValue.Component.NativeValue(time, model.Element(aface.ElemID).FaceCenterApproxNonDeformed(aface.FaceID, model.DisplayCache.Pose(aface.ElemID)))
                     maxLoad = Math.Max(Math.Abs(value), maxLoad)
-                    Dim elemPosns() As VectorDouble = model(aface.ElemID).GetAllCoordinatesNonDeformed(model.DisplayCache.Pose(aface.ElemID))
-                    Dim normal As VectorDouble = model(aface.ElemID).Face(aface.FaceID).NormalApprox(elemPosns)
+                    Dim elemPosns() As VectorDouble = model.Element(aface.ElemID).GetAllCoordinatesNonDeformed(model.DisplayCache.Pose(aface.ElemID))
+                    Dim normal As VectorDouble = model.Element(aface.ElemID).Face(aface.FaceID).NormalApprox(elemPosns)
                     ' Arrows point along the negated pressure times the normal, matching the sign
                     ' used in the load paths.
                     normal = normal.Times(-value)
@@ -366,7 +366,7 @@ Friend Class spPressure
             loadFunction = Function(position As VectorDouble) -ScalarValue.Component.NativeValue(position)
         End If
         For Each aface In model.NamedSelections.FacesInSelection(NamedSelection)
-            Dim elem As ElementWrapper = model(aface.ElemID)
+            Dim elem As ElementWrapper = model.Element(aface.ElemID)
             Dim face As FaceWrapper = elem.Face(aface.FaceID)
             If elem.IsBeam AndAlso face.Shape = FaceShapeType.Point Then
                 Dim pose As ElementPose = poses(aface.ElemID)
