@@ -140,6 +140,36 @@ Class ALicense
         My.Settings.ProductKeyType1 = ""
     End Sub
 
+    'Replace the code with the stored one, as the parameterless constructor does
+    Public Sub Load()
+        Code = My.Settings.ProductKeyType1
+    End Sub
+
+    Public ReadOnly Property VersionNumber As Integer
+        Get
+            Return _VersionAllowed
+        End Get
+    End Property
+
+    Public ReadOnly Property Features As Integer
+        Get
+            Return _Features
+        End Get
+    End Property
+
+    Public ReadOnly Property UniqueCode As String
+        Get
+            Return _UniqueCode?.Replace("_", " ")
+        End Get
+    End Property
+
+    'True only when MasterCheck accepts the key for this version
+    Public ReadOnly Property VersionOk As Boolean
+        Get
+            Return MasterCheck(Nothing, Nothing, Nothing, Nothing, Nothing)
+        End Get
+    End Property
+
     Private Function Test3() As Boolean
         Dim revokedKeysArray3 As New List(Of String) From {"1/dXn", "13Vpg", "1AWEP", "1b8st", "1C6il", "1DMhQ", "1ggOb", "1H9Db", "1KZMp", "1MOKi", "1p6K8", "1PrhP", "1Q83M", "1sYPT", "1TolS", "1Ugna", "1VrmW", "1xlUa", "1Xtv8", "1yKs8", "1ywwp", "20VK7", "21Pet", "21Q3W", "23/Aw", "23B7j", "23U4O", "24Kd1", "26Hef", "26VF0", "270ag", "27HYh", "27Zir", "29hgQ", "29NU3", "29zZa", "2Ap7i", "2aWOW", "2bvOT", "2BZg+", "2CIwc", "2DdBB", "2DvZt", "2fcug", "2fJx9", "2fts6", "2G1y5", "2gpzh", "2Gubg", "2HB3l", "2HgJA", "2hnhW", "2j5un", "2Jkp0", "2kgij", "2kv1j", "2Mh/G", "2oQPl", "2p9CH", "2pjQh", "2Q/6w", "2qbWq", "2QnwP", "2RHyM", "2S/Nj", "2si5d", "2TCGA", "2TEsQ", "2tY/X", "2Uovm", "2V9mF", "2wvSO", "2X8fB", "2z4P3", "2Z6Rp", "2ZGOO", "4/E5j", "4/PJz", "40+sc", "43ZV6", "45BxD", "45wPp", "46Qy7", "46Sl1", "47MeG", "47tX/", "4A3v8", "4Am40", "4AYSk", "4bgyd", "4Dbye", "4DeJz", "4DXeo", "4eIhw", "4EqsA", "4EzhM", "4FDMj", "4I/Z0", "4Io8s", "4Iq65", "4jTq+", "4jU4n", "4K0Jb", "4LeTY", "4LPsg", "4mPmg", "4NDPe", "4Ngyn", "4nyoT", "4o96A", "4OLJW", "4PFSD", "4PyBh", "4RaIw", "4RmhK", "4rQOj", "4uee5", "4vFfb", "4vHxv", "4wb2g", "4xCet", "4XHJ5", "4xwTm", "4ya5+", "4YMCF", "4ZhV8", "4ZOs/", "4Zw8+", "5BDdd", "60a7f", "62mQl", "6CW1w", "6kD1E", "6RlRG", "6tzoU", "7mRXt", "7QuYB", "7XIkf", "7xvdM"}
         Dim len3 As Integer = ProductKey.Length - 1

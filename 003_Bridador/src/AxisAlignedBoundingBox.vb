@@ -59,8 +59,8 @@ Structure AxisAlignedBoundingBox
     Dim Axis As AxisType
 
     For Each Axis In CommonCode.AllAxes
-      LowCorner.C(Axis) = Math.Min(LowCorner.C(Axis), point.C(Axis))
-      HighCorner.C(Axis) = Math.Max(HighCorner.C(Axis), point.C(Axis))
+      LowCorner.Component(Axis) = Math.Min(LowCorner.Component(Axis), point.Component(Axis))
+      HighCorner.Component(Axis) = Math.Max(HighCorner.Component(Axis), point.Component(Axis))
     Next Axis
 
   End Sub
@@ -97,7 +97,7 @@ Structure AxisAlignedBoundingBox
     Else
       Dim ax As AxisType
       For Each ax In CommonCode.AllAxes
-        If point.C(ax) < LowCorner.C(ax) Or point.C(ax) > HighCorner.C(ax) Then Return False
+        If point.Component(ax) < LowCorner.Component(ax) Or point.Component(ax) > HighCorner.Component(ax) Then Return False
       Next
       Return True
     End If

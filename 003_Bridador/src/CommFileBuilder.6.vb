@@ -235,7 +235,7 @@ Partial Friend Class CommFileBuilder
                 End If
 
                 Dim material = element.MaterialNeverNone()
-                Dim Volume = material.CalcProp(MaterialProp.Volume, False)
+                Dim Volume = Model.ElementVolume(elementId, Poses(elementId), False)
 
                 If IsExportedTruss(element) Then
                     AddTrussLineFactor(elementId, Volume / totalVolume, factorByNode, nodeOrder, Nothing)

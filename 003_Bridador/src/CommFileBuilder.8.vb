@@ -86,7 +86,7 @@ Partial Friend Class CommFileBuilder
                             Throw New InvalidOperationException(CommonUtilities.Capitalize(moment.DisplayName) & " is applied to a face of element " & face.ElemID.ToString() & ", which isn't a shell. Only moments on nodes and on shell faces can be exported to code_aster so far.")
                         End If
                     Next
-                    loads.AddRange(WriteShellNodalLoads(moment.DisplayName, moment.MomentLoadVector, Sub(face As ILoadable, transform As DelegateVectorToVector) Model.CodeAsterShellNodes(face, transform),
+                    loads.AddRange(WriteShellNodalLoads(moment.DisplayName, moment.MomentLoadVector, Sub(face As ILoadable, transform As DelegateVectorToVector) moment.ApplyToShellFaces(Model, face, transform(New VectorDouble()), Poses),
                                                         Nothing, "csm_", "fsm_",
                                                         "mshell_", loads.Count + 1, "# Moments", headerWritten))
                 Else
@@ -147,7 +147,7 @@ Partial Friend Class CommFileBuilder
         Dim dependsOnPosition As Boolean = components.Exists(Function(component As ILoadComponent) component.DependsOnPosition())
         ' An all-zero constant load writes nothing, not even the header, and returns Nothing.
         ' Callers must check for it.
-        If isTimeDependent = False AndAlso dependsOnPosition = False AndAlso components.TrueForAll(Function(component As ILoadComponent) component.NativeValue(timeNative, VectorDouble.Zero) = 0.0) Then Return Nothing
+        If isTimeDependent = False AndAlso dependsOnPosition = False AndAlso components.TrueForAll(Function(component As ILoadComponent) component.NativeValue(timeNative, New VectorDouble()) = 0.0) Then Return Nothing
         ' The header is shared through ByRef, so it appears only once however many loads the
         ' caller writes.
         If headerWritten = False Then

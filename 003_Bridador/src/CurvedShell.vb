@@ -6,6 +6,7 @@ Friend MustInherit Class CurvedShell
   Protected NodeCoordinates As VectorDouble()
   Protected Offset As Double
   Protected ReadOnly DofsPerNode As Integer = 6
+  Protected ReadOnly StrainOrder As Integer = 6
   Protected IntegrationPoints As IIntegrationPoints
   Protected InLayerStrainPoints As IIntegrationPoints
   Protected TransverseShearStrainPoints As IIntegrationPoints

@@ -2080,8 +2080,8 @@ Friend Class ElementMatrices
         Dim displacementRotations(12) As Double
         For node = 1 To 2
             For j = 1 To 3
-                displacementRotations((node - 1) * 6 + j) = displacements(node).Axis(CType(j, AxisType), 0)
-                displacementRotations((node - 1) * 6 + j + 3) = rotations(node).Axis(CType(j, AxisType), 0)
+                displacementRotations((node - 1) * 6 + j) = displacements(node).Component(CType(j, AxisType), 0)
+                displacementRotations((node - 1) * 6 + j + 3) = rotations(node).Component(CType(j, AxisType), 0)
             Next
         Next
         displacementRotations = BeamOffsetCouplingMatrix(pose).TimesVector(displacementRotations)
@@ -2089,7 +2089,7 @@ Friend Class ElementMatrices
         For node = 1 To 2
             displacementBeamAxis(node) = New VectorDouble()
             For j = 1 To 3
-                displacementBeamAxis(node).Axis(CType(j, AxisType), 0) = displacementRotations((node - 1) * 6 + j)
+                displacementBeamAxis(node).Component(CType(j, AxisType), 0) = displacementRotations((node - 1) * 6 + j)
             Next
         Next
         Return displacementBeamAxis

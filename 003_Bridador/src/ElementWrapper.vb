@@ -8,6 +8,8 @@
 ''' t in [-1,1], bricks [-1,1]^3 (the shape-function tables are in ElementWrapper.2.vb).
 ''' </summary>
 Partial Friend Class ElementWrapper
+    Implements IElementForSolver
+
     Private ReadOnly actualElement As ElementImplementation
     Private ReadOnly model As ModelData
     Private ReadOnly mesh As MeshClass
@@ -77,7 +79,7 @@ Partial Friend Class ElementWrapper
     ''' A copy of the links, 1-based: entry i is the global node of local node i, entry 0 is
     ''' unused.
     ''' </summary>
-    Public ReadOnly Property Links() As Integer()
+    Public ReadOnly Property Links() As Integer() Implements IElementForSolver.Links
         Get
             Return actualElement.LinksCopy
         End Get
@@ -161,7 +163,7 @@ Partial Friend Class ElementWrapper
     End Function
 
     ''' <summary>The number of nodes of the shape.</summary>
-    Public ReadOnly Property EType() As Integer
+    Public ReadOnly Property EType() As Integer Implements IElementForSolver.Etype
         Get
             Return actualElement.EType
         End Get
@@ -543,6 +545,11 @@ Partial Friend Class ElementWrapper
         Return result
     End Function
 
+    ''' <summary>The solvers' view: Dofs with its optional argument left out.</summary>
+    Private Function DofsForSolver() As IList(Of PointLoad.PointLoadType) Implements IElementForSolver.Dofs
+        Return Dofs()
+    End Function
+
     ''' <summary>Node displacements by local node; all zero when displacement is Nothing.</summary>
     Public Function NodeDisplacements(ByVal displacement As GlobalVector) As VectorDouble()
         Dim result(EType) As VectorDouble
@@ -789,10 +796,13 @@ Partial Friend Class ElementWrapper
     End Property
 
     ''' <summary>The element's own shell offset, in native units.</summary>
-    Public ReadOnly Property perElementShellOffset() As Double
+    Public Property perElementShellOffset() As Double
         Get
             Return actualElement.ShellOffset.NativeValue
         End Get
+        Set(ByVal value As Double)
+            actualElement.ShellOffset.NativeValue = value
+        End Set
     End Property
 
     ''' <summary>The element's own shell offset with its unit (the stored object, so edits stick).</summary>

@@ -552,5 +552,11 @@ Public Enum MaterialProp
   ThermalExpansionX = ThermalExpansionCoeffU
   ThermalExpansionY = ThermalExpansionCoeffV
   ThermalExpansionZ = ThermalExpansionCoeffW
+  ''' <summary>
+  ''' Derived only, never stored, so it lies past max: CalcProp works it out from the solid
+  ''' stiffness. stiffness_B is the name the contact stiffness default asks for it by.
+  ''' </summary>
+  BulkModulus = max + 1
+  stiffness_B = BulkModulus
 
 End Enum

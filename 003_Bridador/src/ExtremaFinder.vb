@@ -131,11 +131,11 @@ Friend Class ExtremaFinder
             For Each elemNo In model.Mesh.ElementsConnectedToNode(nodeNo)
                 usedAnElement = True
                 Dim j As Integer = model.Mesh.Element(elemNo).ComponentId
-                fieldVariable.MaxAndMin.AddingValue(fieldVariable.NodeValue(nodeNo), j)
+                fieldVariable.MaxAndMin.AddingValue(fieldVariable.Value(nodeNo), j)
             Next
 
             If Not usedAnElement Then
-                fieldVariable.MaxAndMin.AddingValue(fieldVariable.NodeValue(nodeNo), MaxAndMinClass.NoComponent)
+                fieldVariable.MaxAndMin.AddingValue(fieldVariable.Value(nodeNo), MaxAndMinClass.NoComponent)
             End If
         Next
     End Sub
@@ -150,7 +150,7 @@ Friend Class ExtremaFinder
             Dim j As Integer = model.Mesh.Element(elemNo).ComponentId
             Dim n = fieldVariable.GetMaxElementNodes
             For nodeNo = 1 To n
-                fieldVariable.MaxAndMin.AddingValue(fieldVariable.ElementValue(elemNo, nodeNo), j)
+                fieldVariable.MaxAndMin.AddingValue(fieldVariable.Value(elemNo, nodeNo), j)
             Next
         Next
     End Sub

@@ -385,7 +385,7 @@ Partial Class FieldMacroCommon
 
     Private Sub GenerateTwistAngle(model As ModelData, fieldVariables As SolutionVariableCollection, poses As List(Of ElementPose))
         If fieldVariables.ElementItem(FieldVariableType.TwistAngle) Is Nothing AndAlso (model.AnalysisType = AnalysisTypeType.Static3D Or model.AnalysisType = AnalysisTypeType.DynResp3D) Then
-            For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.Spring)
+            For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.SpringDamperGap)
                 If element.HasMechanics() Then
                     ' Trusses carry no rotation degrees of freedom, so their twist is written as
                     ' exactly 0.
@@ -417,7 +417,7 @@ Partial Class FieldMacroCommon
                 ' The corrections are computed once per call, before the element loop, and shared
                 ' by every beam.
                 Dim beamLoadCorrections As Dictionary(Of Integer, Double()) = model.SelectionProperties.BeamLoadCorrections(model, time, poses)
-                For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.Spring)
+                For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.SpringDamperGap)
                     If element.HasMechanics() Then
                         ' The temperature difference array is indexed by local node number
                         ' starting at 1. Slot 0 is filled with 0.0 only to keep that 1-based
@@ -439,7 +439,7 @@ Partial Class FieldMacroCommon
             ElseIf model.AnalysisType = AnalysisTypeType.MinCode Or model.AnalysisType = AnalysisTypeType.DynResp2D Then
                 ' MinCode and DynResp2D take the 2D branch. There the array has three entries per
                 ' end and only the W moment exists, so BendingMomentV stays absent for 2D beams.
-                For Each element As ElementWrapper In New FilteredElements(model, Dimension._2D, ElementType.Beam Or ElementType.Spring)
+                For Each element As ElementWrapper In New FilteredElements(model, Dimension._2D, ElementType.Beam Or ElementType.SpringDamperGap)
                     If element.HasMechanics() Then
                         Dim forces As Double() = fieldVariables.BeamForcesInElementCoordinates2D(element, fieldVariables, New Double() {0.0, globalTemperatureDiffs(element(1)), globalTemperatureDiffs(element(2))}, poses(element.ElemId))
                         If forces IsNot Nothing Then
@@ -456,7 +456,7 @@ Partial Class FieldMacroCommon
         If fieldVariables.ElementItem(FieldVariableType.SectionForceV) Is Nothing Then
             If model.AnalysisType = AnalysisTypeType.Static3D Or model.AnalysisType = AnalysisTypeType.DynResp3D Then
                 Dim beamLoadCorrections As Dictionary(Of Integer, Double()) = model.SelectionProperties.BeamLoadCorrections(model, time, poses)
-                For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.Spring)
+                For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.SpringDamperGap)
                     If element.HasMechanics() Then
                         Dim forces As Double() = fieldVariables.BeamForcesInElementCoordinates3D(element, New Double() {0.0, globalTemperatureDiffs(element(1)), globalTemperatureDiffs(element(2))}, poses(element.ElemId), False, beamLoadCorrections)
                         If forces IsNot Nothing Then
@@ -468,7 +468,7 @@ Partial Class FieldMacroCommon
                     End If
                 Next
             ElseIf model.AnalysisType = AnalysisTypeType.MinCode Or model.AnalysisType = AnalysisTypeType.DynResp2D Then
-                For Each element As ElementWrapper In New FilteredElements(model, Dimension._2D, ElementType.Beam Or ElementType.Spring)
+                For Each element As ElementWrapper In New FilteredElements(model, Dimension._2D, ElementType.Beam Or ElementType.SpringDamperGap)
                     If element.HasMechanics() Then
                         Dim forces As Double() = fieldVariables.BeamForcesInElementCoordinates2D(element, fieldVariables, New Double() {0.0, globalTemperatureDiffs(element(1)), globalTemperatureDiffs(element(2))}, poses(element.ElemId))
                         If forces IsNot Nothing Then
@@ -484,7 +484,7 @@ Partial Class FieldMacroCommon
     Private Sub GenerateTorsion(model As ModelData, fieldVariables As SolutionVariableCollection, time As Double?, globalTemperatureDiffs As Double(), poses As List(Of ElementPose))
         If fieldVariables.ElementItem(FieldVariableType.Torsion) Is Nothing AndAlso (model.AnalysisType = AnalysisTypeType.Static3D Or model.AnalysisType = AnalysisTypeType.DynResp3D) Then
             Dim beamLoadCorrections As Dictionary(Of Integer, Double()) = model.SelectionProperties.BeamLoadCorrections(model, time, poses)
-            For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.Spring)
+            For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.SpringDamperGap)
                 If element.HasMechanics() Then
                     Dim forces As Double() = fieldVariables.BeamForcesInElementCoordinates3D(element, New Double() {0.0, globalTemperatureDiffs(element(1)), globalTemperatureDiffs(element(2))}, poses(element.ElemId), False, beamLoadCorrections)
                     If forces IsNot Nothing Then
@@ -502,7 +502,7 @@ Partial Class FieldMacroCommon
         If fieldVariables.ElementItem(FieldVariableType.SectionForceU) Is Nothing AndAlso (model.AnalysisType = AnalysisTypeType.MinCode Or model.AnalysisType = AnalysisTypeType.DynResp2D Or model.AnalysisType = AnalysisTypeType.Static3D Or model.AnalysisType = AnalysisTypeType.DynResp3D) Then
             Dim lineDisplacements As Dictionary(Of Integer, Double) = spPretensionSection.LineDisplacements(model)
             Dim beamLoadCorrections As Dictionary(Of Integer, Double()) = model.SelectionProperties.BeamLoadCorrections(model, time, poses)
-            For Each element As ElementWrapper In New FilteredElements(model, Dimension._2D Or Dimension._3D, ElementType.Beam Or ElementType.Spring Or ElementType.Gap)
+            For Each element As ElementWrapper In New FilteredElements(model, Dimension._2D Or Dimension._3D, ElementType.Beam Or ElementType.SpringDamperGap)
                 If element.HasMechanics() Then
                     ' Both ends start at the missing-value marker. An element that no branch below
                     ' can evaluate keeps it, and then nothing is written for that element.
@@ -1016,7 +1016,7 @@ Partial Class FieldMacroCommon
     Public Overrides Function ValidElementTypes(solver As SolverType) As ElementType
         Select Case MacroId
             Case FieldVariableType.BendingMomentV
-                Return ElementType.Beam Or ElementType.Spring
+                Return ElementType.Beam Or ElementType.SpringDamperGap
             Case FieldVariableType.Pressure
                 Return ElementType.Continuum
             Case FieldVariableType.RotationX
@@ -1031,13 +1031,13 @@ Partial Class FieldMacroCommon
                         Return ElementType.Beam Or ElementType.Shell
                 End Select
             Case FieldVariableType.SectionForceV
-                Return ElementType.Beam Or ElementType.Spring
+                Return ElementType.Beam Or ElementType.SpringDamperGap
             Case FieldVariableType.Temperature
                 Return ElementType.All
             Case FieldVariableType.SectionForceU
-                Return ElementType.Beam Or ElementType.Spring Or ElementType.Gap
+                Return ElementType.Beam Or ElementType.SpringDamperGap
             Case FieldVariableType.Torsion
-                Return ElementType.Beam Or ElementType.Spring
+                Return ElementType.Beam Or ElementType.SpringDamperGap
             Case FieldVariableType.ElectricPotential
                 Return ElementType.All
             Case FieldVariableType.ElectricCurrent
@@ -1049,7 +1049,7 @@ Partial Class FieldMacroCommon
             Case FieldVariableType.ElectricalEnergyDensity
                 Return ElementType.Continuum
             Case FieldVariableType.TwistAngle
-                Return ElementType.Beam Or ElementType.Spring
+                Return ElementType.Beam Or ElementType.SpringDamperGap
             Case FieldVariableType.MomentPerLengthU
                 Return ElementType.Shell
             Case FieldVariableType.ForcePerLengthU

@@ -818,7 +818,7 @@ Partial Friend Class FieldMacroShellLayers
 
             'Timoshenko beams being 2D
             spPretensionSection.LineDisplacements(model)
-            For Each el In (New FilteredElements(model, Dimension._2D, ElementType.Bar1D_Tim1))
+            For Each el In (New FilteredElements(model, Dimension._2D, ElementType.Beam))
                 If el.HasMechanics Then
                     ' Index 0 is a placeholder, so igDt(1) and igDt(2) line up with the element's
                     ' node 1 and node 2.
@@ -876,7 +876,7 @@ Partial Friend Class FieldMacroShellLayers
 
             ' Load corrections are computed once for the given time and reused for every 3D beam.
             Dim beamCorrections = model.SelectionProperties.BeamLoadCorrections(model, time, poses)
-            For Each el In (New FilteredElements(model, Dimension._3D, ElementType.Bar1D_Tim1))
+            For Each el In (New FilteredElements(model, Dimension._3D, ElementType.Beam))
                 Dim igDt = New Double() {0, globalTemperatureDiffs(el(1)), globalTemperatureDiffs(el(2))}
                 Dim beamForces3D = fieldVariables.BeamForcesInElementCoordinates3D(el, igDt, poses(el.ElemId), False, beamCorrections)
                 If beamForces3D IsNot Nothing Then
@@ -1641,7 +1641,7 @@ Partial Friend Class FieldMacroShellLayers
         Select Case MacroId
             Case FieldVariableType.StressUU
                 Select Case solver
-                    Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                     Case SolverType.Radioss : Return ElementType.Shell
                     Case SolverType.Mystran : Return ElementType.Shell
                     Case SolverType.CodeAster : Return ElementType.Shell
@@ -1649,7 +1649,7 @@ Partial Friend Class FieldMacroShellLayers
             Case FieldVariableType.StressVonMises
                 Select Case solver
                     Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                     Case SolverType.Radioss : Return ElementType.Continuum Or ElementType.Shell
                     Case SolverType.Mystran : Return ElementType.Continuum Or ElementType.Shell
                     Case SolverType.CodeAster : Return ElementType.Shell
@@ -1657,41 +1657,41 @@ Partial Friend Class FieldMacroShellLayers
             Case FieldVariableType.StrainXX
                 Select Case solver
                     Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                     Case SolverType.Radioss : Return ElementType.Continuum
                     Case SolverType.Mystran : Return ElementType.Continuum Or ElementType.Shell
                 End Select
             Case FieldVariableType.StressPrincipal1
                 Select Case solver
                     Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                     Case SolverType.Radioss : Return ElementType.Continuum Or ElementType.Shell
                 End Select
             Case FieldVariableType.StressXX
                 Select Case solver
                     Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                     Case SolverType.Radioss : Return ElementType.Continuum
                     Case SolverType.Mystran : Return ElementType.Continuum
                 End Select
             Case FieldVariableType.PrincipalStrain1
                 Select Case solver
                     Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                     Case SolverType.Radioss : Return ElementType.Continuum
                 End Select
             Case FieldVariableType.StressTresca
                 Select Case solver
                     Case SolverType.Internal : Return ElementType.Continuum Or ElementType.Shell
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                 End Select
             Case FieldVariableType.GreenLagrangeStrainXX
                 Select Case solver
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                 End Select
             Case FieldVariableType.GreenLagrangePrincipalStrain1
                 Select Case solver
-                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Bar1D_Tim1
+                    Case SolverType.CCX : Return ElementType.Continuum Or ElementType.Shell Or ElementType.Beam
                 End Select
             Case FieldVariableType.Stress11
                 Select Case solver

@@ -734,14 +734,14 @@ Partial Friend Class FieldMacroVector
             Case FieldVariableType.AngularVelocityMag
                 Select Case solver
                     Case SolverType.Internal
-                        Return ElementType.BeamPlusShellPlus3DElement
+                        Return ElementType.Beam Or ElementType.Shell Or ElementType.Continuum
                 End Select
             Case FieldVariableType.ReactionForceMag
                 Return ElementType.All
             Case FieldVariableType.ReactionMomentMag
                 Select Case solver
                     Case SolverType.Internal
-                        Return ElementType.BeamPlusShellPlus3DElement
+                        Return ElementType.Beam Or ElementType.Shell Or ElementType.Continuum
                     Case SolverType.Radioss, SolverType.Mystran, SolverType.CodeAster
                         Return ElementType.All
                 End Select

@@ -16,15 +16,15 @@ Friend Class FilteredElements
         ' Tested in the order 2D, 3D, axisymmetric, so only the first kind the model reports
         ' counts; a model that is none of them lists nothing.
         If model.Is2D Then
-            If (dimensions And Dimension.D2) > 0 Then
+            If (dimensions And Dimension._2D) > 0 Then
                 DimensionsOK = True
             End If
         ElseIf model.Is3D Then
-            If (dimensions And Dimension.D3) > 0 Then
+            If (dimensions And Dimension._3D) > 0 Then
                 DimensionsOK = True
             End If
         ElseIf model.IsAxisymmetric Then
-            If (dimensions And Dimension.D2Axi) > 0 Then
+            If (dimensions And Dimension.Axi) > 0 Then
                 DimensionsOK = True
             End If
         End If

@@ -39,7 +39,7 @@ Friend Class FilteredElementsEnumerator
             ElemId += 1
             If ElemId > Model.NumElements Then Return False
             Dim el As ElementWrapper = Model.Element(ElemId)
-            If (ElementTypes And ElementType.Volume) > 0 Then
+            If (ElementTypes And ElementType.Continuum) > 0 Then
                 ' Volume elements count only with a 3D volume mesh; flat elements count as volume
                 ' in 2D and axisymmetric models.
                 If (el.IsVolume And Model.Volume3DMesh) Or (Model.Is2D And el.IsFlat) Or (Model.IsAxisymmetric And el.IsFlat) Then Return True
@@ -54,7 +54,7 @@ Friend Class FilteredElementsEnumerator
                     If el.IsTrussInclTensionOnly Then Return True
                 End If
             End If
-            If (ElementTypes And ElementType.SpringDamper) > 0 Then
+            If (ElementTypes And ElementType.SpringDamperGap) > 0 Then
                 If MechanicalAnalysisType Then
                     If el.IsSpring Or (el.Shape = ShapeType.LINE2 AndAlso el.MaterialNeverNone.MechanicalType = MaterialTypeType.Damper) Or el.IsGap Then Return True
                 End If
@@ -65,7 +65,7 @@ Friend Class FilteredElementsEnumerator
                     If el.IsLine AndAlso el.MaterialNeverNone.EMType = MaterialTypeType.Resistor Then Return True
                 End If
             End If
-            If (ElementTypes And ElementType.Conductor) > 0 Then
+            If (ElementTypes And ElementType.DCBeam) > 0 Then
                 If Model.AnalysisType = AnalysisTypeType.DCCurrent3D Then
                     If el.IsLine AndAlso (el.MaterialNeverNone.EMType = MaterialTypeType.IsotropicEM _
                                           Or el.MaterialNeverNone.EMType = MaterialTypeType.TempDependentEM) Then Return True

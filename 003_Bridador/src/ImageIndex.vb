@@ -19,4 +19,8 @@ Friend Enum ImageIndex
     LoadsOffsets = 112          'element_offset
     PropertyAcoustic = 113      'fluid_pressure
     PartImage = 114             'TableResults
+    Pressure = 115              'pressure
+    ElasticSupport = 116        'elastic_support
+    PinnedSupport = 117         'pinned_support
+    NodeTemperature = 118       'node_temperature
 End Enum

@@ -158,7 +158,7 @@ Friend Class InpBlockOrientation
                 ' vector.
                 If RotationAxis = 3 Then
                     'Used in imported MSC Nastran files
-                    model.Mesh.Element(elemId).SetPerElementOrientation(OrientationType.VectorRotateN, a, New VectorDouble, Nothing)
+                    model.Mesh.Element(elemId).SetPerElementOrientation(OrientationType.VectorU, a, New VectorDouble, Nothing)
                 Else
                     conversionErrors.Add(InpFile.MessageHeader(Me) & "Element " & elemId & ". Only the value 3 is supported for rotation axis with shell elements.")
                 End If
@@ -166,7 +166,7 @@ Friend Class InpBlockOrientation
                 'ASSIGN the first local direction to the first two CalculiX shell nodes
                 conversionErrors.Add(InpFile.MessageHeader(Me) & "Assuming CalculiX format for element " & elemId & " because no point c or rotation is specified.")
                 'only 1 local direction is valid here. Set the second local direction(related to the node 2 of the input triangle) to zero...
-                model.Mesh.Element(elemId).SetPerElementOrientation(OrientationType.VectorRotateN, a, New VectorDouble, Nothing)
+                model.Mesh.Element(elemId).SetPerElementOrientation(OrientationType.VectorU, a, New VectorDouble, Nothing)
                 'Check if the local coordinates are nearly perpendicular to the face as they should be
                 c = a.Cross(b)
                 c = c.Normalized

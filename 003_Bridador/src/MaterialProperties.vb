@@ -31,7 +31,7 @@ Partial Friend Class MaterialProperties
     Public Shared PropNameRadiossCustomMaterial As String = "fieldcontents"
     ''' <summary>
     ''' One slot per MaterialProp id, used as the array index. A Nothing slot means the property was
-    ''' never set: Prop then reads 0 and PropWithUnit returns a fresh default value.
+    ''' never set: Prop then reads 0 and Item returns a fresh default value.
     ''' </summary>
     Private Properties(233) As ValueWithUnit
     Private _GeometricType As MaterialTypeType
@@ -222,7 +222,7 @@ Partial Friend Class MaterialProperties
     ''' does not change the stored one. Setting Nothing clears the slot. An unset property is
     ''' returned in the default unit system and is not stored.
     ''' </summary>
-    Default Public Property PropWithUnit(PropertyID As MaterialProp) As ValueWithUnit
+    Default Public Property Item(PropertyID As MaterialProp) As ValueWithUnit
         Get
             If Me.Properties(PropertyID) IsNot Nothing Then
                 Return Me.Properties(PropertyID).DeepCopy()
@@ -264,6 +264,14 @@ Partial Friend Class MaterialProperties
                 Dim section As New BeamSection(Me)
                 valid = section.IsValid
                 Return section.Perimeter()
+            ' Voigt bulk modulus of the solid stiffness, K = (C11 + C22 + C33 + 2(C12 + C13 + C23)) / 9.
+            ' For an isotropic material this is E / (3(1 - 2nu)), e.g. E = 200000 and nu = 0.3 give
+            ' about 166667. Mechanical types without a solid stiffness give 0.
+            Case MaterialProp.BulkModulus
+                Dim c As LittleMatrix = Me.ElasticityTensorSolid().Matrix
+                valid = Me.MechanicalType = MaterialTypeType.Isotropic Or Me.MechanicalType = MaterialTypeType.Orthotropic Or
+                        Me.MechanicalType = MaterialTypeType.StiffnessMatrix Or Me.MechanicalType = MaterialTypeType.ComplianceMatrix
+                Return (c(1, 1) + c(2, 2) + c(3, 3) + 2 * (c(1, 2) + c(1, 3) + c(2, 3))) / 9
             ' Composite thickness is the sum of ply thicknesses, e.g. plies of 0.5, 0.5 and 1.0
             ' give 2.0. The sum is cached in _CompositeTotalThickness and only computed while that
             ' is Nothing. For other geometric types this falls through to the stored value.

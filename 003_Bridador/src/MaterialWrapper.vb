@@ -256,7 +256,7 @@ Friend Class MaterialWrapper
     End Function
 
     Public Function MaterialStiffnessMatrixSolid() As Tensor4thOrder
-        Return ActualMaterial.MaterialStiffnessSolid()
+        Return ActualMaterial.ElasticityTensorSolid()
     End Function
 
     Public Function PiezoelectricEMatrixSolid() As LittleMatrix
@@ -434,7 +434,7 @@ Friend Class MaterialWrapper
 
     Public ReadOnly Property IsSpringDamperGap() As Boolean
         Get
-            Return ActualMaterial.IsSpringDamperGap()
+            Return ActualMaterial.IsSpring6DofSpringDamperGap
         End Get
     End Property
 

@@ -60,7 +60,7 @@ Partial Class ModelData
         'exclude internal faces of shell elements by default so that we know which ones have been added when this method exits - we want to unselect the grouped internal faces that were added automatically 
         Dim selectedFaces As New List(Of AFace)
         For Each currentFace In FacesToConsider
-            If Not ModelDataBase.InternalEdgeFace(currentFace) Then
+            If Not InternalEdgeFace(currentFace) Then
                 selectedFaces.Add(currentFace)
             End If
         Next

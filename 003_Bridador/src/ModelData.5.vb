@@ -272,8 +272,8 @@ Partial Friend Class ModelData
             ' coordinates centred on the origin.
             SlimDXCommon.MakeScreenText(
                 text,
-                -GraphicsWidth / 2 + 50,
-                -GraphicsHeight / 2 + 20,
+                CSng(-GraphicsWidth / 2 + 50),
+                CSng(-GraphicsHeight / 2 + 20),
                 normColorSize,
                 0)
 

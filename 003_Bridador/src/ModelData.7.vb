@@ -85,7 +85,7 @@ Partial Friend Class ModelData
 
                 If normal Then
                     Dim iDirection = FieldMacroVector.VectorAxis(fieldVariableId)
-                    If iDirection = AxisType.NoAxis Then
+                    If iDirection = AxisType.None Then
                         errorMessage = "Not a vector field variable."
                         Return Nothing
                     End If

@@ -180,7 +180,11 @@ Partial Friend Class ModelData
     ''' Analyses with displacements as unknowns.
     ''' </summary>
     Public Function IsMechanical() As Boolean
-        Select Case AnalysisType
+        Return IsMechanical(AnalysisType)
+    End Function
+
+    Public Shared Function IsMechanical(analysisType As AnalysisTypeType) As Boolean
+        Select Case analysisType
             Case AnalysisTypeType.Static2D, AnalysisTypeType.StaticAxi, AnalysisTypeType.Static3D, AnalysisTypeType.Eigen3D,
                  AnalysisTypeType.DynResp2D, AnalysisTypeType.DynRespAxi, AnalysisTypeType.DynResp3D, AnalysisTypeType.Buckling3D,
                  AnalysisTypeType.Nonlinear3D, AnalysisTypeType.NonlinearDynResp3D
@@ -191,7 +195,11 @@ Partial Friend Class ModelData
     End Function
 
     Public Function IsThermal() As Boolean
-        Return AnalysisType = AnalysisTypeType.ThermalSteady3D Or AnalysisType = AnalysisTypeType.ThermalTransient3D
+        Return IsThermal(AnalysisType)
+    End Function
+
+    Public Shared Function IsThermal(analysisType As AnalysisTypeType) As Boolean
+        Return analysisType = AnalysisTypeType.ThermalSteady3D Or analysisType = AnalysisTypeType.ThermalTransient3D
     End Function
 
     ''' <summary>

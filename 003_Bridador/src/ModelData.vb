@@ -6,7 +6,6 @@ Imports Bridador.CComponent
 Imports Bridador.CollectionFunctions
 Imports Bridador.CommonCode
 Imports Bridador.CommonUtilities
-Imports Bridador.ElementWrapper
 Imports Bridador.RadiossInterface
 Imports Bridador.SelectionPropertyClasses
 

@@ -384,13 +384,13 @@ Friend MustInherit Class ModelDataBase
 
     Public Property NodeSelected(ByVal NodeID As Integer) As Boolean
         Get
-            Return NamedSelections.NodeSelected(NodeID)
+            Return NamedSelections.Current.HasNodeID(NodeID)
         End Get
         Set(ByVal value As Boolean)
             ' Node IDs are 1-based; IDs outside 1..NumNodes are ignored silently. The getter does
             ' no such check.
             If NodeID <= NumNodes And NodeID >= 1 Then
-                NamedSelections.NodeSelected(NodeID) = value
+                NamedSelections.Current.HasNodeID(NodeID) = value
             End If
         End Set
     End Property
@@ -530,7 +530,7 @@ Friend MustInherit Class ModelDataBase
         Next
         'hide them
         For Each i In comp.Keys
-            Components(i).Visible = False
+            Components.Item(i).Visible = False
         Next
         CommonCode.WindowView.RefreshAll(False, True, Nothing, True)
 

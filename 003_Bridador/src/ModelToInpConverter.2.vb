@@ -555,12 +555,12 @@ Partial Friend Class ModelToInpConverter
         Else
             CalculiXGroupingType = ElementCategory.TypeGroupType.Solid
             ' A UV orientation with zero angle uses the pose vectors directly. Any other
-            ' orientation except None uses columns 1 and 2 of the solid orientation matrix. With
-            ' None, both directions stay at their default value.
+            ' orientation except DefaultWay uses columns 1 and 2 of the solid orientation matrix.
+            ' With DefaultWay, both directions stay at their default value.
             If pose.Way = OrientationType.VectorUV AndAlso pose.Angle = 0 Then
                 direction1 = pose.U
                 direction2 = pose.V
-            ElseIf pose.Way <> OrientationType.None Then
+            ElseIf pose.Way <> OrientationType.DefaultWay Then
                 ' Get the full orientation matrix
                 Dim raw As LittleMatrix = ElementMatrices.OrientationTransformMatrixSolid(pose)
 

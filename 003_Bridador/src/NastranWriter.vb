@@ -780,7 +780,7 @@ Class NastranWriter
                 entry.AddRealField(material.CalcProp(MaterialProp.BeamArea, False))
                 entry.AddRealField(material.CalcProp(MaterialProp.Ir1, False))
                 entry.AddRealField(material.CalcProp(MaterialProp.Ir2, False))
-                entry.AddRealField(material.CalcProp(MaterialProp.Ir12, False))
+                entry.AddRealField(material.CalcProp(MaterialProp.TorsionConstant, False))
                 entry.AddRealField(0) 'J
                 ' Only axis-aligned L sections get a value in field 24. All other sections leave
                 ' it blank.
@@ -1338,7 +1338,7 @@ Class NastranWriter
         For Each scont In model.SelectionProperties.UnsuppressedItems(Of spContact)()
             ' Any non-bonded or self contact stops the routine, including contacts later in the
             ' list.
-            If scont.GetContactType <> spContact.ContactType.Bonded Or scont.SelfContact Then
+            If scont.GetContactType <> spContact.ContactTypeType.BondedNormal Or scont.SelfContact Then
                 ErrorMessages.Add("Only bonded " & spContact.DefaultNameShared & " with constraint equations is allowed.")
                 Exit Sub
             End If
@@ -1853,7 +1853,7 @@ Class NastranWriter
     ''' Writes one SNORM per node from the preset direction. It is skipped in Galnelin mode.
     ''' </summary>
     Private Sub ShellNormal(model As ModelData)
-        If model.ShellNormalPreset <> ModelData.PresetShellNormalDirectionType.None Then
+        If model.ShellNormalPreset <> ShellNormalPresetType.None Then
             For n = 1 To model.NumNodes
                 Dim snvector = CurvedShell.NormalPreset(model.Mesh.Coordinates(n), model.ShellNormalPreset)
 

@@ -54,7 +54,7 @@ Class spNodeTemperature
 #End Region
 
 	Public Overrides Function ManagerTreeNode(ByVal container As SelectionPropertyCollection, ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal model As ModelData) As System.Windows.Forms.TreeNode
-		Dim tn As New ManagerCustomTreeNode(Me.DisplayName & " <" & Count() & " nodes>", New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), IconType.Temperature, "")
+		Dim tn As New ManagerCustomTreeNode(Me.DisplayName & " <" & Count() & " nodes>", New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.NodeTemperature, "")
 		SelectionPropertyHelper.ShowSuppressState(tn, SuppressedSomehow(container))
 		If SuppressedSomehow(container) = False Then
 			' The values live on the property itself, not in a named selection, so no
@@ -419,7 +419,7 @@ Class spPinnedSupport
 			ByVal namedSelections As NamedSelectionCollection, _
 			ByVal model As ModelData) As System.Windows.Forms.TreeNode
 		Dim rv As ManagerCustomTreeNode = New ManagerCustomTreeNode(DisplayName, _
-			New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), IconType.pinnedsupport, "")
+			New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.PinnedSupport, "")
 		SelectionPropertyHelper.ShowSuppressState(rv, SuppressedSomehow(container))
 		If Me.NamedSelection IsNot Nothing AndAlso Me.NamedSelection.Hidden = False Then
 			rv.Nodes.Add(Me.NamedSelection.ManagerTreeNode(model, namedSelections, ""))

@@ -97,7 +97,7 @@ Friend Class spFluidPressure
         Const CanAllowTimeDependence As Boolean = True
         allowTimeDependence = allowTimeDependence And CanAllowTimeDependence
 
-        Dim result As New ManagerCustomTreeNode(DisplayName & ScalarValue.SummaryForManager(), New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), Sfx.pressure, "")
+        Dim result As New ManagerCustomTreeNode(DisplayName & ScalarValue.SummaryForManager(), New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.Pressure, "")
         SelectionPropertyHelper.ShowSuppressState(result, Me.SuppressedSomehow(container))
         If NamedSelection IsNot Nothing AndAlso Not NamedSelection.Hidden Then result.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))
         If Not SuppressedSomehow(container) Then
@@ -358,7 +358,7 @@ Friend Class spElasticSupport
         Const CanAllowTimeDependence As Boolean = False
         ' The tree label shows only the normal stiffness, not the tangential stiffness or the
         ' density.
-        Dim result As New ManagerCustomTreeNode(DisplayName & NormalStiffness.SummaryForManager(), New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), Sfx.elasticsupport, "")
+        Dim result As New ManagerCustomTreeNode(DisplayName & NormalStiffness.SummaryForManager(), New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.ElasticSupport, "")
         SelectionPropertyHelper.ShowSuppressState(result, Me.SuppressedSomehow(container))
         If NamedSelection IsNot Nothing AndAlso Not NamedSelection.Hidden Then result.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))
         If Not SuppressedSomehow(container) Then

@@ -25,7 +25,7 @@ Class StressStiffness
         If thisElement.IsVolume Then
             Return StressStiffnessSolid(thisElement, FieldVariables, dt, ThisPose, incompatibleModeHex8)
         ElseIf thisElement.IsShell Then
-            Using curvedShell = CurvedShell.Create(thisElement, ThisPose, Nothing)
+            Using curvedShell = Bridador.CurvedShell.Create(thisElement, ThisPose, Nothing)
                 Dim disp = FieldVariables.NodeDisplacements(thisElement, 3)
                 Dim rots = FieldVariables.NodeRotations(thisElement, 3)
                 Return curvedShell.StressStiffnessMatrix(disp, rots, dt)
@@ -74,8 +74,9 @@ Class StressStiffness
         Dim LocalStiffnessMatrix As New LittleMatrix(12, 12)
         Dim xeb = thisElement.LengthNonOffset
 
-        Dim Es As Double = thisElement.MaterialNeverNone.CalcProp(MaterialProp.ELASTIC_MODULUS, False)
-        Dim G As Double = thisElement.MaterialNeverNone.CalcProp(MaterialProp.SHEAR_MODULUS_I, False) + thisElement.MaterialNeverNone.CalcProp(MaterialProp.SHEAR_MODULUS_II, False)
+        ' G / Es is the squared polar radius of gyration (Iyy + Izz) / A of the torsion term below.
+        Dim Es As Double = thisElement.MaterialNeverNone.CalcProp(MaterialProp.Area, False)
+        Dim G As Double = thisElement.MaterialNeverNone.CalcProp(MaterialProp.Iyy, False) + thisElement.MaterialNeverNone.CalcProp(MaterialProp.Izz, False)
 
         Dim sox As Double = 0
         Dim soy As Double = 0

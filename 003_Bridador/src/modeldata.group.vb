@@ -188,8 +188,8 @@ Partial Friend Class ModelData
         ' If Add refuses the load, the edit dialog is not shown and the load is not removed.
         If SelectionProperties.Add(newLoad, Nothing) Then
             If newLoad.EditUI(HasTime(), NamedSelections, NumNodes, Solver, AnalysisType, False) Then
-                newLoad.Visible(True) = True
-                newLoad.Visible(False) = False
+                newLoad.SuppressedSelf(True) = True
+                newLoad.SuppressedSelf(False) = False
             Else
                 ' Cancelling the edit dialog removes the load that was just added.
                 SelectionProperties.Delete(newLoad, NamedSelections)
@@ -270,7 +270,7 @@ Partial Friend Class ModelData
         Next
 
         For Each c In SelectionProperties.UnsuppressedItems(Of spContact)()
-            If c.GetContactType = spContact.ContactType.Tied Then
+            If c.GetContactType = spContact.ContactTypeType.BondedTie Then
                 Dim ns = c.NamedSelections()
                 ' Only tied contacts are checked, and only the second of exactly two named
                 ' selections is tested for offsets.

@@ -307,7 +307,7 @@ Class ComponentOperations
                 Menu.Items(Menu.Items.Count - 1).Enabled = False
             End If
             Menu.Items.Add("Assign new material", Nothing, AddressOf NewMaterial_Click)
-            Menu.Items.Add(frmMain.AssignMaterialFromLibrarySubMenu(AddressOf AssignMaterialRaw))
+            Menu.Items.Add(frmMain.AssignMaterialFromLibrarySubMenu({Sub(newMaterial) AssignMaterialRaw(CType(newMaterial, MaterialProperties))}))
             Menu.Items.Add("Delete", My.Resources.DeleteIcon, AddressOf Delete_Click)
             Menu.Items.Add(New ToolStripMenuItem("Rename", Nothing, AddressOf Rename_Click, Keys.F2))
         End If

@@ -46,7 +46,7 @@ Friend Class spCCXDontGenerateStep
 	Public Overrides Function ManagerTreeNode(ByVal container As SelectionPropertyCollection, ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal model As ModelData) As System.Windows.Forms.TreeNode
 		' No error checks are done, only the suppression state is shown.
 		Dim t As New ManagerCustomTreeNode(Me.DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), "")
-		ShowSuppressState(t, SuppressedSomehow(container))
+		SelectionPropertyHelper.ShowSuppressState(t, SuppressedSomehow(container))
 		ViewChanges.Manager = False
 		Return t
 	End Function

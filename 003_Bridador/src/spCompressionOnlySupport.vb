@@ -125,7 +125,7 @@ Friend Class spCompressionOnlySupport
                 Dim ElemID As Integer = ThisFace.ElemID
                 Dim FaceID As Integer = ThisFace.FaceID
                 Select Case model.Element(ElemID).FaceShape(FaceID)
-                    Case FaceShapeType.Quad, FaceShapeType.Tri, FaceShapeType.Circle, FaceShapeType.Ellipse
+                    Case FaceShapeType.Quad4, FaceShapeType.Quad8, FaceShapeType.Tri3, FaceShapeType.Tri6
                         'Do nothing
                     Case Else
                         Result.ReportError("This compression only support is applied to a face which is not 2D on element " & CStr(ElemID) & ".", ErrorSeverity.Fatal)

@@ -177,10 +177,10 @@ Friend Class spConstraintEquation
 
 	Public Overrides Function ManagerTreeNode(ByVal container As SelectionPropertyCollection, ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal model As ModelData) As System.Windows.Forms.TreeNode
 		Dim t As New ManagerCustomTreeNode(Me.DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), 64, "")
-		ShowSuppressState(t, SuppressedSomehow(container))
+		SelectionPropertyHelper.ShowSuppressState(t, SuppressedSomehow(container))
 		' Validation runs only for equations that are not suppressed.
 		If Not SuppressedSomehow(container) Then
-			ErrorCheck(model, t, SelectionType.None, Nothing, ValidityAnalysisType(model.AnalysisType, model.Solver), Nothing)
+			SelectionPropertyHelper.ErrorCheck(model, t, SelectionType.None, Nothing, ValidityAnalysisType(model.AnalysisType, model.Solver), Nothing)
 			'Check for more than one term with the same node and dof
 			Dim d As New Dictionary(Of NodeAndDof, Integer)() 'Int is a dummy
 			Dim HasDupe As Boolean = False

@@ -60,8 +60,8 @@ Friend Class spCyclicSymmetry
         If UIState.ShowForm(dialog, True) = DialogResult.OK Then
             ' Set so the tree rebuild runs. ManagerTreeNode sets it back to False.
             ViewChanges.Manager = True
-            ChangeNamedSelection(_MasterNamedSelection, namedSelections, dialog.cboNsMaster)
-            ChangeNamedSelection(_SlaveNamedSelection, namedSelections, dialog.cboNsSlave)
+            SelectionPropertyHelper.ChangeNamedSelection(_MasterNamedSelection, namedSelections, dialog.cboNsMaster)
+            SelectionPropertyHelper.ChangeNamedSelection(_SlaveNamedSelection, namedSelections, dialog.cboNsSlave)
             If dialog.rdoX.Checked Then
                 Axis = AxisType.X
             ElseIf dialog.rdoY.Checked Then
@@ -110,7 +110,7 @@ Friend Class spCyclicSymmetry
 
     Public Overrides Function ManagerTreeNode(container As SelectionPropertyCollection, allowTimeDependence As Boolean, namedSelections As NamedSelectionCollection, model As ModelData) As TreeNode
         Dim treeNode = New ManagerCustomTreeNode(DisplayName, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), 63, "")
-        ShowSuppressState(treeNode, SuppressedSomehow(container))
+        SelectionPropertyHelper.ShowSuppressState(treeNode, SuppressedSomehow(container))
 
         If _MasterNamedSelection IsNot Nothing Then
             treeNode.Nodes.Add(_MasterNamedSelection.ManagerTreeNode(model, namedSelections, "Master"))
@@ -121,8 +121,8 @@ Friend Class spCyclicSymmetry
 
         ' Suppressed conditions skip every check, so they never report errors.
         If Not SuppressedSomehow(container) Then
-            ErrorCheck(model, treeNode, AllowedSelectionTypes, _MasterNamedSelection, True)
-            ErrorCheck(model, treeNode, AllowedSelectionTypes, _SlaveNamedSelection, ValidityAnalysisType(model.AnalysisType, model.Solver))
+            SelectionPropertyHelper.ErrorCheck(model, treeNode, AllowedSelectionTypes, _MasterNamedSelection, True)
+            SelectionPropertyHelper.ErrorCheck(model, treeNode, AllowedSelectionTypes, _SlaveNamedSelection, ValidityAnalysisType(model.AnalysisType, model.Solver))
             If model.AnalysisType = AnalysisTypeType.Eigen3D Or model.Solver = SolverType.CCX Then
                 Dim shellsOrBeams As Boolean = False
                 ' Elements are scanned only for 3D models, so shellsOrBeams stays False otherwise.

@@ -59,7 +59,7 @@ Friend Class spElementOffset
                 End If
         End Select
         Dim rColl As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.LoadsOffsets, "")
-        ShowSuppressState(rColl, SuppressedSomehow(container))
+        SelectionPropertyHelper.ShowSuppressState(rColl, SuppressedSomehow(container))
         If Not (NamedSelection Is Nothing) AndAlso Not NamedSelection.Hidden Then
             rColl.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))
         End If
@@ -152,7 +152,7 @@ Friend Class spElementOffset
 
         If UIState.ShowForm(frmSelectionPropertyEditor, True, Nothing) = System.Windows.Forms.DialogResult.OK Then
             ViewChanges.Manager = True
-            ChangeNamedSelection(NamedSelection, namedSelections, frmSelectionPropertyEditor.cboNS)
+            SelectionPropertyHelper.ChangeNamedSelection(NamedSelection, namedSelections, frmSelectionPropertyEditor.cboNS)
             VectorValue = New LoadVector(QuantityType.First, frmSelectionPropertyEditor.LoadControls)
             If frmSelectionPropertyEditor.rdoSubType1.Checked Then
                 CoordSystem = CoordinatesType.Global

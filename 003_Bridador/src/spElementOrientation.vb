@@ -152,7 +152,7 @@ Class spElementOrientation
                                             UAxis, VAxis, AngleU, Nothing)
 
             If model.DisplayCache.ElementOrientationConflict(Me) Then
-                ManagerTreeNode.ReportError("An element that this " & DefaultName & " is applied to already has its orientation defined elsewhere.", ErrorSeverity.Fatal)
+                DirectCast(ManagerTreeNode, ManagerCustomTreeNode).ReportError("An element that this " & DefaultName & " is applied to already has its orientation defined elsewhere.", ErrorSeverity.Fatal)
             End If
 
             ' Element-level checks run only when the solver supports this property for the current
@@ -165,7 +165,7 @@ Class spElementOrientation
 
                     Dim res = OrientationWayCheck(model, e, way:=Way)
                     If Not String.IsNullOrEmpty(res) Then
-                        ManagerTreeNode.ReportError(res, ErrorSeverity.Fatal)
+                        DirectCast(ManagerTreeNode, ManagerCustomTreeNode).ReportError(res, ErrorSeverity.Fatal)
                         Exit For
                     End If
                 Next
@@ -174,13 +174,13 @@ Class spElementOrientation
                     ' MightBeNonZero treats a formula that could be non-zero as non-zero, so only
                     ' a vector that is surely zero is reported.
                     If Not VectorNonZero(UAxis) Then
-                        ManagerTreeNode.ReportError("U axis vector is zero.", ErrorSeverity.Fatal)
+                        DirectCast(ManagerTreeNode, ManagerCustomTreeNode).ReportError("U axis vector is zero.", ErrorSeverity.Fatal)
                     End If
                 End If
 
                 If Way = OrientationType.VectorV Or Way = OrientationType.VectorUV Then
                     If Not VectorNonZero(VAxis) Then
-                        ManagerTreeNode.ReportError("V axis vector is zero.", ErrorSeverity.Fatal)
+                        DirectCast(ManagerTreeNode, ManagerCustomTreeNode).ReportError("V axis vector is zero.", ErrorSeverity.Fatal)
                     End If
                 End If
 
@@ -189,7 +189,7 @@ Class spElementOrientation
                 If model.Solver = SolverType.CCX Then
                     For Each thisElement In model.NamedSelections.ElementsInSelection(model, False, NamedSelection)
                         If model.Element(thisElement).MaterialNeverNone.PlasticType = MaterialTypeType.RambergOsgood Then
-                            ManagerTreeNode.ReportError(
+                            DirectCast(ManagerTreeNode, ManagerCustomTreeNode).ReportError(
                                 "Element orientation with Ramberg-Osgood material type produces wrong results.",
                                 ErrorSeverity.Fatal)
                             Exit For

@@ -49,7 +49,7 @@ Friend Class spGravity
             Dim eq = elem.DeformedCoordinates(displacements)
 
             Dim directComponentsSolid() As Double = Nothing
-            Dim offsetLoads6DofElement() As VectorDouble = Nothing
+            Dim offsetLoads6DofElement() As Double = Nothing
 
             ' This is the force per unit volume, acceleration times density. For example,
             ' density 7850 with grav (0, -9.81, 0) gives (0, -77008.5, 0).

@@ -95,7 +95,7 @@ Friend Class spImpedance
         End If
         Dim description As String = "<" & prettyRealNumber & prettyImagNumber & " " & aUnit.ToString() & ">"
         Dim rColl As New ManagerCustomTreeNode(DisplayName & description, New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.PropertyAcoustic, "")
-        ShowSuppressState(rColl, SuppressedSomehow(container))
+        SelectionPropertyHelper.ShowSuppressState(rColl, SuppressedSomehow(container))
         If Not (NamedSelection Is Nothing) AndAlso Not NamedSelection.Hidden Then
             rColl.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))
         End If
@@ -144,7 +144,7 @@ Friend Class spImpedance
         frmSelectionPropertyEditor.SetLoadComponents(loadControls, allowTimeDependence, Nothing)
         If UIState.ShowForm(frmSelectionPropertyEditor, True, Nothing) = System.Windows.Forms.DialogResult.OK Then
             ViewChanges.Manager = True
-            ChangeNamedSelection(NamedSelection, namedSelections, frmSelectionPropertyEditor.cboNS)
+            SelectionPropertyHelper.ChangeNamedSelection(NamedSelection, namedSelections, frmSelectionPropertyEditor.cboNS)
             ImpedanceReal = New LoadScalar(QuantityType.SpecificAcousticImpedance, frmSelectionPropertyEditor.LoadControls(0), Nothing)
             ImpedanceImag = New LoadScalar(QuantityType.SpecificAcousticImpedance, frmSelectionPropertyEditor.LoadControls(1), Nothing)
             Return True

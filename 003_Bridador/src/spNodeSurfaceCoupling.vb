@@ -769,7 +769,7 @@ Class spNodeSurfaceCoupling
     ''' </summary>
     Public Function TheNodeId() As Integer?
         If _NodeNamedSelection IsNot Nothing AndAlso _NodeNamedSelection.MatchesType(SelectionType.Nodes) AndAlso _NodeNamedSelection.Count = 1 Then
-            Return GetFirst(_NodeNamedSelection.Nodes)
+            Return GetFirst(_NodeNamedSelection.NodesOrdered)
         Else
             Return Nothing
         End If

@@ -134,7 +134,7 @@ Friend Class spPressure
     End Sub
 
     Public Overrides Function ManagerTreeNode(ByVal container As SelectionPropertyCollection, ByVal allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal model As ModelData) As System.Windows.Forms.TreeNode
-        Dim maintreenode As New ManagerCustomTreeNode(DisplayName & ScalarValue.SummaryForManager(), New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), FileIconInPropertyManager, "")
+        Dim maintreenode As New ManagerCustomTreeNode(DisplayName & ScalarValue.SummaryForManager(), New SelectionPropertyOperations(container, Me, allowTimeDependence, namedSelections, model), ImageIndex.Pressure, "")
         SelectionPropertyHelper.ShowSuppressState(maintreenode, SuppressedSomehow(container))
 
         If Not NamedSelection Is Nothing AndAlso Not NamedSelection.Hidden Then maintreenode.Nodes.Add(NamedSelection.ManagerTreeNode(model, namedSelections, ""))

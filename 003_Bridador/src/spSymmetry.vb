@@ -192,7 +192,7 @@ Class spSymmetry
 
             ' Only the two rotation axes chosen by FindTangents are constrained for each node.
             For axis = 1 To 2
-                If dirs(nid).ConstrainRotation(axis) Then
+                If dirs(nid).HasRotationAxis(axis) Then
                     target.AddRotation(nid, dirs(nid).RotationAxisByIndex(axis), 0, timeTableIndex)
                 End If
             Next
@@ -212,7 +212,7 @@ Class spSymmetry
                 Dim ele = model.Element(af.ElemID)
                 ' The first face of an unsupported kind rejects the whole selection. Per the error
                 ' text, the shell and line cases accept only shell edges and beam-type end faces.
-                If (ele.IsVolume Or (ele.IsFlat AndAlso af.FaceID <= 4) Or (ele.IsLine AndAlso af.FaceID < Constants.BeamEnd)) Then
+                If (ele.IsVolume Or (ele.IsFlat AndAlso af.FaceID <= 4) Or (ele.IsLine AndAlso af.FaceID > 1)) Then
                     res.Add(ele.Face(af.FaceID))
                 Else
                     Return Nothing
