@@ -1,5 +1,7 @@
 Public Enum MouseModeType
   SelectRectangle = 0
+  ''' <summary>The selection mode the program starts in: the rectangle.</summary>
+  SelectDefault = SelectRectangle
   SelectCircle = 1
   TapeMeasure = 2
   SelectPaint = 8

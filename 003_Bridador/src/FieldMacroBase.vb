@@ -799,7 +799,7 @@ Partial Friend MustInherit Class FieldMacroBase
             Return False
         End Get
     End Property
-    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean Implements ISolutionObject.Suppressed
         Get
             If allConfigurations Then
                 ' Asking for all configurations throws, because no single configuration's state is

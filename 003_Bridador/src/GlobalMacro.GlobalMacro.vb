@@ -244,7 +244,7 @@ Friend Class GlobalMacro
     ''' Consistent with Suppressable = False: reading for one configuration always gives False, and
     ''' setting always throws.
     ''' </summary>
-    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean Implements ISolutionObject.Suppressed
         Get
             If allConfigurations Then Throw New Exception("E199678") 'Operation not defined
             Return False

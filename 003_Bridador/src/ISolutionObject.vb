@@ -29,6 +29,8 @@ Friend Interface ISolutionObject
 
   ReadOnly Property Suppressable As Boolean
 
+  Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+
   ReadOnly Property CanBeActive As Boolean
 
   Function DoesItNeedToRefreshManager() As Boolean

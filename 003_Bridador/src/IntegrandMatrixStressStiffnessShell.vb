@@ -24,11 +24,11 @@ Class IntegrandMatrixStressStiffnessShell
 
         ' The membrane matrix is divided by thickness to give stresses. Value multiplies those
         ' stresses by Thickness again to get force resultants.
-        MembraneQ = stiff.MembraneMatrix.times(1.0 / thisElement.Material.CalcThickNess)
-        Thickness = thisElement.Material.CalcThickNess
-        ThermalExpansionU = thisElement.Material(MaterialProp.ThermalExpansionCoeff)
+        MembraneQ = stiff.MembraneMatrix.times(1.0 / thisElement.Material.CalcProp(MaterialProp.Thickness))
+        Thickness = thisElement.Material.CalcProp(MaterialProp.Thickness)
+        ThermalExpansionU = thisElement.Material.Prop(MaterialProp.ThermalExpansionCoeff)
         ' Both directions use the same coefficient, so the thermal strain is isotropic.
-        ThermalExpansionV = thisElement.Material(MaterialProp.ThermalExpansionCoeff)
+        ThermalExpansionV = thisElement.Material.Prop(MaterialProp.ThermalExpansionCoeff)
 
     End Sub
 
@@ -49,7 +49,7 @@ Class IntegrandMatrixStressStiffnessShell
         Dim StressMembrane(3) As Double
         ' Strain and stress arrays start at index 1. Index 3 is the shear term, placed
         ' off-diagonal in TempMemb.
-        MembraneQ.MatrixVectorMultiply3x3(StrainMembrane(1), StrainMembrane(2), StrainMembrane(3), StressMembrane(1), StressMembrane(2), StressMembrane(3))
+        MembraneQ.TimesVector(StrainMembrane(1), StrainMembrane(2), StrainMembrane(3), StressMembrane(1), StressMembrane(2), StressMembrane(3))
 
         Dim TempMemb As New LittleMatrix(2, 2)
         TempMemb(1, 1) = StressMembrane(1) * Thickness

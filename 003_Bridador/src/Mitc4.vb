@@ -416,13 +416,13 @@ Class Mitc4
     'Eq. (7.1.1-10)
     ''' <summary>Ring/frusta cones are not supported.</summary>
     Private Function Thickness(ByVal r As Double, ByVal s As Double) As Double
-        Dim tNode = Me.ThisElement.Material.CalcThickNess
+        Dim tNode = Me.ThisElement.Material.CalcProp(MaterialProp.Thickness)
         Return tNode
     End Function
 
     ''' <summary>Local node is 1, 2, ...</summary>
     Private Function Thickness(ByVal localNode As Integer) As Double
-        Dim tNode = Me.ThisElement.Material.CalcThickNess
+        Dim tNode = Me.ThisElement.Material.CalcProp(MaterialProp.Thickness)
         Return tNode
     End Function
 
@@ -481,10 +481,10 @@ Class Mitc4
 
         'Transformation from local Cartesian basis to global Cartesian.
         Dim cbb = CartesianLocalBasis(r, s, t) 'Usually z is in t direction.
-        Dim gCartesianLocal = LittleMatrix.TransformationMatrix(cbb(1), cbb(2), cbb(3)) 'Read down row, then next column.
+        Dim gCartesianLocal = LittleMatrix.FromColumnVectors(cbb(1), cbb(2), cbb(3)) 'Read down row, then next column.
         'Transformation from shell basis to global basis.
         Dim shellBasis = OrientationBasis(r, s)
-        Dim GlbToShell = LittleMatrix.TransformationMatrix(shellBasis(1), shellBasis(2), shellBasis(3))
+        Dim GlbToShell = LittleMatrix.FromColumnVectors(shellBasis(1), shellBasis(2), shellBasis(3))
         Dim d1 As New LittleMatrix(3, 3)
         ' Combines the local Cartesian frame with the shell orientation frame so that d1·d·d1^T
         ' expresses the strain in shell axes.
@@ -509,7 +509,7 @@ Class Mitc4
         ' Only isotropic materials give a matrix here. Otherwise this is Nothing.
         Dim stressDincl = ElasticityMatrix()
         Dim result As Double()
-        result = stressDincl.Matrix.MatrixVectorMultiply(shellStress)
+        result = stressDincl.Matrix.TimesVector(shellStress)
 
         Return result
     End Function
@@ -587,7 +587,7 @@ Class Mitc4
         Next
 
         Dim b = StrainDisplacementMatrix(r, s, t)
-        Return b.MatrixVectorMultiply(solution)
+        Return b.TimesVector(solution)
     End Function
 
 End Class

@@ -99,7 +99,7 @@ Friend Class NodePropertyCollection
             Dim type As String = thisLoad.TypeName()
             Dim value As Double = thisLoad.Value
 
-            If fileFormatVersion = LimlFormatVersion.v7 Then
+            If fileFormatVersion = LimlFormatVersion.LisaV7 Then
                 If thisLoad.Type = PointLoad.PointLoadType.Temperature Then
                     If mightHaveThermalStrain Then
                         type = "temperaturets"

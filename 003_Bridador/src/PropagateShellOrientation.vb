@@ -38,7 +38,7 @@ Class PropagateShellOrientation
 						neighbor = neighborG
 					End If
 				Next
-				If Not neighbor.isNothing Then
+				If neighbor <> New AFace() Then
 					If elements.ContainsKey(neighbor.elemID) Then
 						' DefaultWay doubles as the not-yet-visited mark. SetOrientation switches
 						' each neighbour to VectorU, so every element is oriented at most once and
@@ -84,8 +84,7 @@ Class PropagateShellOrientation
 		If CommonUtilities.isNaNOrInfinity(phi) Then
 			phi = 0
 		End If
-		Dim elementTransformations = Bridador.ElementMatrices.OrientationTransformMatrixShell(startElement, False)
-		Dim startU = elementTransformations.ColumnVector(1)
+		Dim startU = ElementMatrices.ShellUAxis(normal1.Normalized(), startElement.PerElementOrientation, startElement.Shape, startElement.GetAllCoordinates())
 
 		nextElement.OrientationWay = OrientationType.VectorU
 		Dim newOrientation = startU.RotateAxisAngle(crossNormals, phi)

@@ -1836,7 +1836,7 @@ Friend Class RadiossWriter
             ' One /GRAV is written per axis, each with its own function of that axis's
             ' acceleration.
             For Each dim0 As AxisType In CommonCode.AllAxes
-                Dim funct As Integer = TimeFunct(model, spGrav.ForcePerMassLoadVector.Item(dim0))
+                Dim funct As Integer = TimeFunct(model, spGrav.ForcePerMassLoadVector.Component(dim0))
                 Dim block As StarterBlock
                 Dim partId As Integer = GetOptionId()
                 block = New StarterBlock("/GRAV", partId.ToString)

@@ -48,9 +48,8 @@ Friend Class SelectFacesByAngle
       'to an element, which is a bit hacky, but we only need the starting element id.
       Dim startElementId As Integer
       For Each elemId In NewElemIdsToOriginalFaces.Keys
-         ' This is a reference comparison, so startFace must be the same AFace instance given at
-         ' construction; an equal but distinct object is not found.
-         If NewElemIdsToOriginalFaces(elemId) Is startFace Then
+         ' AFace compares by element and face id, so any face equal to startFace is found.
+         If NewElemIdsToOriginalFaces(elemId) = startFace Then
             startElementId = elemId
          End If
       Next

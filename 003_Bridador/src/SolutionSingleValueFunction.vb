@@ -174,7 +174,7 @@ Friend MustInherit Class SolutionSingleValueFunction
     ''' These items cannot be suppressed. The getter returns False for the current configuration
     ''' only; the all-configurations query and the setter always throw.
     ''' </summary>
-    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean Implements ISolutionObject.Suppressed
         Get
             If allConfigurations Then
                 Throw New Exception("E199678")

@@ -19,7 +19,7 @@ Friend Class SolverMessages
     ''' This object is never suppressed. Setting the property throws, and reading it for all
     ''' configurations throws.
     ''' </summary>
-    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean Implements ISolutionObject.Suppressed
         Get
             If allConfigurations Then Throw New Exception("E559678")
             Return False

@@ -15,7 +15,7 @@ Class StepUser
 
         ' Collect all instances explicitly referred to by other instances.
         Dim isReferenced As Dictionary(Of String, Integer) = New Dictionary(Of String, Integer)
-        For Each foundName In DataSection.InstanceReferences
+        For Each foundName In DataSection.EntityInstances.Values.SelectMany(Function(entity) entity.ChildInstanceReferences())
             isReferenced(foundName) = 0
         Next
         ' find all the instances waiting to be included
@@ -81,7 +81,7 @@ Class StepUser
                 result.Append(tabs + DataSection.ToP21StringOneInstance(instance))
                 ' Excluded instances are not expanded, so anything reachable only through them
                 ' appears nowhere in the output.
-                ReferencesRecursive(DataSection.EntityInstances(instance).InstanceReferences, result, depth + 1)
+                ReferencesRecursive(DataSection.EntityInstances(instance).ChildInstanceReferences(), result, depth + 1)
             End If
         Next
     End Sub

@@ -556,19 +556,19 @@ Friend Class StressLinearization
         Dim Stress As Vector6
         With fieldVariables
             For i As Integer = 1 To .NumberOfPoints
-                Stress.XX = .Item(FieldVariableType.StressXX, i)
-                Stress.YY = .Item(FieldVariableType.StressYY, i)
-                Stress.ZZ = .Item(FieldVariableType.StressZZ, i)
-                Stress.XY = .Item(FieldVariableType.StressXY, i)
-                Stress.YZ = .Item(FieldVariableType.StressYZ, i)
-                Stress.ZX = .Item(FieldVariableType.StressZX, i)
+                Stress.XX = .Value(FieldVariableType.StressXX, i)
+                Stress.YY = .Value(FieldVariableType.StressYY, i)
+                Stress.ZZ = .Value(FieldVariableType.StressZZ, i)
+                Stress.XY = .Value(FieldVariableType.StressXY, i)
+                Stress.YZ = .Value(FieldVariableType.StressYZ, i)
+                Stress.ZX = .Value(FieldVariableType.StressZX, i)
                 Dim s1, s2, s3 As Double
                 SolutionVariableCollection.PrincipalStress3D(Stress, s1, s2, s3)
-                .Item(FieldVariableType.StressPrincipal1, i) = s1
-                .Item(FieldVariableType.StressPrincipal2, i) = s2
-                .Item(FieldVariableType.StressPrincipal3, i) = s3
-                .Item(FieldVariableType.StressVonMises, i) = SolutionVariableCollection.VonMisesEquivalentStress(Stress)
-                .Item(FieldVariableType.StressTresca, i) = SolutionVariableCollection.TrescaStress(s1, s2, s3)
+                .Value(FieldVariableType.StressPrincipal1, i) = s1
+                .Value(FieldVariableType.StressPrincipal2, i) = s2
+                .Value(FieldVariableType.StressPrincipal3, i) = s3
+                .Value(FieldVariableType.StressVonMises, i) = SolutionVariableCollection.VonMisesEquivalentStress(Stress)
+                .Value(FieldVariableType.StressTresca, i) = SolutionVariableCollection.TrescaStress(s1, s2, s3)
             Next
         End With
 

@@ -38,7 +38,7 @@ Class StressLinearizationForModel
     End Enum
 
     Private SuppressedStates As ConfigurationSuppressStates
-    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean Implements ISolutionObject.Suppressed
         Get
             ' Reading across all configurations is rejected; only the setter supports
             ' allConfigurations.

@@ -72,7 +72,7 @@ Class Table
 
     End Function
 
-    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean Implements ISolutionObject.Suppressed
 
         Get
             ' Suppression across all configurations has no single value to return, so reading it

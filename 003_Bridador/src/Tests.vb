@@ -29,7 +29,7 @@ Friend Class Tests
                 ' in each configuration and leaves these objects as they were.
                 Dim references As New List(Of ModelData)
                 Dim configurationNames As New List(Of String)
-                For Each configuration In CommonCode.Project.Configurations.Configurations
+                For Each configuration As ConfigurationClass In CommonCode.Project.Configurations.Configurations
                     configurationNames.Add(configuration.Name)
                     references.Add(configuration.SolutionModel)
                 Next
@@ -39,7 +39,7 @@ Friend Class Tests
                 For i As Integer = 0 To configurationNames.Count - 1
                     Dim leadingText As String = shortName & " " & configurationNames(i) & vbTab
                     Dim trial As ModelData = Nothing
-                    For Each configuration In CommonCode.Project.Configurations.Configurations
+                    For Each configuration As ConfigurationClass In CommonCode.Project.Configurations.Configurations
                         If configuration.Name = configurationNames(i) Then trial = configuration.SolutionModel
                     Next
                     Dim differences As String = Nothing

@@ -29,7 +29,7 @@ Friend Class TitleBlock
     Private Sub New()
     End Sub
 
-    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean
+    Public Property Suppressed(Optional allConfigurations As Boolean = False) As Boolean Implements ISolutionObject.Suppressed
         Get
             If allConfigurations Then Throw New Exception("E559679")
             Return SuppressedStates.Suppressed

@@ -288,7 +288,7 @@ Partial Friend Class frmSolver
 
                 ' Each axis stays hidden until a curve that uses it gets its first point.
                 pane.YAxis.IsVisible = False
-                pane.YAxis.Type = AxisType.Log
+                pane.YAxis.Type = ZedGraph.AxisType.Log
                 pane.YAxis.MinorTic.IsAllTics = False
                 pane.YAxis.Scale.MinAuto = True
                 pane.YAxis.Scale.MaxAuto = True
@@ -302,7 +302,7 @@ Partial Friend Class frmSolver
 
                 pane.Y2Axis.IsVisible = False
                 pane.Y2Axis.MinorTic.IsAllTics = False
-                pane.Y2Axis.Type = AxisType.Log
+                pane.Y2Axis.Type = ZedGraph.AxisType.Log
                 pane.Y2Axis.Scale.MinAuto = False
                 ' The log axis starts just below 1, so a count of one changed contact still shows
                 ' above the bottom.
