@@ -434,14 +434,14 @@ Partial Class ModelData
         ' an empty array.
         AllNodeIds = New Integer(NumNodes() - 1) {}
         For NodeID = 1 To NumNodes()
-            AllNodeIds(NodeID - 1) = NodeID
+            AllNodeIds.SetValue(NodeID, NodeID - 1)
         Next
     End Function
 
     Public Function AllElementIds() As Integer()
         AllElementIds = New Integer(NumElements() - 1) {}
         For ElemID = 1 To NumElements()
-            AllElementIds(ElemID - 1) = ElemID
+            AllElementIds.SetValue(ElemID, ElemID - 1)
         Next
     End Function
 

@@ -3,6 +3,7 @@
 ''' mistakes with a message. Run under Xvfb: the dialogs are real WinForms windows, answered by a
 ''' timer while their modal loop runs.
 ''' </summary>
+<Collection("Program")>
 Public Class DialogTests
 
     ''' <summary>A project whose modeler model holds one unit tetrahedron, with a view to refresh.</summary>

@@ -2,6 +2,7 @@
 ''' Reading and writing model files through the program's own open and save code, and a CalculiX
 ''' solve of a model the program writes.
 ''' </summary>
+<Collection("Program")>
 Public Class FileFormatTests
 
     ' Steel beam along X, 1 m long with a 0.1 m square section, made of hex8 elements.

@@ -5,6 +5,7 @@ Imports SlimDX.Direct3D9
 ''' What the 3D view computes around the renderer: picking a node for a known camera, the colours
 ''' of the contour scale, and the face octree.
 ''' </summary>
+<Collection("Program")>
 Public Class GraphicsTests
 
     ''' <summary>

@@ -2,6 +2,7 @@
 ''' The main window's menus reach their commands, user settings persist, and the options dialog
 ''' writes what it shows. Run under Xvfb: the forms are real WinForms windows.
 ''' </summary>
+<Collection("Program")>
 Public Class MainWindowTests
 
     ''' <summary>

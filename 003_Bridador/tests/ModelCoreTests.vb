@@ -2,6 +2,7 @@
 ''' The model core built the way the program builds it: nodes, elements, a material and a load,
 ''' then faces and volumes, material names, undo/redo and the reduction of constraints.
 ''' </summary>
+<Collection("Program")>
 Public Class ModelCoreTests
 
     ''' <summary>A project whose modeler model holds one unit tetrahedron with a steel material.</summary>

@@ -2,6 +2,7 @@
 ''' The native maths libraries (libmecwayd.so and libmecwayh.so from stubs/) through the program's
 ''' own wrappers: MathDll, EquationsUnsymmetric and CurvedShellDll.
 ''' </summary>
+<Collection("Program")>
 Public Class NativeMathTests
 
     ''' <summary>

@@ -2,6 +2,7 @@
 ''' The internal solver through ModelData.Solve, called as frmSolver calls it, on small block
 ''' models of hex8 elements built through the scripting API.
 ''' </summary>
+<Collection("Program")>
 Public Class SolverTests
 
     ' Steel beam along X, 1 m long with a 0.1 m square section.
