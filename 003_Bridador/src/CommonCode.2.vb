@@ -98,6 +98,9 @@ Module CommonCode
                 'Reattach console for display
                 If Environment.OSVersion.Platform = PlatformID.Win32NT Then AttachConsole(-1)
                 Console.Out.WriteLine("")
+                ' The main window stays hidden, but UIState.ShowForm runs the solver window on its
+                ' thread through its handle, so the handle is made here.
+                Dim mainWindowHandle As IntPtr = frmMain.Handle
                 ' Commands are case-insensitive. An unknown command only prints "Finished".
                 Dim command As String = Trim(args(1)).ToLower
                 If command = "solve" Then 'Opens models and solves them
@@ -277,6 +280,8 @@ Module CommonCode
                     End If
                 Catch pex As ArgumentException
                     'Occurs if no process with the id is running
+                Catch iex As InvalidOperationException
+                    'Occurs if the process has exited by the time its name is read
                 End Try
                 If Not RunningBridador Then
                     For Each File As String In System.IO.Directory.GetFiles(Dir)

@@ -261,7 +261,7 @@ Friend Class ElementMatrices
         Dim conductivityX As Double, conductivityY As Double, conductivityZ As Double
         Dim dof As PointLoad.PointLoadType
         Select Case analysisType
-            Case AnalysisTypeType.HeatTransferSteady3DThenStructuralStatic, AnalysisTypeType.ThermalTransient3D
+            Case AnalysisTypeType.ThermalSteady3D, AnalysisTypeType.ThermalTransient3D
                 conductivityX = material.CalcThermalConductivityU(aveElementTemperature)
                 conductivityY = material.CalcThermalConductivityV(aveElementTemperature)
                 conductivityZ = material.CalcThermalConductivityW(aveElementTemperature)

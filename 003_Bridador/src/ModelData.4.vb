@@ -12,7 +12,7 @@ Partial Class ModelData
     Public ManagerNodeExpanded As Boolean
     Private ColoredLinesDone As Boolean
     Private Exploder As ExplodedView
-    Public ClusterExpander As NodeClusterExpander
+    Public ClusterExpander As New NodeClusterExpander(Me)
 
 #Region "Picking"
     Public Function PickFacesByShape(displayInfo As ViewSettings, X1 As Single, Y1 As Single, X2 As Single, Y2 As Single, isCircle As Boolean, allowInternalFaces As Boolean) As FaceSelection

@@ -17,15 +17,16 @@ Partial Friend Class ModelData
     ''' results can't be read.
     ''' </summary>
     Public Sub New()
-        Me.New(True)
+        Me.New(False)
     End Sub
 
     ''' <summary>
-    ''' An empty model without configurations: a solution model (results in double precision) or,
-    ''' with forPostPro False, a scratch model for readers and meshers.
+    ''' An empty solution model without configurations, its results held in single precision when
+    ''' singlePrecision is True and in double when False, e.g. the results read from a .frd file;
+    ''' also a scratch model for meshers.
     ''' </summary>
-    Public Sub New(forPostPro As Boolean)
-        MyBase.New(CType(Nothing, IConfigurationCollection), forPostPro, Nothing)
+    Public Sub New(singlePrecision As Boolean)
+        Me.New(singlePrecision, False)
     End Sub
 
     ''' <summary>
@@ -110,9 +111,11 @@ Partial Friend Class ModelData
     End Property
 
     ''' <summary>
-    ''' Sets every Z coordinate to 0 and tells whether any was not 0.
+    ''' For 2D and axisymmetric analyses, which need the model in the XY plane: sets every Z
+    ''' coordinate to 0 and tells whether any was not 0. A 3D model is left as it is.
     ''' </summary>
     Public Function ZeroZ() As Boolean
+        If Is3D() Then Return False
         Dim anyNonZero As Boolean = False
         For nodeId = 1 To NumNodes
             If Mesh.Z(nodeId) <> 0 Then

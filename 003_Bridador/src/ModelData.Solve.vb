@@ -18,6 +18,9 @@ Partial Friend Class ModelData
 
         Dim solved As Boolean = False
         Try
+            ' The result collections of this fresh solution copy learn the element size before
+            ' the first mode or element value is stored, as the external runners' readers do.
+            SetMaxElementNodes()
             Dim wanted As IList(Of FieldVariableType) = solutionObjects.MacrosForSolverToGenerate(Me)
             Dim poses As List(Of ElementPose) = ElementPoses()
 

@@ -49,6 +49,7 @@ Partial Class frmMain
         Me.SplitContainer1 = New System.Windows.Forms.SplitContainer()
         Me.splitOutlineAndProgress = New System.Windows.Forms.SplitContainer()
         Me.tvManager = New CodersLab.Windows.Controls.TreeView()
+        Me.tvManagerImages = New System.Windows.Forms.ImageList(Me.components)
         Me.lblSolverStatus = New System.Windows.Forms.Label()
         Me.cmdSolverCancel = New System.Windows.Forms.Button()
         Me.cmdOutputMessages = New System.Windows.Forms.Button()
@@ -1761,10 +1762,18 @@ Partial Class frmMain
         Me.tvManager.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.tvManager.Dock = System.Windows.Forms.DockStyle.Fill
         Me.tvManager.HideSelection = False
+        Me.tvManager.ImageList = Me.tvManagerImages
         Me.tvManager.Location = New System.Drawing.Point(0, 0)
         Me.tvManager.Name = "tvManager"
         Me.tvManager.Size = New System.Drawing.Size(240, 503)
         Me.tvManager.TabIndex = 0
+        '
+        'tvManagerImages
+        '
+        Me.tvManagerImages.ColorDepth = System.Windows.Forms.ColorDepth.Depth32Bit
+        Me.tvManagerImages.ImageSize = New System.Drawing.Size(16, 16)
+        Me.tvManagerImages.TransparentColor = System.Drawing.Color.Transparent
+        Me.tvManagerImages.Images.AddRange(ManagerTreeImages(Me.tvManagerImages.ImageSize))
         '
         'lblSolverStatus
         '

@@ -114,6 +114,7 @@ Partial Friend Class frmMain
     Friend WithEvents lblMouseCoordinates As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
     Friend WithEvents tvManager As CodersLab.Windows.Controls.TreeView
+    Friend WithEvents tvManagerImages As System.Windows.Forms.ImageList
     Friend WithEvents spltGraphicAndTime As System.Windows.Forms.SplitContainer
     Friend WithEvents pnlRender As System.Windows.Forms.Panel
     Friend WithEvents cmdExitOpenCracks As System.Windows.Forms.Button

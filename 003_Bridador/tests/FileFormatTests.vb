@@ -22,13 +22,16 @@ Public Class FileFormatTests
 
     ''' <summary>
     ''' A cantilever of nx × 2 × 2 hex8 elements in a new project: steel, fixed at x = 0 and loaded
-    ''' with 1 kN down at x = L. Returns the node ids indexed (i, j, k).
+    ''' with 1 kN down at x = L. Returns the node ids indexed (i, j, k). A fixed support holds
+    ''' picked nodes only where they have rotational DOFs, so the solid is held by its end faces
+    ''' (hex8 face 6: nodes 4, 1, 5, 8).
     ''' </summary>
     Private Shared Function Cantilever(nx As Integer) As Integer(,,)
         Global.Bridador.CommonCode.Project = New ProjectClass
         Dim model = Global.Bridador.CommonCode.Project.ModelerModel
         model.AnalysisType = AnalysisTypeType.Static3D
         Dim n(nx, 2, 2) As Integer
+        Dim rootFaces As FaceSelection = model.NamedSelections.AddFaceSelection("root")
         For k = 0 To 2
             For j = 0 To 2
                 For i = 0 To nx
@@ -39,8 +42,9 @@ Public Class FileFormatTests
         For k = 0 To 1
             For j = 0 To 1
                 For i = 0 To nx - 1
-                    model.AddElement(ShapeType.HEX8, n(i, j, k), n(i + 1, j, k), n(i + 1, j + 1, k), n(i, j + 1, k),
+                    Dim id As Integer = model.AddElement(ShapeType.HEX8, n(i, j, k), n(i + 1, j, k), n(i + 1, j + 1, k), n(i, j + 1, k),
                                      n(i, j, k + 1), n(i + 1, j, k + 1), n(i + 1, j + 1, k + 1), n(i, j + 1, k + 1))
+                    If i = 0 Then model.NamedSelections.AddFace(rootFaces, New AFace(id, 6))
                 Next
             Next
         Next
@@ -50,15 +54,13 @@ Public Class FileFormatTests
         steel.Prop(MaterialProp.PoissonRatio) = 0.3
         model.Components.Material(0) = steel
 
-        Dim root = model.NamedSelections.AddNodeSelection("root")
         Dim tip = model.NamedSelections.AddNodeSelection("tip")
         For j = 0 To 2
             For k = 0 To 2
-                model.NamedSelections.AddNode(model, root, n(0, j, k))
                 model.NamedSelections.AddNode(model, tip, n(nx, j, k))
             Next
         Next
-        model.SelectionProperties.Add(New spFixedSupport(root, model.Configurations))
+        model.SelectionProperties.Add(New spFixedSupport(rootFaces, model.Configurations))
         model.SelectionProperties.Add(New spForce(tip, New VectorDouble(0, 0, -1000), model.Configurations))
         Return n
     End Function
@@ -124,6 +126,20 @@ Public Class FileFormatTests
     End Sub
 
     ''' <summary>
+    ''' A CalculiX results file of a unit cube stretched by 0.1 along Z (E = 1000, ν = 0) opens as
+    ''' the project's solution.
+    ''' </summary>
+    <Fact>
+    Public Sub FrdFileOpensAsTheSolution()
+        Dim solution As ModelData = New ProjectClass(DataFile("cube.frd"), True, Meters()).ActiveSolutionModel
+
+        Assert.Equal(8, solution.NumNodes)
+        Dim results As SolutionVariableCollection = solution.FieldVariableGroup.ActiveFieldVariables
+        Assert.Equal(0.1, results.NodeValue(FieldVariableType.DisplacementZ, 7), 6)
+        Assert.Equal(100.0, results.NodeValue(FieldVariableType.StressZZ, 7), 1)
+    End Sub
+
+    ''' <summary>
     ''' CalculiX solves the cantilever as the program writes it, and the .frd results read back give
     ''' the beam-theory tip deflection P·L³/(3·E·I) = 0.2 mm within 5 %.
     ''' </summary>
@@ -136,7 +152,8 @@ Public Class FileFormatTests
         File.Delete(Path.Combine(directory, "cantilever.frd"))
 
         Using ccx As New Process
-            ccx.StartInfo.FileName = Global.Bridador.My.Settings.CCXSolverPath
+            ' The solver path as the program ships it: other tests change the user's setting.
+            ccx.StartInfo.FileName = CStr(Global.Bridador.My.Settings.Properties("CCXSolverPath").DefaultValue)
             ccx.StartInfo.Arguments = "cantilever"
             ccx.StartInfo.WorkingDirectory = directory
             ccx.StartInfo.UseShellExecute = False

@@ -21,6 +21,32 @@ Public Class MainWindowTests
     End Function
 
     <Fact>
+    Public Sub GuiStartReachesTheMainWindowLoad()
+        ' As Sub Main starts the GUI after Init: the default model, NewProject, then the main
+        ' window (its default instance) shown, with errors of the message loop recorded.
+        Dim errors As New List(Of Exception)
+        Dim recordError As Threading.ThreadExceptionEventHandler = Sub(sender, e) errors.Add(e.Exception)
+        AddHandler Application.ThreadException, recordError
+        Try
+            Global.Bridador.CommonCode.ResetProjectToDefault()
+            Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+            Dim loaded = False
+            AddHandler main.Load, Sub() loaded = True
+            main.NewProject()
+            main.Show()
+            Application.DoEvents()
+            main.Hide()
+
+            Assert.Empty(errors)
+            Assert.True(loaded)
+            ' The outline tree shows the default model.
+            Assert.NotEmpty(main.tvManager.Nodes)
+        Finally
+            RemoveHandler Application.ThreadException, recordError
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub FileOpenAsksForAFileOfTheSupportedTypes()
         Using main As New frmMain
             Assert.Contains(CType(main.mnuOpen, ToolStripItem), main.mnuFile.DropDownItems.Cast(Of ToolStripItem)())

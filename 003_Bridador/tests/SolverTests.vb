@@ -12,6 +12,9 @@ Public Class SolverTests
     Private Const Side As Double = 0.1
     Private Const SecondMoment As Double = Side ^ 4 / 12
 
+    ''' <summary>The elements of the last block at its i = 0 end.</summary>
+    Private Shared RootElements As New List(Of Integer)
+
     ''' <summary>Node ids of a block of nx × ny × nz hex8 elements, indexed (i, j, k) along X, Y, Z.</summary>
     Private Shared Function Block(mw As Api.Application, nx As Integer, ny As Integer, nz As Integer) As Integer(,,)
         Dim model = Global.Bridador.CommonCode.Project.ModelerModel
@@ -23,11 +26,13 @@ Public Class SolverTests
                 Next
             Next
         Next
+        RootElements.Clear()
         For k = 0 To nz - 1
             For j = 0 To ny - 1
                 For i = 0 To nx - 1
-                    mw.new_element("hex8", {n(i, j, k), n(i + 1, j, k), n(i + 1, j + 1, k), n(i, j + 1, k),
+                    Dim id As Integer = mw.new_element("hex8", {n(i, j, k), n(i + 1, j, k), n(i + 1, j + 1, k), n(i, j + 1, k),
                                             n(i, j, k + 1), n(i + 1, j, k + 1), n(i + 1, j + 1, k + 1), n(i, j + 1, k + 1)})
+                    If i = 0 Then RootElements.Add(id)
                 Next
             Next
         Next
@@ -62,6 +67,18 @@ Public Class SolverTests
         Return Global.Bridador.CommonCode.Project.ModelerModel.NamedSelections.GetByName(selection)
     End Function
 
+    ''' <summary>
+    ''' The faces at the i = 0 end (hex8 face 6: nodes 4, 1, 5, 8). A fixed support holds picked
+    ''' nodes only where they have rotational DOFs, so solids are held by their faces.
+    ''' </summary>
+    Private Shared Function RootFaceSelection(mw As Api.Application) As INamedSelection
+        Dim selection As String = mw.new_face_selection("root")
+        For Each id In RootElements
+            mw.add_to_named_selection(selection, New Api.FaceId(id, 6))
+        Next
+        Return Global.Bridador.CommonCode.Project.ModelerModel.NamedSelections.GetByName(selection)
+    End Function
+
     Private Shared Sub AddProperty(p As ISelectionProperty)
         Global.Bridador.CommonCode.Project.ModelerModel.SelectionProperties.Add(p)
     End Sub
@@ -88,7 +105,7 @@ Public Class SolverTests
     Public Sub CantileverTipDeflectionMatchesBeamTheory()
         Dim nodes As Integer(,,) = Nothing
         Dim mw = NewModel(AnalysisTypeType.Static3D, 10, nodes)
-        AddProperty(New spFixedSupport(EndSelection(mw, nodes, 0, "root"), Configurations()))
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
         AddProperty(New spForce(EndSelection(mw, nodes, 10, "tip"), New VectorDouble(0, 0, -1000), Configurations()))
 
         Dim messages As New List(Of String), solved As Boolean
@@ -108,7 +125,7 @@ Public Class SolverTests
         Dim nodes As Integer(,,) = Nothing
         Dim mw = NewModel(AnalysisTypeType.Eigen3D, 10, nodes)
         Global.Bridador.CommonCode.Project.ModelerModel.NumberOfModes = 3
-        AddProperty(New spFixedSupport(EndSelection(mw, nodes, 0, "root"), Configurations()))
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
 
         Dim messages As New List(Of String), solved As Boolean
         Dim solution = Solve(messages, solved)

@@ -26,6 +26,7 @@
 
 #include <stdlib.h>
 #include <string.h>
+#include <math.h>
 #include <cblas.h>
 #include <lapacke.h>
 #include <cholmod.h>
@@ -36,6 +37,10 @@
 #define ERROR_OTHER (-1)
 #define ERROR_MEMORY (-2)
 #define ERROR_ZERO_PIVOT (-4)
+#define ERROR_NOT_POSDEF 1 /* internal: not positive definite, factored by LU */
+
+/* A pivot below this fraction of its diagonal entry counts as zero. */
+#define ZERO_PIVOT_RATIO 1e-10
 
 typedef struct {
     double re, im;
@@ -105,6 +110,30 @@ typedef struct {
 } SymSolver;
 
 /*
+ * Reads the pivots D(k) of a simplicial LDL' factor against the diagonal of A, as a pivoting
+ * direct solver does: a pivot that is zero next to its own diagonal entry (the dof depends on
+ * the others, e.g. a rigid-body motion) is a zero pivot; a negative one means A is not
+ * positive definite and is factored by LU instead.
+ */
+static int SymPivots(cholmod_factor *factor, int n, const int *ia, const int *ja, const double *a)
+{
+    const int *lp = factor->p, *perm = factor->Perm;
+    const double *lx = factor->x;
+    int k, q, negative = 0;
+
+    for (k = 0; k < n; k++) {
+        int row = perm ? perm[k] : k;
+        double pivot = lx[lp[k]], diagonal = 0.0;
+        for (q = ia[row] - 1; q < ia[row + 1] - 1; q++) {
+            if (ja[q] - 1 == row) diagonal = a[q];
+        }
+        if (fabs(pivot) <= ZERO_PIVOT_RATIO * fabs(diagonal)) return ERROR_ZERO_PIVOT;
+        if (pivot < 0) negative = 1;
+    }
+    return negative ? ERROR_NOT_POSDEF : ERROR_OK;
+}
+
+/*
  * Factors the symmetric matrix given by its upper triangle in 1-based CSR.
  * Read column by column, that is the lower triangle in CSC, which CHOLMOD takes as is.
  */
@@ -127,10 +156,16 @@ static int SymFactor(SymSolver *solver, int n, const int *ia, const int *ja, con
         ((double *)matrix->x)[k] = a[k];
     }
 
+    /* Simplicial LDL': its pivots D(k) are read below. */
+    solver->common.supernodal = CHOLMOD_SIMPLICIAL;
     solver->factor = cholmod_analyze(matrix, &solver->common);
     if (solver->factor) cholmod_factorize(matrix, solver->factor, &solver->common);
     cholmod_free_sparse(&matrix, &solver->common);
-    if (solver->common.status == CHOLMOD_OK && solver->factor) return ERROR_OK;
+    if (solver->common.status == CHOLMOD_OK && solver->factor) {
+        result = SymPivots(solver->factor, n, ia, ja, a);
+        if (result != ERROR_NOT_POSDEF) return result;
+        solver->common.status = CHOLMOD_NOT_POSDEF;
+    }
     if (solver->factor) cholmod_free_factor(&solver->factor, &solver->common);
     if (solver->common.status != CHOLMOD_NOT_POSDEF) {
         return solver->common.status == CHOLMOD_OUT_OF_MEMORY ? ERROR_MEMORY : ERROR_OTHER;
