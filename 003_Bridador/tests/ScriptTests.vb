@@ -2,6 +2,7 @@
 ''' The "script" command-line mode of Sub Main: Bridador.exe runs as its own process, opens the
 ''' model, runs the Python script through the program's API and exits.
 ''' </summary>
+<Collection("Program")>
 Public Class ScriptTests
 
     ''' <summary>
