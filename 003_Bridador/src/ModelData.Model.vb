@@ -31,11 +31,12 @@ Partial Friend Class ModelData
 
     ''' <summary>
     ''' An empty model without configurations. Unless forPreProcessing, it is a solution model
-    ''' whose results are held in single precision when singlePrecision is True, double when it is
-    ''' False, and double (the default) when it is Nothing, e.g. unknown before the file says.
+    ''' whose results are held in double precision when doublePrecision is True (a results element
+    ''' with precision="double", as the configuration reader passes it), single when it is False,
+    ''' and double (the default) when it is Nothing, e.g. unknown before the file says.
     ''' </summary>
-    Public Sub New(singlePrecision As Boolean?, forPreProcessing As Boolean)
-        MyBase.New(CType(Nothing, IConfigurationCollection), Not forPreProcessing, If(forPreProcessing OrElse Not singlePrecision.HasValue, CType(Nothing, Boolean?), CType(Not singlePrecision.Value, Boolean?)))
+    Public Sub New(doublePrecision As Boolean?, forPreProcessing As Boolean)
+        MyBase.New(CType(Nothing, IConfigurationCollection), Not forPreProcessing, If(forPreProcessing, CType(Nothing, Boolean?), doublePrecision))
     End Sub
 
     ''' <summary>

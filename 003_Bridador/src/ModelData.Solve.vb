@@ -86,6 +86,9 @@ Partial Friend Class ModelData
         End Try
 
         If solved Then
+            ' The extremes are part of a solution: the "save after solve" files that frmSolver
+            ' writes next carry them, and the result comparison of the testcases run scales by them.
+            GenerateMaxAndMin()
             solutionObjects.DoSaveOnSolve(userPathify, Me, Sub(message As String) progress.AddMessage(message), configurationName)
         ElseIf Not progress.Cancelled Then
             progress.AddMessage("Failed")

@@ -25,11 +25,12 @@ Friend Class Tests
                     Continue For
                 End If
 
-                ' The saved solutions are kept before solving; the solver puts a new solution model
-                ' in each configuration and leaves these objects as they were.
+                ' The saved solutions come from a second reading of the file: the solver clears the
+                ' solution model of the configuration it solves before it puts the new one there.
+                Dim referenceProject As ProjectClass = CommonCode.OpenAFile(fileName, False, True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), True)
                 Dim references As New List(Of ModelData)
                 Dim configurationNames As New List(Of String)
-                For Each configuration As ConfigurationClass In CommonCode.Project.Configurations.Configurations
+                For Each configuration As ConfigurationClass In referenceProject.Configurations.Configurations
                     configurationNames.Add(configuration.Name)
                     references.Add(configuration.SolutionModel)
                 Next
@@ -55,6 +56,7 @@ Friend Class Tests
                         report.AppendLine(differences)
                     End If
                 Next
+                referenceProject.Dispose()
                 Console.Out.WriteLine(" done")
             Catch ex As Exception
                 report.AppendLine(shortName & vbTab & "ERROR: " & ex.Message)
