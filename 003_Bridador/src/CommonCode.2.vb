@@ -26,6 +26,9 @@ Module CommonCode
 
     Public SlimDXDevice As SlimDX.Direct3D9.Device
     Public GraphicsWindow As IntPtr
+    ' The default instance frmMain is one per thread; other threads reach the running main window
+    ' through this, set where Sub Main makes it.
+    Public MainWindow As frmMain
     Private _GraphicsWidth, _GraphicsHeight As Integer
 
     Const MaxFileReadErrors As Integer = 5
@@ -101,6 +104,7 @@ Module CommonCode
                 ' The main window stays hidden, but UIState.ShowForm runs the solver window on its
                 ' thread through its handle, so the handle is made here.
                 Dim mainWindowHandle As IntPtr = frmMain.Handle
+                MainWindow = frmMain
                 ' Commands are case-insensitive. An unknown command only prints "Finished".
                 Dim command As String = Trim(args(1)).ToLower
                 If command = "solve" Then 'Opens models and solves them
@@ -165,6 +169,7 @@ Module CommonCode
                     ' A failed open falls back to the default model.
                     ResetProjectToDefault()
                 End If
+                MainWindow = frmMain
                 frmMain.NewProject()
                 Application.Run(frmMain)
             End If
@@ -922,7 +927,7 @@ Module CommonCode
         Dim workaroundResult As MsgBoxResult
         ' Invoke is synchronous, so a background thread blocks until the box is dismissed. The
         ' result is copied back through the closure.
-        frmMain.Invoke(Sub()
+        Call If(MainWindow, frmMain).Invoke(Sub()
                            workaroundResult = MsgBox(prompt, buttons, title)
                        End Sub)
         Return workaroundResult

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Eight-node curved shell on a QUAD8 element, in the natural coordinates of CurvedShell4 (−1..1,
-''' corners at nodes 1, 3, 5 and 7). In-layer and transverse shear strains are interpolated
-''' directly, integrated with the 3×3 rule.
+''' corners at nodes 1, 3, 5 and 7), integrated with the 3×3 rule. In-layer and transverse shear
+''' strains use the MITC8 tying of the native helper.
 ''' </summary>
 Class CurvedShell8
     Inherits CurvedShell
@@ -23,12 +23,33 @@ Class CurvedShell8
 
         Dim B As New LittleMatrix(StrainOrder, DofsPerNode * ThisElement.Etype)
 
+        Dim gaussR = {0, -1, 1, 1, -1}, gaussS = {0, -1, -1, 1, 1}, a = 1 / Math.Sqrt(3)
         If terms And StrainTerms.InLayer Then
-            B = CovariantStrainDirectInterpolation(r, s, t, 1, 4)
+            If UseNative Then
+                ' Cartesian strains at the 2×2 points 1 to 4; the edge midpoints 5 to 8 each add their
+                ' part of the assumed field.
+                Dim eGlobal(4) As LittleMatrix
+                For k = 1 To 4
+                    eGlobal(k) = NativeShell.Mitc8Points1to4(a * gaussR(k), a * gaussS(k), t, UniformEffectiveThickness())
+                Next
+                For k = 5 To 8
+                    CurvedShellDll.AddMatrixTimesScalar(B, NativeShell.Mitc8Points5to8(k, eGlobal, r, s, t, UniformEffectiveThickness()), 1)
+                Next
+            Else
+                B = CovariantStrainDirectInterpolation(r, s, t, 1, 4)
+            End If
         End If
 
         If terms And StrainTerms.Shear Then
-            Dim shear As LittleMatrix = CovariantStrainDirectInterpolation(r, s, t, 5, 6)
+            Dim shear As LittleMatrix
+            If UseNative Then
+                ' e_rt tied at (±a, ±1) and its mean, e_st at (±1, ±a) and its mean.
+                Dim tyingR = {0, -a, a, -a, a}, tyingS = {0.0, -1, -1, 1, 1}
+                shear = NativeShell.Mitc8StrainDisplacementShear(tyingR, tyingS, 6, 3, UniformEffectiveThickness(), Mitc8ShearFunctions(r, s))
+                CurvedShellDll.AddMatrixTimesScalar(shear, NativeShell.Mitc8StrainDisplacementShear(tyingS, tyingR, 5, 3, UniformEffectiveThickness(), Mitc8ShearFunctions(s, r)), 1)
+            Else
+                shear = CovariantStrainDirectInterpolation(r, s, t, 5, 6)
+            End If
             For i = 1 To DofsPerNode * ThisElement.Etype
                 B(5, i) = shear(5, i)
                 B(6, i) = shear(6, i)
@@ -38,6 +59,21 @@ Class CurvedShell8
         B = TransformContravariantToLocalAndDoubleShear(B, r, s, t)
 
         Return B
+    End Function
+
+    ''' <summary>
+    ''' Interpolation functions 1 to 5 of the MITC8 e_rt field (span of 1, r, s, rs and s²): 1 to 4
+    ''' for the tying points (−a, −1), (a, −1), (−a, 1) and (a, 1), 5 for the element mean. The e_st
+    ''' field takes them with r and s exchanged.
+    ''' </summary>
+    Private Shared Function Mitc8ShearFunctions(r As Double, s As Double) As Double()
+        Dim h(5) As Double
+        Dim signR = {0, -1, 1, -1, 1}, signS = {0, -1, -1, 1, 1}
+        For k = 1 To 4
+            h(k) = 3 / 8 * (s * s - 1 / 3) + signS(k) * s / 4 + signR(k) * r * (1 + signS(k) * s) * Math.Sqrt(3) / 4
+        Next
+        h(5) = 3 / 2 * (1 - s * s)
+        Return h
     End Function
 #End Region
 

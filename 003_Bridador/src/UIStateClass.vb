@@ -177,7 +177,7 @@ Class UIStateClass
     Public Function ShowForm(ByVal formToShow As Form, Optional ByVal modal As Boolean = True, Optional ByVal preferredLocation As Point? = Nothing) As DialogResult
         ' Invoke runs the placement and display on the main form's thread, so this may be called
         ' from other threads. The result is cast back from the Object that Invoke returns.
-        Return CType(frmMain.Invoke(Function() ShowForm3(formToShow, modal, preferredLocation)), DialogResult)
+        Return CType(If(MainWindow, frmMain).Invoke(Function() ShowForm3(formToShow, modal, preferredLocation)), DialogResult)
     End Function
 
     Private Function ShowForm3(ByVal formToShow As Form, ByVal modal As Boolean, Optional ByVal preferredLocation As Point? = Nothing) As DialogResult

@@ -554,7 +554,7 @@ Partial Friend Class frmMain
 
         Project.SaveForUndo()
 
-        subElementList = Project.ModelerModel.NamedSelections.Current
+        subElementList = Project.ModelerModel.NamedSelections.Current.ToElementSelection(Project.ModelerModel)
 
         ' With nothing in the current selection, every element is refined. Element numbers run
         ' from 1 to NumElements.

@@ -118,6 +118,57 @@ Public Class SolverTests
     End Sub
 
     ''' <summary>
+    ''' 1 N down along the free edge of a 1 m × 0.1 m × 2 mm steel strip (ν = 0) of two QUAD8
+    ''' shells clamped at x = 0: beam theory gives P·L³/(3·E·I) = 25 mm. With the strains tied
+    ''' (MITC8) the shells stay within 2 %; interpolated directly they lock in shear (−6 %).
+    ''' </summary>
+    <Fact>
+    Public Sub Quad8ShellCantileverTipDeflectionMatchesBeamTheory()
+        Const nx As Integer = 2, thickness As Double = 0.002
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Global.Bridador.CommonCode.Project.ModelerModel.AnalysisType = AnalysisTypeType.Static3D
+        Dim mw As New Api.Application(True)
+        ' Nodes on a (2·nx + 1) × 3 grid, without the element centres.
+        Dim n(2 * nx, 2) As Integer
+        For i = 0 To 2 * nx
+            For j = 0 To 2
+                If i Mod 2 = 0 Or j <> 1 Then n(i, j) = Global.Bridador.CommonCode.Project.ModelerModel.AddNode(i * Length / (2 * nx), j * Side / 2, 0)
+            Next
+        Next
+        Dim first As Integer = mw.new_element("quad8", {n(0, 0), n(1, 0), n(2, 0), n(2, 1), n(2, 2), n(1, 2), n(0, 2), n(0, 1)})
+        For i = 2 To 2 * nx - 2 Step 2
+            mw.new_element("quad8", {n(i, 0), n(i + 1, 0), n(i + 2, 0), n(i + 2, 1), n(i + 2, 2), n(i + 1, 2), n(i, 2), n(i, 1)})
+        Next
+        Dim steel As String = mw.new_material("steel")
+        mw.set_material_type(steel, "mechanical", "isotropic")
+        mw.set_material_property(steel, "youngsmodulus", YoungsModulus)
+        mw.set_material_property(steel, "poissonratio", 0.0)
+        mw.set_material_type(steel, "geometric", "plate")
+        mw.set_material_property(steel, "thickness", thickness)
+        mw.set_material(mw.components()(0), steel)
+        ' The first element's face 4 is its edge at x = 0 (a fixed support holds shells by faces).
+        Dim root As String = mw.new_face_selection("root"), tip As String = mw.new_node_selection("tip")
+        mw.add_to_named_selection(root, New Api.FaceId(first, 4))
+        For j = 0 To 2
+            mw.add_to_named_selection(tip, n(2 * nx, j))
+        Next
+        Dim selections = Global.Bridador.CommonCode.Project.ModelerModel.NamedSelections
+        AddProperty(New spFixedSupport(selections.GetByName(root), Configurations()))
+        AddProperty(New spForce(selections.GetByName(tip), New VectorDouble(0, 0, -1), Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim expected As Double = -1 * Length ^ 3 / (3 * YoungsModulus * Side * thickness ^ 3 / 12)
+        Dim deflection As Double = 0
+        For j = 0 To 2
+            deflection += solution.FieldVariables.NodeValue(FieldVariableType.DisplacementZ, n(2 * nx, j)) / 3
+        Next
+        Assert.InRange(deflection / expected, 0.98, 1.02)
+    End Sub
+
+    ''' <summary>
     ''' First bending mode of the free cantilever: (1.875² / 2π)·√(E·I / (ρ·A·L⁴)) ≈ 81.5 Hz.
     ''' </summary>
     <Fact>

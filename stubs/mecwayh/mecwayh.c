@@ -4,14 +4,16 @@
  * The original library is not available. This is a small replacement, built as
  * libmecwayh.so, which Mono finds beside Bridador.exe for Declare ... Lib "mecwayh.dll".
  * It holds the entry points CurvedShellDll.vb has callers for (CurvedShell.vb,
- * LittleMatrix.vb, IncompatibleHex8.vb, CurvedShell6.vb); each computes what its managed
- * twin computes, or for MITC6a, which has none, the standard scheme:
+ * LittleMatrix.vb, IncompatibleHex8.vb, CurvedShell6.vb, CurvedShell8.vb); each computes what its
+ * managed twin computes, or for MITC6a and MITC8, which have none, the standard scheme:
  *   Shell_Create, Shell_Delete                 keep a shell's node coordinates and directors
  *   MidsurfaceNormal                           CurvedShell.MidsurfaceNormal
  *   CovariantBasis                             CurvedShell.CovariantBasis
  *   CovariantStrainDirectInterpolation         CurvedShell.CovariantStrainDirectInterpolation
  *   TransformStrainDisplacementAndDoubleShear  CurvedShell.TransformStrainDisplacementAndDoubleShear
  *   StrainDisplacementShearMitc6a              transverse shear rows of CurvedShell6 (MITC6a tying)
+ *   Mitc8Points1to4, Mitc8Points5to8           in-layer tying of CurvedShell8 (MITC8)
+ *   Mitc8ShearPoints, Mitc8StrainDisplacementShear  transverse shear tying of CurvedShell8 (MITC8)
  *   AddMatrixTimesScalar                       M += s O
  *   BTDB6                                      K += s B^T D B (CurvedShell.StiffnessMatrix)
  *
@@ -293,6 +295,182 @@ void StrainDisplacementShearMitc6a(void *value, double r, double s, double h, do
 
         AT(result, 6, 6, col) = a1 + b1 * r + c1 * s + s * (d * r + e * s);
         AT(result, 6, 5, col) = a2 + b2 * r + c2 * s - r * (d * r + e * s);
+    }
+}
+
+/* Contravariant basis gu[i] with gu[i] . g[j] = delta_ij. */
+static void Contravariant(double g[3][3], double gu[3][3])
+{
+    int i, k;
+    double volume;
+
+    for (i = 0; i < 3; i++) {
+        const double *a = g[(i + 1) % 3], *b = g[(i + 2) % 3];
+        gu[i][0] = a[1] * b[2] - a[2] * b[1];
+        gu[i][1] = a[2] * b[0] - a[0] * b[2];
+        gu[i][2] = a[0] * b[1] - a[1] * b[0];
+    }
+    volume = g[0][0] * gu[0][0] + g[0][1] * gu[0][1] + g[0][2] * gu[0][2];
+    for (i = 0; i < 3; i++) {
+        for (k = 0; k < 3; k++) gu[i][k] /= volume;
+    }
+}
+
+/*
+ * MITC8 in-layer strains (rows 11, 22, 12). Tying points 1-4 are the 2 x 2 Gauss points
+ * (-a,-a), (a,-a), (a,a), (-a,a), a = 1/sqrt 3; points 5-8 are the edge midpoints (0,-1),
+ * (1,0), (0,1), (-1,0). The base field is the Cartesian in-layer strain bilinear through points
+ * 1-4, in the covariant basis where it is wanted (e_rs is this alone). e_rr gains c (s^2 - 1/3)
+ * and e_ss c (r^2 - 1/3), c fixed by the mean of the direct value at points 5 and 7 (6 and 8),
+ * so e_rr spans 1, r, s, rs, s^2 and e_ss 1, r, s, rs, r^2.
+ */
+static const double mitc8SignR[5] = {0, -1, 1, 1, -1};
+static const double mitc8SignS[5] = {0, -1, -1, 1, 1};
+
+/* Covariant in-layer components (11, 22, 12) at basis g of the Cartesian field bilinear
+ * through eGlobal[1..4] at (r, s), column col. */
+static void Mitc8Base(const double *const *eGlobal, double r, double s, double g[3][3], int col, double out[3])
+{
+    static const int pairA[3] = {1, 2, 1}, pairB[3] = {1, 2, 2};
+    const double root3 = sqrt(3.0);
+    double E[3][3];
+    int point, pair, i, j;
+
+    for (i = 1; i <= 3; i++) {
+        for (j = 1; j <= 3; j++) {
+            E[i - 1][j - 1] = 0.0;
+            for (point = 1; point <= 4; point++) {
+                double weight = 0.25 * (1 + mitc8SignR[point] * r * root3) * (1 + mitc8SignS[point] * s * root3);
+                E[i - 1][j - 1] += weight * AT(eGlobal[point], 6, Contract(i, j), col);
+            }
+        }
+    }
+    for (pair = 0; pair < 3; pair++) {
+        const double *ga = g[pairA[pair] - 1], *gb = g[pairB[pair] - 1];
+        out[pair] = 0.0;
+        for (i = 0; i < 3; i++) {
+            for (j = 0; j < 3; j++) out[pair] += ga[i] * E[i][j] * gb[j];
+        }
+    }
+}
+
+/* Mitc8Points1to4: the Cartesian in-layer strain tensor at (r, s, t) of the direct
+ * interpolation, rows xx, yy, zz, xy, yz, xz. */
+void Mitc8Points1to4(void *value, double r, double s, double t, double h, double *result)
+{
+    const Shell *shell = value;
+    int columns = 6 * shell->numNodes;
+    double B[36 * MAX_NODES], g[3][3], gu[3][3];
+    int col, i, j, a, b;
+
+    CovariantStrainDirectInterpolation(value, r, s, t, h, 1, 4, B);
+    Basis(shell, r, s, t, h, g);
+    Contravariant(g, gu);
+    for (i = 0; i < 6 * columns; i++) result[i] = 0.0;
+    for (col = 1; col <= columns; col++) {
+        for (i = 1; i <= 3; i++) {
+            for (j = i; j <= 3; j++) {
+                double sum = 0.0;
+                for (a = 1; a <= 2; a++) {
+                    for (b = 1; b <= 2; b++) {
+                        sum += AT(B, 6, Contract(a, b), col) * gu[a - 1][i - 1] * gu[b - 1][j - 1];
+                    }
+                }
+                AT(result, 6, Contract(i, j), col) = sum;
+            }
+        }
+    }
+}
+
+/*
+ * Mitc8Points5to8: what tying point samplingPoint (5-8) adds to the in-layer strains at
+ * (r, s, t), from eGlobal1..4 (Mitc8Points1to4 at points 1-4): a quarter of the base field, and
+ * for e_rr (points 5, 7) or e_ss (6, 8) 3/4 (s^2 - 1/3) or 3/4 (r^2 - 1/3) times the direct
+ * value less the base field at the point (same t). The four summed give the assumed field.
+ */
+void Mitc8Points5to8(void *value, int samplingPoint, const double *eGlobal1, const double *eGlobal2,
+                     const double *eGlobal3, const double *eGlobal4, double r, double s, double t,
+                     double h, double *result)
+{
+    static const double pointR[9] = {0, 0, 0, 0, 0, 0, 1, 0, -1};
+    static const double pointS[9] = {0, 0, 0, 0, 0, -1, 0, 1, 0};
+    const Shell *shell = value;
+    int columns = 6 * shell->numNodes;
+    const double *eGlobal[5] = {NULL, eGlobal1, eGlobal2, eGlobal3, eGlobal4};
+    int tiedRow = (samplingPoint % 2) ? 1 : 2;
+    double factor = 0.75 * ((tiedRow == 1 ? s * s : r * r) - 1.0 / 3);
+    double B[36 * MAX_NODES], g[3][3], gPoint[3][3], base[3], basePoint[3];
+    int col, i;
+
+    Basis(shell, r, s, t, h, g);
+    Basis(shell, pointR[samplingPoint], pointS[samplingPoint], t, h, gPoint);
+    CovariantStrainDirectInterpolation(value, pointR[samplingPoint], pointS[samplingPoint], t, h, tiedRow, tiedRow, B);
+    for (i = 0; i < 6 * columns; i++) result[i] = 0.0;
+    for (col = 1; col <= columns; col++) {
+        Mitc8Base(eGlobal, r, s, g, col, base);
+        Mitc8Base(eGlobal, pointR[samplingPoint], pointS[samplingPoint], gPoint, col, basePoint);
+        AT(result, 6, 1, col) = 0.25 * base[0];
+        AT(result, 6, 2, col) = 0.25 * base[1];
+        AT(result, 6, 4, col) = 0.25 * base[2];
+        AT(result, 6, tiedRow, col) += factor * (AT(B, 6, tiedRow, col) - basePoint[tiedRow - 1]);
+    }
+}
+
+/*
+ * MITC8 transverse shear. e_rt (row 6) lies in span {1, r, s, rs, s^2} and is tied to the
+ * direct interpolation (t = 0) at the two Gauss points of each edge s = -1 and s = 1 and by its
+ * mean over the element; e_st (row 5) likewise with r and s exchanged. pointR[1..4] and
+ * pointS[1..4] hold the four edge tying points.
+ *
+ * Mitc8ShearPoints: row strainComponent of tying value samplingPoint: 1-4 the direct value at
+ * (pointR, pointS) of that point, 5 the mean over the element by the index x index Gauss rule.
+ * The other rows stay zero.
+ */
+void Mitc8ShearPoints(void *value, int samplingPoint, const double *pointR, const double *pointS,
+                      int strainComponent, int index, double h, double *result)
+{
+    static const double gaussPoint[4][3] = {{0, 0, 0}, {0, 0, 0}, {-0.57735026918962576, 0.57735026918962576, 0},
+                                            {-0.7745966692414834, 0, 0.7745966692414834}};
+    static const double gaussWeight[4][3] = {{0, 0, 0}, {2, 0, 0}, {1, 1, 0},
+                                             {0.55555555555555556, 0.88888888888888889, 0.55555555555555556}};
+    const Shell *shell = value;
+    int columns = 6 * shell->numNodes;
+    double B[36 * MAX_NODES];
+    int col, i, j;
+
+    for (i = 0; i < 6 * columns; i++) result[i] = 0.0;
+    if (samplingPoint <= 4) {
+        CovariantStrainDirectInterpolation(value, pointR[samplingPoint], pointS[samplingPoint], 0.0, h,
+                                           strainComponent, strainComponent, B);
+        for (col = 1; col <= columns; col++) AT(result, 6, strainComponent, col) = AT(B, 6, strainComponent, col);
+        return;
+    }
+    for (i = 0; i < index; i++) {
+        for (j = 0; j < index; j++) {
+            double w = gaussWeight[index][i] * gaussWeight[index][j] / 4;
+            CovariantStrainDirectInterpolation(value, gaussPoint[index][i], gaussPoint[index][j], 0.0, h,
+                                               strainComponent, strainComponent, B);
+            for (col = 1; col <= columns; col++) AT(result, 6, strainComponent, col) += w * AT(B, 6, strainComponent, col);
+        }
+    }
+}
+
+/*
+ * Mitc8StrainDisplacementShear: row strainComponent of the assumed field, the sum over the five
+ * tying values of Mitc8ShearPoints times the interpolation functions hRT[1..5] at the point.
+ */
+void Mitc8StrainDisplacementShear(void *value, const double *pointR, const double *pointS,
+                                  int strainComponent, int index, double h, const double *hRT, double *result)
+{
+    const Shell *shell = value;
+    int columns = 6 * shell->numNodes;
+    double tied[36 * MAX_NODES];
+    int point, col, i;
+
+    for (i = 0; i < 6 * columns; i++) result[i] = 0.0;
+    for (point = 1; point <= 5; point++) {
+        Mitc8ShearPoints(value, point, pointR, pointS, strainComponent, index, h, tied);
+        for (col = 1; col <= columns; col++) AT(result, 6, strainComponent, col) += hRT[point] * AT(tied, 6, strainComponent, col);
     }
 }
 
