@@ -223,6 +223,9 @@ Friend Class ConfigurationCollection
             frmMain.TabEnterHandlers.Clear()
         Next
 
+        ' The focus leaves the pages first; a focused control removed with its page makes the
+        ' tab strip take the focus part-way through the clear.
+        tabStrip.Select()
         tabStrip.TabPages.Clear()
         frmMain.IsInitializing = False
         Dim active As TabPage

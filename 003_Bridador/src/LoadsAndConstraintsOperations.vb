@@ -15,7 +15,7 @@ Friend Class LoadsAndConstraintsOperations
 
     Function GetMenu() As ContextMenuStrip Implements IManagerNodeOperations.GetMenu
         Dim menu = frmMain.MakeContextMenu()
-        menu.Items.AddRange(Model.LoadsAndConstraintsMenu(False))
+        menu.Items.AddRange(Model.LoadsAndConstraintsMenu(True))
         Return menu
     End Function
 

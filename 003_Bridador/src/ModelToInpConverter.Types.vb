@@ -5,7 +5,7 @@ Partial Friend Class ModelToInpConverter
     ''' vectors. A and B are fields, so callers can round their components in place. Two transforms
     ''' with the same axes are equal, so they can share one *TRANSFORM block as a dictionary key.
     ''' </summary>
-    Public Class TransformAxes
+    Public Structure TransformAxes
         Public A As VectorDouble
         Public B As VectorDouble
 
@@ -28,8 +28,8 @@ Partial Friend Class ModelToInpConverter
         End Function
 
         Public Overrides Function Equals(obj As Object) As Boolean
-            Dim other = TryCast(obj, TransformAxes)
-            If other Is Nothing Then Return False
+            If Not TypeOf obj Is TransformAxes Then Return False
+            Dim other = DirectCast(obj, TransformAxes)
             Return A.X = other.A.X AndAlso A.Y = other.A.Y AndAlso A.Z = other.A.Z AndAlso
                 B.X = other.B.X AndAlso B.Y = other.B.Y AndAlso B.Z = other.B.Z
         End Function
@@ -38,7 +38,7 @@ Partial Friend Class ModelToInpConverter
             Return A.X.GetHashCode() Xor (A.Y.GetHashCode() << 3) Xor (A.Z.GetHashCode() << 7) Xor
                 (B.X.GetHashCode() << 11) Xor (B.Y.GetHashCode() << 17) Xor (B.Z.GetHashCode() << 23)
         End Function
-    End Class
+    End Structure
 
     ''' <summary>
     ''' One constrained DOF of one node, in the node's transformed axes. TimeTableIndex points into

@@ -112,4 +112,23 @@ Public Class MainWindowTests
         Assert.True(settings.SmoothContours)
     End Sub
 
+    <Fact>
+    Public Sub FileNewWithTheFocusInTheOutlineTree()
+        ' The outline tree sits in the configuration tab page that New rebuilds.
+        Global.Bridador.CommonCode.ResetProjectToDefault()
+        Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+        main.NewProject()
+        main.Show()
+        main.tvManager.Focus()
+        Application.DoEvents()
+        Global.Bridador.CommonCode.Project.SaveChanges = False
+
+        main.mnuNew.PerformClick()
+        Application.DoEvents()
+        main.Hide()
+
+        Assert.Equal(1, main.tabConfigurations.TabPages.Count)
+        Assert.True(main.tabConfigurations.TabPages(0).Contains(main.tvManager))
+    End Sub
+
 End Class
