@@ -49,7 +49,7 @@ Friend Class NodeRotationAngles
         If X = 0 And Y = 0 And Z = 0 Then Exit Sub
 
         Dim m As LittleMatrix = TransformMatrix()
-        m.MatrixVectorMultiply(vecX, vecY, vecZ)
+        m.TimesVector(vecX, vecY, vecZ)
     End Sub
 
 End Class

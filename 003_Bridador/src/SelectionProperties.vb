@@ -534,7 +534,7 @@ Class spPinnedSupport
 						Dim n As Integer = face.NodeId(i)
 						Dim prev As Double = 0
 						weight.TryGetValue(n, prev)
-						weight.Item(n) = prev + area.Item(i, 1)
+						weight.Item(n) = prev + area(i, 1)
 					Next
 				Next
 				Dim largestNode As Integer = 0

@@ -7,10 +7,10 @@ End Enum
 
 ''' <summary>
 ''' For solver code that is not given a SolverProgressWindow, such as ISelectionProperty.ApplyMatrices.
-''' The message goes to the trace listeners.
+''' The message goes to the program's debug log.
 ''' </summary>
 Friend Module SolverMsgModule
     Public Sub SolverMsg(type As SolverMsgTypes, message As String)
-        If type = SolverMsgTypes.Warning Then Trace.TraceWarning(message)
+        If type = SolverMsgTypes.Warning Then DebugLog.GetInstance.AppendLine(message, DebugLog.LogLevel.Warn)
     End Sub
 End Module
