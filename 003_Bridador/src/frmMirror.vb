@@ -27,39 +27,12 @@ Partial Friend Class frmMirror
             Return
         End If
         CommonCode.Project.SaveForUndo()
-        MirrorNodes(model, model.SelectedNodes(False, True), chkCopy.Checked, Normal(), PositionControl.NativeValueConstant)
+        ' The plane lies at the position on the normal axis.
+        Dim origin As New VectorDouble
+        origin(Normal()) = PositionControl.NativeValueConstant
+        MirrorAboutPlane(model, Normal(), model.SelectedNodes(False, True), origin, chkCopy.Checked, False)
         CommonCode.DefaultUnitSystem.SuggestUnits(PositionControl)
         CommonCode.WindowView.RefreshAll(False, True, Nothing, True)
-    End Sub
-
-    ''' <summary>
-    ''' Reflects each coordinate on the normal axis about the plane at position, then inverts every
-    ''' element whose nodes were all reflected.
-    ''' </summary>
-    Public Shared Sub MirrorNodes(model As ModelData, nodes As List(Of Integer), copy As Boolean, normal As AxisType, position As Double)
-        Dim selection As IEnumerable(Of Integer) = nodes
-        If copy Then selection = MeshTools.CopyMesh(model, nodes, Nothing)
-        Dim moved As New HashSet(Of Integer)(selection)
-        For Each nodeId In moved
-            Dim c = model.Mesh.Coordinates(nodeId)
-            Select Case normal
-                Case AxisType.X : c.X = 2 * position - c.X
-                Case AxisType.Y : c.Y = 2 * position - c.Y
-                Case AxisType.Z : c.Z = 2 * position - c.Z
-            End Select
-            model.Mesh.Coordinates(nodeId) = c
-        Next
-        For elemId = 1 To model.NumElements
-            Dim element = model.Element(elemId)
-            Dim allMoved = True
-            For localNode = 1 To element.Etype
-                If Not moved.Contains(element(localNode)) Then
-                    allMoved = False
-                    Exit For
-                End If
-            Next
-            If allMoved Then MeshTools.Invert(model, elemId)
-        Next
     End Sub
 
     Private Sub frmMirror_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
