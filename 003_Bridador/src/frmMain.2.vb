@@ -197,11 +197,23 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub mnuManual_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
-        System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\manual.pdf")
+        OpenWithDesktop(IO.Path.Combine(My.Application.Info.DirectoryPath, "manual.pdf"))
     End Sub
 
     Private Sub MnuManualSpanish_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles MnuManualSpanish.Click
-        System.Diagnostics.Process.Start(My.Application.Info.DirectoryPath & "\manual_spanish.pdf")
+        OpenWithDesktop(IO.Path.Combine(My.Application.Info.DirectoryPath, "manual_spanish.pdf"))
+    End Sub
+
+    ''' <summary>
+    ''' Hands a document to the desktop's program for its type. Mono passes no document on to the desktop
+    ''' itself, so outside Windows it goes to the desktop's opener, xdg-open.
+    ''' </summary>
+    Private Shared Sub OpenWithDesktop(fileName As String)
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+            System.Diagnostics.Process.Start(fileName)
+        Else
+            System.Diagnostics.Process.Start("xdg-open", """" & fileName & """")
+        End If
     End Sub
 
     Private Sub mnuOpen_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)

@@ -131,4 +131,51 @@ Public Class MainWindowTests
         Assert.True(main.tabConfigurations.TabPages(0).Contains(main.tvManager))
     End Sub
 
+    <Fact>
+    Public Sub HelpManualsGoToTheDesktopOpener()
+        ' A stand-in opener first on the PATH writes down each file it is handed.
+        Dim folder = Path.Combine(Path.GetTempPath(), "opener-" & Guid.NewGuid().ToString())
+        Directory.CreateDirectory(folder)
+        Dim handed = Path.Combine(folder, "handed.txt")
+        File.WriteAllText(Path.Combine(folder, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & handed & """" & vbLf)
+        Diagnostics.Process.Start("chmod", "+x " & Path.Combine(folder, "xdg-open")).WaitForExit()
+        Dim searchPath = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", folder & ":" & searchPath)
+        Try
+            Using main As New frmMain
+                main.mnuManual.PerformClick()
+                main.MnuManualSpanish.PerformClick()
+            End Using
+            Dim deadline = Date.Now.AddSeconds(10)
+            While (Not File.Exists(handed) OrElse File.ReadAllLines(handed).Length < 2) AndAlso Date.Now < deadline
+                Threading.Thread.Sleep(100)
+            End While
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+
+        Dim files = File.ReadAllLines(handed)
+        Assert.Equal({"manual.pdf", "manual_spanish.pdf"}, files.Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+        Assert.All(files, Sub(f) Assert.StartsWith("%PDF", File.ReadAllText(f)))
+        Directory.Delete(folder, True)
+    End Sub
+
+    <Fact>
+    Public Sub LicenceWindowShowsTheMathsLibrariesNotices()
+        Using licence As New FrmLicenseText
+            licence.Show()
+            Assert.Contains("UMFPACK", licence.TxtLicense.Text)
+            Assert.Contains("BSD 3-clause", licence.TxtLicense.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AboutShowsTheYearOfTheBuild()
+        Dim built = File.GetLastWriteTime(GetType(frmAbout).Assembly.Location)
+        Using about As New frmAbout
+            about.Show()
+            Assert.Contains(" " & built.Year & " ", about.Label1.Text)
+        End Using
+    End Sub
+
 End Class
