@@ -435,6 +435,11 @@ Partial Friend Class frmOptions
         My.Settings.RenvonixDirectory = ""
     End Sub
 
+    Private Sub CmdLinkRenvonix_Click(sender As Object, e As EventArgs) Handles CmdLinkRenvonix.Click
+        Dim FrmRenvonix As New FrmLinkRenvonix
+        FrmRenvonix.ShowDialog(Me)
+    End Sub
+
     ''' <summary>
     ''' The default meshing parameters of new CAD parts, edited in the CAD mesher dialog and kept
     ''' in the settings when it is closed with OK.

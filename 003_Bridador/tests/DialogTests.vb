@@ -150,4 +150,44 @@ Public Class DialogTests
             Assert.Equal(DialogResult.OK, dialog.DialogResult)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Installs the Renvonix stand-in (stubs/Renvonix, built with the solution) as its setup step does, but
+    ''' in a registry of this test run's own, not the machine's, and puts its cmd.exe on PATH. Returns
+    ''' its folder.
+    ''' </summary>
+    Friend Shared Function RenvonixStandIn() As String
+        Dim home = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/Renvonix/"))
+        If RenvonixRegistry Is Nothing Then
+            RenvonixRegistry = Path.Combine(Path.GetTempPath(), "BridadorRegistry" & Guid.NewGuid().ToString("N"))
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Directory.Delete(RenvonixRegistry, True)
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", RenvonixRegistry)
+            Environment.SetEnvironmentVariable("PATH", Path.Combine(home, "cmd") & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+            Using key = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("SOFTWARE\Renvonix, Inc.\Renvonix Design\28.0.0.0")
+                key.SetValue("HomeDirectory", home)
+            End Using
+        End If
+        Return home
+    End Function
+    Private Shared RenvonixRegistry As String
+
+    <Fact>
+    Public Sub OptionsLinkButtonLinksTheListedRenvonixInstallation()
+        Dim home = RenvonixStandIn()
+        Global.Bridador.My.Settings.RenvonixDirectory = ""
+        Dim listed As New List(Of String)
+        Dim timer = Answer(Of FrmLinkRenvonix)(Sub(link)
+                                                  listed.AddRange(link.CboRenvonixDirectory.Items.Cast(Of String)())
+                                                  link.CboRenvonixDirectory.Text = home
+                                                  link.cmdOK.PerformClick()
+                                              End Sub)
+        Using options As New frmOptions
+            options.Show()
+            options.tabOptionGroups.SelectedTab = options.TabRenvonix
+            options.CmdLinkRenvonix.PerformClick()
+        End Using
+        timer.Stop()
+        Assert.Contains(home, listed)
+        Assert.Equal(home, Global.Bridador.My.Settings.RenvonixDirectory)
+    End Sub
 End Class

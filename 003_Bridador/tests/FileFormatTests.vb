@@ -172,4 +172,14 @@ Public Class FileFormatTests
         Assert.InRange(results.NodeValue(FieldVariableType.DisplacementZ, nodes(10, 1, 1)) / expected, 0.95, 1.05)
     End Sub
 
+    <Fact>
+    Public Sub RenvonixAssemblyOpensWithItsPartsInPlace()
+        Global.Bridador.My.Settings.RenvonixDirectory = DialogTests.RenvonixStandIn()
+        Dim parts = New ProjectClass(DataFile("two.ad_asm"), True, Meters()).Geometry.CadGeometries()
+        Assert.Equal({"Box 1", "Box 2"}, parts.Select(Function(part) part.OccurrenceInfo.OccurrenceName))
+        ' The second box is moved 20 mm along x; the transform holds the translation in metres.
+        Assert.Equal(0.0, parts(0).OccurrenceInfo.Transform(4, 1), 9)
+        Assert.Equal(0.02, parts(1).OccurrenceInfo.Transform(4, 1), 9)
+    End Sub
+
 End Class
