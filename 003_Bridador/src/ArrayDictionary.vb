@@ -41,10 +41,10 @@ Friend Class ArrayDictionary(Of TValue)
     End Property
 
     ''' <summary>
-    ''' Throws when the key is already present, like Dictionary.Add.
+    ''' A key already present gets the new value: results are added again when they are
+    ''' generated again.
     ''' </summary>
     Public Sub Add(ByVal key As Integer, ByVal value As TValue)
-        If ContainsKey(key) Then Throw New ArgumentException("An item with the same key has already been added.")
         Me(key) = value
     End Sub
 

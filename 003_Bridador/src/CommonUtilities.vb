@@ -1000,14 +1000,14 @@ XmlConvert.IsXmlSurrogatePair(text(i + 1), c) Then
     End Function
 
     ''' <summary>
-    ''' Return a new axis chosen by advancing by nextAxis from axis. For 0 &lt; nextAxis &lt; 3. 
+    ''' Return a new axis chosen by advancing by nextAxis from axis. For 0 &lt;= nextAxis &lt; 3. 
     ''' For example if axis is AxisType.X and nextAxis = 2, returns AxisType.Z.
     ''' </summary>
     ''' <param name="axis"></param>
-    ''' <param name="nextAxis">1 for next axis, 2 for second next axis</param>
+    ''' <param name="nextAxis">0 for axis itself, 1 for next axis, 2 for second next axis</param>
     ''' <returns></returns>
     Function ChooseAxis(axis As AxisType, nextAxis As Integer) As AxisType
-        Debug.Assert(0 < nextAxis And nextAxis < 3)
+        Debug.Assert(0 <= nextAxis And nextAxis < 3)
         ' The arithmetic relies on X, Y and Z having the values 1, 2 and 3. It wraps round, so X
         ' with nextAxis 2 gives Z, and Z with nextAxis 1 gives X.
         Return ((axis - 1 + nextAxis) Mod 3) + 1

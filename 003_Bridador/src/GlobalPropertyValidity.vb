@@ -79,7 +79,9 @@ Friend NotInheritable Class GlobalPropertyValidity
                 Return VALID.NOTALLOWED
 
             Case PropID.EigenShiftPoint
-                If analysisType = AnalysisTypeType.Buckling3D Then Return VALID.USEFUL
+                ' The internal solver's buckling eigenvalues are found about the shift point, so
+                ' it needs one.
+                If analysisType = AnalysisTypeType.Buckling3D Then Return If(solver = SolverType.Internal, VALID.REQD, VALID.USEFUL)
                 Return VALID.NOTALLOWED
 
             Case PropID.ConvergenceTolerance

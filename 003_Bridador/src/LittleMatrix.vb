@@ -244,7 +244,9 @@ Friend Class LittleMatrix
 
     Public Function QR() As Double()
         Dim b(NumRows - 1) As Double
-        MathDll.QRDecompose(NumRows, NumColumns, Matrix1D, b)
+        ' The library overwrites the matrix it is given with the factors, so it gets a copy and
+        ' this matrix keeps its values.
+        MathDll.QRDecompose(NumRows, NumColumns, Clone().Matrix1D, b)
         Return b
     End Function
 

@@ -172,4 +172,24 @@ Public Class FileFormatTests
         Assert.InRange(results.NodeValue(FieldVariableType.DisplacementZ, nodes(10, 1, 1)) / expected, 0.95, 1.05)
     End Sub
 
+    ''' <summary>
+    ''' An initial displacement of 2 mm along X at the cantilever's tip is written to CalculiX as
+    ''' that value on DOF 1 of each tip node.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculixInitialDisplacementKeepsItsValue()
+        Dim nodes = Cantilever(2)
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.AnalysisType = AnalysisTypeType.DynResp3D
+        model.Solver = SolverType.CCX
+        model.InitialConditions.SelectionProperties.Add(New spDisplacement(model.NamedSelections.GetByName("tip"), New VectorDouble(1, 0, 0), 0.002, model.Configurations))
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_initial.inp")
+
+        WriteInp(fileName)
+
+        Dim lines As String() = File.ReadAllLines(fileName)
+        Assert.Contains("*INITIAL CONDITIONS,TYPE=DISPLACEMENT", lines)
+        Assert.Contains(nodes(2, 1, 1) & ",1,0.002", lines)
+    End Sub
+
 End Class

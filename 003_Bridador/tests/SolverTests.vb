@@ -223,4 +223,70 @@ Public Class SolverTests
         Assert.Contains(messages, Function(m) m IsNot Nothing AndAlso m.StartsWith("Error:") AndAlso m.Contains("underconstrained"))
         Assert.Equal("Failed", messages.Last())
     End Sub
+
+    ''' <summary>
+    ''' The internal solver finds buckling factors about the shift point, so a Buckling 3D model left at
+    ''' the default shift of zero reports it on its analysis node.
+    ''' </summary>
+    <Fact>
+    Public Sub BucklingWithZeroShiftPointReportsIt()
+        Dim nodes As Integer(,,) = Nothing
+        NewModel(AnalysisTypeType.Buckling3D, 2, nodes)
+        Dim project = Global.Bridador.CommonCode.Project
+
+        Dim analysis = project.ModelerModel.ManagerTreeNodes(project).OfType(Of ManagerCustomTreeNode).First(Function(n) n.Text.StartsWith("Analysis"))
+
+        Assert.Contains(analysis.ErrorMessages, Function(m) m.Severity = ErrorSeverity.Fatal AndAlso m.Message.StartsWith("Shift point is zero."))
+    End Sub
+
+    ''' <summary>
+    ''' A solution handed to the project as frmSolver hands it (which generates its field variables and
+    ''' extremes) fails no debug assertion, which would stall the program for minutes.
+    ''' </summary>
+    <Fact>
+    Public Sub DynamicResponseSolutionGeneratesItsResults()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.DynResp3D, 2, nodes)
+        Dim settings = Global.Bridador.CommonCode.Project.ModelerModel.TimeStepSettings
+        settings.TimePeriodWithUnit.NativeValue = 0.002
+        settings.RequestedTimeStepSize.NativeValue = 0.0005
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+        AddProperty(New spForce(EndSelection(mw, nodes, 2, "tip"), New VectorDouble(0, 0, -1000), Configurations()))
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim project = Global.Bridador.CommonCode.Project
+        Dim failures As New StringWriter, listener As New System.Diagnostics.TextWriterTraceListener(failures)
+        System.Diagnostics.Trace.Listeners.Add(listener)
+
+        Try
+            project(project.Configurations.Configurations(0), True) = solution
+        Finally
+            System.Diagnostics.Trace.Listeners.Remove(listener)
+        End Try
+
+        Assert.Equal("", failures.ToString())
+    End Sub
+
+    ''' <summary>
+    ''' An impedance at one end of a fluid column held at 0 Pa at the other makes the acoustic solve
+    ''' complex; its solution, with the pressure modulus, is handed to the project as frmSolver hands it.
+    ''' </summary>
+    <Fact>
+    Public Sub ComplexAcousticSolutionIsHandedToTheProject()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.HelmholtzAcoustic3D, 4, nodes)
+        Global.Bridador.CommonCode.Project.ModelerModel.NumberOfModes = 1
+        mw.set_material_property("steel", "speedofsound", 340.0)
+        AddProperty(New spFluidPressure(EndSelection(mw, nodes, 4, "open"), 0.0, Configurations()))
+        AddProperty(New spImpedance(RootFaceSelection(mw), 4080.0, 0.0, Configurations()))
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+        Assert.True(solved, String.Join(vbLf, messages))
+
+        Dim project = Global.Bridador.CommonCode.Project
+        project(project.Configurations.Configurations(0), True) = solution
+
+        Assert.Same(solution, project.Configurations.Configurations(0).SolutionModel)
+    End Sub
 End Class
