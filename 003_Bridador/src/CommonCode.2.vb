@@ -279,8 +279,10 @@ Module CommonCode
                 Dim RunningBridador As Boolean = False
                 Try
                     ' Unlike CleanUpOldTempFolders, a pid reused by some other program does not
-                    ' count as running here, so its autosaves are still offered.
-                    If (Process.GetProcessById(pid.Value).ProcessName.ToLower = "bridador") Then
+                    ' count as running here, so its autosaves are still offered. Under Mono another
+                    ' session's process bears the runtime's name, so there those names count too.
+                    Dim ProcessName As String = Process.GetProcessById(pid.Value).ProcessName.ToLower
+                    If ProcessName = "bridador" OrElse (Type.GetType("Mono.Runtime") IsNot Nothing AndAlso {"mono", "mono-sgen"}.Contains(ProcessName)) Then
                         RunningBridador = True
                     End If
                 Catch pex As ArgumentException
@@ -432,13 +434,13 @@ Module CommonCode
     End Function
 
     Private Function BuildTemporaryPath(parentFolder As String) As String
-        If Not parentFolder.EndsWith("\") Then parentFolder &= "\"
+        If Not parentFolder.EndsWith(System.IO.Path.DirectorySeparatorChar) Then parentFolder &= System.IO.Path.DirectorySeparatorChar
         Dim processId As Integer = Process.GetCurrentProcess().Id
         ' Gives "<parent>\Bridador<0..999999999>_<pid>\", for example
         ' "C:\Temp\Bridador123456789_4242\". ProcessIdFromTempDirectory reads the pid back from
-        ' the text after the last underscore. The trailing backslash lets callers append file
-        ' names directly.
-        Return parentFolder & TempFolderBaseName & Randomizer.Next(1000000000) & "_" & processId & "\"
+        ' the text after the last underscore. The trailing separator (the host's) lets callers
+        ' append file names directly.
+        Return parentFolder & TempFolderBaseName & Randomizer.Next(1000000000) & "_" & processId & System.IO.Path.DirectorySeparatorChar
     End Function
 
     Public Const ManagerCommentStart As String = "<"

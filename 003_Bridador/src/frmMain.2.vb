@@ -119,7 +119,8 @@ Partial Friend Class frmMain
         ' DeleteFile or the delete fails on a locked file.
         Dim myBitmap As New Bitmap(outfile)
         My.Computer.Clipboard.Clear()
-        My.Computer.Clipboard.SetImage(myBitmap)
+        ' The clipboard gets a copy: under Mono it keeps the image it is given, not its data.
+        My.Computer.Clipboard.SetImage(New Bitmap(myBitmap))
         myBitmap.Dispose()
         My.Computer.FileSystem.DeleteFile(outfile)
     End Sub
@@ -422,8 +423,9 @@ Partial Friend Class frmMain
             RefreshRecentFileList()
         End If
 
-        ' The lambda captures saveFileName after all the extension changes above.
-        SlowThread.Run(Sub(bgw As SlowThreadBgw) Project.SaveToFile(saveFileName, saveLimFormat, False, False, False, bgw), onExit, True)
+        ' The lambda captures saveFileName after all the extension changes above. Filter entry 9 is
+        ' the ANSYS command file, 6 the CCX input deck mesh only.
+        SlowThread.Run(Sub(bgw As SlowThreadBgw) Project.SaveToFile(saveFileName, saveLimFormat, SaveDialog.FilterIndex = 9, SaveDialog.FilterIndex = 6, False, bgw), onExit, True)
     End Sub
 
 

@@ -131,4 +131,106 @@ Public Class MainWindowTests
         Assert.True(main.tabConfigurations.TabPages(0).Contains(main.tvManager))
     End Sub
 
+    ''' <summary>The main window shown with the default model, as the GUI start leaves it.</summary>
+    Private Shared Function ShownMainWindow() As frmMain
+        Global.Bridador.CommonCode.ResetProjectToDefault()
+        Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+        Global.Bridador.CommonCode.MainWindow = main
+        main.NewProject()
+        main.Show()
+        Application.DoEvents()
+        Return main
+    End Function
+
+    Private Shared Function Walk(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Walk(c)))
+    End Function
+
+    ''' <summary>Edit → Copy image renders the view into the temp folder and copies it as an image.</summary>
+    <Fact>
+    Public Sub CopyImagePutsTheViewOnTheClipboard()
+        Dim main = ShownMainWindow()
+        Clipboard.Clear()
+        main.mnuCopy.PerformClick()
+        main.Hide()
+        Assert.True(Clipboard.ContainsImage())
+    End Sub
+
+    ''' <summary>
+    ''' File → Save as with the "ANSYS command file" entry writes the model's nodes and elements as
+    ''' commands; the file dialog is filled and the unit message box answered by a timer.
+    ''' </summary>
+    <Fact>
+    Public Sub SaveAsAnsysCommandFileWritesTheMesh()
+        Dim main = ShownMainWindow()
+        Global.Bridador.CommonCode.Project = New ProjectClass(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "cantilever.liml"), True, Nothing)
+        Dim fileName = Path.Combine(Path.GetTempPath(), "ansys-" & Guid.NewGuid().ToString("N") & ".txt")
+        Dim fill As New Timer With {.Interval = 200}
+        AddHandler fill.Tick, Sub()
+                                  For Each openForm In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso f IsNot main).ToList()
+                                      Dim combos = Walk(openForm).OfType(Of ComboBox)().ToList()
+                                      If combos.Count < 2 Then
+                                          openForm.Close()
+                                      Else
+                                          combos.First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDownList).SelectedIndex = 8
+                                          combos.First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
+                                          Walk(openForm).OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
+                                      End If
+                                  Next
+                              End Sub
+        fill.Start()
+        main.mnuSaveAs.PerformClick()
+        Dim waited = Stopwatch.StartNew()
+        While Not Global.Bridador.CommonCode.SlowThreadFinished.WaitOne(0) AndAlso waited.ElapsedMilliseconds < 30000
+            Application.DoEvents()
+        End While
+        fill.Stop()
+        main.Hide()
+
+        Dim lines = File.ReadAllLines(fileName)
+        Assert.Equal(20, lines.Count(Function(l) l.StartsWith("N,")))
+        Assert.Equal(4, lines.Count(Function(l) l.StartsWith("EN,")))
+    End Sub
+
+    ''' <summary>
+    ''' At the start, the autosave in the temp folder of a session that is still running (a second
+    ''' Bridador.exe, which Mono names after the runtime) is not offered for recovery.
+    ''' </summary>
+    <Fact>
+    Public Sub AutosaveOfARunningSessionIsNotOffered()
+        Dim parent = Path.Combine(Path.GetTempPath(), "BridadorTemp" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(parent)
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Bridador.exe") & """") With {.UseShellExecute = False}
+        start.EnvironmentVariables("TEMP") = parent
+        Dim commonCode = GetType(ProjectClass).Assembly.GetType("Bridador.CommonCode")
+        Dim parentField = commonCode.GetField("TempFolderParent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim ownParent = parentField.GetValue(Nothing)
+        Dim offered As New List(Of String)
+        Dim closer As New Timer With {.Interval = 200}
+        AddHandler closer.Tick, Sub()
+                                    For Each recovery In Application.OpenForms.OfType(Of frmAutoSaveRecovery)().Where(Function(f) f.Visible).ToList()
+                                        offered.Add(recovery.TxtFileList.Text)
+                                        recovery.Close()
+                                    Next
+                                End Sub
+        Using other = Process.Start(start)
+            Try
+                Dim waited = Stopwatch.StartNew()
+                While Directory.GetDirectories(parent).Length = 0 AndAlso waited.ElapsedMilliseconds < 30000
+                    Threading.Thread.Sleep(100)
+                End While
+                File.WriteAllText(Path.Combine(Directory.GetDirectories(parent)(0), "model" & Global.Bridador.CommonCode.AutoSaveExtension), "<liml version=""37"" />")
+                parentField.SetValue(Nothing, parent)
+                closer.Start()
+                commonCode.GetMethod("CheckForAutosaves", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+            Finally
+                closer.Stop()
+                parentField.SetValue(Nothing, ownParent)
+                other.Kill()
+            End Try
+        End Using
+        Directory.Delete(parent, True)
+        Assert.Empty(offered)
+    End Sub
+
 End Class
