@@ -19,8 +19,8 @@ Friend Class IntegrandMatrixMass
     Private IsAxi As Boolean
 
     ''' <summary>
-    ''' dimension is 3 for solids, 2 for planar elements (scaled by thicknessOrArea, or by 2π·x
-    ''' when isAxi) and 1 for lines (scaled by thicknessOrArea as the cross-section area).
+    ''' dimension is 3 for solids, 2 for planar elements (scaled by thicknessOrArea, or by x, per
+    ''' radian, when isAxi) and 1 for lines (scaled by thicknessOrArea as the cross-section area).
     ''' </summary>
     Public Sub New(thisElement As ElementWrapper, density As LocalPositionScalar, nodeCoordinates() As VectorDouble, dimension As Integer, thicknessOrArea As Double, isAxi As Boolean)
         Me.ThisElement = thisElement
@@ -43,12 +43,12 @@ Friend Class IntegrandMatrixMass
         Select Case Dimension
             Case 2
                 If IsAxi Then
-                    ' An axisymmetric element sweeps a full revolution of radius x.
+                    ' Per radian of revolution of radius x, as LoadableKuEqualsF keeps the loads.
                     Dim x As Double = 0
                     For nodeNo = 1 To ThisElement.Etype
                         x += shapeFunctions(nodeNo) * NodeCoordinates(nodeNo).X
                     Next
-                    factor *= 2 * Math.PI * x
+                    factor *= x
                 Else
                     factor *= ThicknessOrArea
                 End If

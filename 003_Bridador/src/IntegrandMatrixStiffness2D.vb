@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Integrand B^T D B for a plane or axisymmetric element stiffness matrix, dofsPerNode·Etype
-''' square. Plane elements are scaled by the thickness; axisymmetric ones by 2π·r, a full
-''' revolution.
+''' square. Plane elements are scaled by the thickness; axisymmetric ones by r, per
+''' radian of revolution as LoadableKuEqualsF keeps the loads.
 ''' </summary>
 Friend Class IntegrandMatrixStiffness2D
     Implements IIntegrandMatrix
@@ -41,7 +41,7 @@ Friend Class IntegrandMatrixStiffness2D
             Next
         Next
 
-        Dim factor As Double = If(IsAxi, 2 * Math.PI * radius, Thickness)
+        Dim factor As Double = If(IsAxi, radius, Thickness)
         Dim BTD As New LittleMatrix(size, numStrains)
         BTD.MatrixMatrixMultiply(B, Elasticity, factor, True, False)
         Dim out As New LittleMatrix(size, size)

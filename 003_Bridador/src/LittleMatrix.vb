@@ -244,7 +244,7 @@ Friend Class LittleMatrix
 
     Public Function QR() As Double()
         Dim b(NumRows - 1) As Double
-        MathDll.QRDecompose(NumRows, NumColumns, Matrix1D, b)
+        MathDll.QRDecompose(NumRows, NumColumns, Clone().Matrix1D, b)
         Return b
     End Function
 

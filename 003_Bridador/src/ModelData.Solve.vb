@@ -25,7 +25,7 @@ Partial Friend Class ModelData
             Dim poses As List(Of ElementPose) = ElementPoses()
 
             Select Case AnalysisType
-                Case AnalysisTypeType.Static2D, AnalysisTypeType.StaticAxi, AnalysisTypeType.Static3D, AnalysisTypeType.Nonlinear3D
+                Case AnalysisTypeType.Static2D, AnalysisTypeType.StaticAxi, AnalysisTypeType.Static3D
                     solved = SolverStatic.SolveStatic(Me, progress, Wants(wanted, FieldVariableType.DisplacementMag), Wants(wanted, FieldVariableType.RotationX),
                                                       Wants(wanted, FieldVariableType.ReactionForceMag), Wants(wanted, FieldVariableType.ReactionMomentMag),
                                                       Wants(wanted, FieldVariableType.ElectricPotential), Wants(wanted, FieldVariableType.Temperature),

@@ -298,6 +298,10 @@ Friend Class spFixedSupport
                         symbol = symbols(5)
                     Case PointLoad.PointLoadType.RotZ
                         symbol = symbols(6)
+                    Case Else
+                        ' A DOF that is no displacement or rotation (the temperature of a thermal
+                        ' model) is not held, as in ApplyRotatedConstraint, so it gets no symbol.
+                        Continue For
                 End Select
 
                 Dim vect = model.NodeCoordinatesDisplay(node.NodeId)

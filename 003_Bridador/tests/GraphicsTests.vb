@@ -102,4 +102,28 @@ Public Class GraphicsTests
         Return New OctreeGeometricThingFace(face, vertices, 6)
     End Function
 
+    ''' <summary>
+    ''' A fixed support left on a model switched to Thermal steady state holds no displacement or
+    ''' rotation there, so the view draws no symbol for it.
+    ''' </summary>
+    <Fact>
+    Public Sub FixedSupportInAThermalModelDrawsNoSymbol()
+        Global.Bridador.CommonCode.SlimDXDevice = New Device(New Direct3D(), 0, DeviceType.Hardware, IntPtr.Zero, CreateFlags.None, New PresentParameters With {.BackBufferWidth = 800, .BackBufferHeight = 600})
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Global.Bridador.CommonCode.SetGraphicsSize(800, 600, Global.Bridador.CommonCode.Project)
+        Dim display = Global.Bridador.CommonCode.Project.DisplayInfo
+        display.ZoomSet(0.01F)
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.AnalysisType = AnalysisTypeType.ThermalSteady3D
+        Dim mw As New Api.Application(True)
+        Dim id As Integer = mw.new_element("hex8", {model.AddNode(0, 0, 0), model.AddNode(1, 0, 0), model.AddNode(1, 1, 0), model.AddNode(0, 1, 0),
+                                                    model.AddNode(0, 0, 1), model.AddNode(1, 0, 1), model.AddNode(1, 1, 1), model.AddNode(0, 1, 1)})
+        Dim root As String = mw.new_face_selection("root")
+        mw.add_to_named_selection(root, New Api.FaceId(id, 6))
+        model.SelectionProperties.Add(New spFixedSupport(model.NamedSelections.GetByName(root), model.Configurations))
+
+        Dim buffers = model.DisplayCache.RotatableLoadsVertexBuffers(display, Global.Bridador.CommonCode.SlimDXDevice, True)
+
+        Assert.Equal(0, buffers.Single().NumberOfVertices)
+    End Sub
 End Class

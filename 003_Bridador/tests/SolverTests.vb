@@ -223,4 +223,106 @@ Public Class SolverTests
         Assert.Contains(messages, Function(m) m IsNot Nothing AndAlso m.StartsWith("Error:") AndAlso m.Contains("underconstrained"))
         Assert.Equal("Failed", messages.Last())
     End Sub
+
+    ''' <summary>
+    ''' A displacement constraint along (0.6, 0.8, 0) on the tip of the cantilever, pushed along −Y:
+    ''' the tip nodes keep 0.6·ux + 0.8·uy = 0 and still move.
+    ''' </summary>
+    <Fact>
+    Public Sub SlantedDisplacementConstraintHoldsItsDirection()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 2, nodes)
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+        Dim tip = EndSelection(mw, nodes, 2, "tip")
+        AddProperty(New spDisplacement(tip, New VectorDouble(0.6, 0.8, 0), 0, Configurations()))
+        AddProperty(New spForce(tip, New VectorDouble(0, -1000, 0), Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim ux As Double = solution.FieldVariables.NodeValue(FieldVariableType.DisplacementX, nodes(2, 1, 1))
+        Dim uy As Double = solution.FieldVariables.NodeValue(FieldVariableType.DisplacementY, nodes(2, 1, 1))
+        Assert.True(uy < -0.0000001, uy.ToString)
+        Assert.Equal(0, 0.6 * ux + 0.8 * uy, 12)
+    End Sub
+
+    ''' <summary>F·L/(E·π·(r₂²−r₁²)): 1 kN stretching the steel tube of AxisymmetricTube, 1.45e-8 m.</summary>
+    Private Const TubeStretch As Double = 1000 * Length / (YoungsModulus * Math.PI * (0.6 ^ 2 - 0.5 ^ 2))
+
+    ''' <summary>
+    ''' A steel tube r 0.5–0.6 m, 1 m long along Y, as one axisymmetric quad4 (ν = 0): its root
+    ''' edge fixed and 1 kN along the axis on its tip edge. Returns a tip node.
+    ''' </summary>
+    Private Shared Function AxisymmetricTube(analysisType As AnalysisTypeType) As Integer
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.AnalysisType = analysisType
+        Dim mw As New Api.Application(True)
+        Dim tip As Integer = model.AddNode(0.6, Length, 0)
+        Dim id As Integer = mw.new_element("quad4", {model.AddNode(0.5, 0, 0), model.AddNode(0.6, 0, 0), tip, model.AddNode(0.5, Length, 0)})
+        Dim steel As String = mw.new_material("steel")
+        mw.set_material_type(steel, "mechanical", "isotropic")
+        mw.set_material_property(steel, "youngsmodulus", YoungsModulus)
+        mw.set_material_property(steel, "poissonratio", 0.0)
+        mw.set_material_type(steel, "density", "simple")
+        mw.set_material_property(steel, "density", Density)
+        mw.set_material(mw.components()(0), steel)
+        Dim root As String = mw.new_face_selection("root"), top As String = mw.new_face_selection("top")
+        mw.add_to_named_selection(root, New Api.FaceId(id, 1))
+        mw.add_to_named_selection(top, New Api.FaceId(id, 3))
+        AddProperty(New spFixedSupport(model.NamedSelections.GetByName(root), Configurations()))
+        AddProperty(New spForce(model.NamedSelections.GetByName(top), New VectorDouble(0, 1000, 0), Configurations()))
+        Return tip
+    End Function
+
+    ''' <summary>The axisymmetric tube stretches as a rod: stiffness per radian, as the loads.</summary>
+    <Fact>
+    Public Sub AxisymmetricTubeStretchesAsARod()
+        Dim tip = AxisymmetricTube(AnalysisTypeType.StaticAxi)
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Assert.InRange(solution.FieldVariables.NodeValue(FieldVariableType.DisplacementY, tip) / TubeStretch, 0.99, 1.01)
+    End Sub
+
+    ''' <summary>
+    ''' Under the step load the one-element tube swings as TubeStretch·(1 − cos ωt) with
+    ''' ω² = 3·E/(ρ·L²) (consistent mass, per radian as the stiffness): half a period on, the tip
+    ''' is at twice the static stretch.
+    ''' </summary>
+    <Fact>
+    Public Sub AxisymmetricTubeSwingsToTwiceItsStretch()
+        Dim tip = AxisymmetricTube(AnalysisTypeType.DynRespAxi)
+        Dim halfPeriod As Double = Math.PI * Math.Sqrt(Density * Length ^ 2 / (3 * YoungsModulus))
+        Dim settings = Global.Bridador.CommonCode.Project.ModelerModel.TimeStepSettings
+        settings.RequestedTimeStepSize.NativeValue = halfPeriod / 50
+        settings.TimePeriodWithUnit.NativeValue = halfPeriod
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim last As Integer = solution.TimeSteps.NearistTimeStep(halfPeriod)
+        Assert.InRange(solution.TimeSteps(last, FieldVariableType.DisplacementY, tip) / (2 * TubeStretch), 0.98, 1.02)
+    End Sub
+
+    ''' <summary>
+    ''' Nonlinear static 3D is left to the external solvers (AnalysisTypeValidity): the internal
+    ''' solver says so and solves nothing.
+    ''' </summary>
+    <Fact>
+    Public Sub NonlinearStaticIsNotSolvedByTheInternalSolver()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Nonlinear3D, 1, nodes)
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Solve(messages, solved)
+
+        Assert.False(solved)
+        Assert.Contains("Error: Nonlinear static 3D is not solved by the internal solver.", messages)
+    End Sub
 End Class
