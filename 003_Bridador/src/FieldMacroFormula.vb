@@ -19,8 +19,11 @@ Friend Class FieldMacroFormula
         ' both must always be built from the same list.
         Dim vars = VariableList()
         ReDim VariableNames(vars.Count() - 1)
+        ' Every quantity a variable may have gets its unit of the default system, as a read file
+        ' gives them; the formula takes its inputs in these units.
         For i = 1 To vars.Count()
             VariableNames(i - 1) = vars(i - 1).Symbol
+            Units(vars(i - 1).QuantityId) = CommonCode.DefaultUnitSystem(vars(i - 1).QuantityId)
         Next
         ' Symbols must be unique; a repeated symbol would make formula variables ambiguous, so
         ' construction throws E118914 instead.

@@ -88,6 +88,9 @@ Partial Friend Class ModelData
         If solved Then
             ' The extremes are part of a solution: the "save after solve" files that frmSolver
             ' writes next carry them, and the result comparison of the testcases run scales by them.
+            ' The derived variables (magnitudes, von Mises) come first, so the outputs saved here
+            ' and their extremes hold them too.
+            GenerateAllFieldVariables(solutionObjects)
             GenerateMaxAndMin()
             solutionObjects.DoSaveOnSolve(userPathify, Me, Sub(message As String) progress.AddMessage(message), configurationName)
         ElseIf Not progress.Cancelled Then

@@ -28,6 +28,12 @@ Class StressLinearizationForModel
         {LinearizationType.Peak, "peak"},
         {LinearizationType.Total, "total"}
         }
+    Public Shared ReadOnly LinearizationDisplayNames As New Dictionary(Of LinearizationType, String) From {
+        {LinearizationType.Membrane, "Membrane"},
+        {LinearizationType.MembranePlusBending, "Membrane + bending"},
+        {LinearizationType.Peak, "Peak"},
+        {LinearizationType.Total, "Total"}
+        }
     Private StressUnit As UnitClass
 
     Enum LinearizationType
@@ -166,9 +172,28 @@ Class StressLinearizationForModel
         Return ViewChanges.Manager
     End Function
 
+    ''' <summary>
+    ''' Once the solution holds values, the stress along the line is linearized and each checked
+    ''' stress is listed under the node with its values at the two ends of the line, in the stress
+    ''' unit. An invalid line reports its error on the node instead.
+    ''' </summary>
     Function ManagerTreeNode(ByVal solutionModel As ModelData) As TreeNode Implements ISolutionObjectGlobal.ManagerTreeNode
         Dim out = New ManagerCustomTreeNode("Stress linearization", New SolutionObjectOperations(CommonCode.Project, Me), ImageIndex.StressLinearization, "")
         SelectionPropertyHelper.ShowSuppressState(out, Suppressed)
+        If Not Suppressed AndAlso Not solutionModel.FieldVariableGroup.ActiveFieldVariables.IsEmpty() Then
+            Dim sl As New StressLinearization(solutionModel, FirstPoint, LastPoint, IgnoreTBending, LocalYDirection)
+            If sl.IsInvalid Then
+                out.ReportError(sl.ErrorMessage, ErrorSeverity.Fatal)
+            Else
+                For Each key In StressVariableIds.Keys
+                    Dim ends = From pointId In {1, sl.Count}
+                               Select StressUnit.PrettyString(StressUnit.ConvertToUser(sl.GeneralStress(key.FieldVariableId, key.Linearization, pointId)), 3)
+                    Dim text = FieldVariableNames.GetInstance.FieldVariableName(key.FieldVariableId) & " " & LinearizationDisplayNames(key.Linearization).ToLower
+                    out.Nodes.Add(New ManagerCustomTreeNode(text & " <" & String.Join(", ", ends) & ">", New SolutionObjectOperations(CommonCode.Project, Me), ""))
+                Next
+                out.Expand()
+            End If
+        End If
         ' Clearing the flag here pairs with DoesItNeedToRefreshManager, so the tree is rebuilt
         ' only after a later change sets it again.
         ViewChanges.Manager = False

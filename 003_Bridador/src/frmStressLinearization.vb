@@ -26,9 +26,8 @@ Partial Friend Class frmStressLinearization
 
         Dim linearizations = {StressLinearizationForModel.LinearizationType.Membrane, StressLinearizationForModel.LinearizationType.MembranePlusBending,
                               StressLinearizationForModel.LinearizationType.Peak, StressLinearizationForModel.LinearizationType.Total}
-        Dim headings = {"Membrane", "Membrane + bending", "Peak", "Total"}
         For column = 0 To 3
-            pnlVariables.Controls.Add(New Label With {.AutoSize = True, .Text = headings(column), .Location = New Point(150 + column * 105, 4)})
+            pnlVariables.Controls.Add(New Label With {.AutoSize = True, .Text = StressLinearizationForModel.LinearizationDisplayNames(linearizations(column)), .Location = New Point(150 + column * 105, 4)})
         Next
         Dim top = 26
         For Each variable In StressVariables
@@ -133,6 +132,12 @@ Partial Friend Class frmStressLinearization
         End If
         If LocalYAxisDirection.HasValue AndAlso LocalYAxisDirection.Value.Magnitude = 0 Then
             MsgBox("The local y axis direction must not be zero.", MsgBoxStyle.Exclamation)
+            Return
+        End If
+        ' Without a local y axis only XX of the stress components has a meaning (see
+        ' StressLinearization.GeneralStress).
+        If Not LocalYAxisDirection.HasValue AndAlso CheckBoxLookup.Any(Function(pair) pair.Value.Checked AndAlso StressVariables.Skip(1).Take(5).Contains(pair.Key.FieldVariableId)) Then
+            MsgBox("Stress components other than XX need a local y axis direction.", MsgBoxStyle.Exclamation)
             Return
         End If
         _Linearizer = New StressLinearization(CommonCode.Project.Configurations.ActiveConfiguration.SolutionModel, FirstPoint, LastPoint,

@@ -150,4 +150,35 @@ Public Class DialogTests
             Assert.Equal(DialogResult.OK, dialog.DialogResult)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A new formula variable takes its variables in the units of the default system, as a read
+    ''' file gives them: u.z*1000 on the solved cantilever is 1000 times the displacement in metres.
+    ''' </summary>
+    <Fact>
+    Public Sub NewFormulaVariableTakesItsVariablesInTheDefaultUnits()
+        If Global.Bridador.CommonCode.UIState Is Nothing Then Global.Bridador.CommonCode.UIState = New UIStateClass
+        If Global.Bridador.CommonCode.WindowView Is Nothing Then Global.Bridador.CommonCode.WindowView = New ViewPort
+        Dim mainHandle = Global.Bridador.My.MyProject.Forms.frmMain.Handle
+        Dim project = CommonCode.OpenAFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "cantilever.liml"), False, True,
+                                           UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), True)
+        Global.Bridador.CommonCode.Project = project
+        ' Solved and installed as frmSolver does.
+        Dim solution As New ModelData(project.ModelerModel, True, False)
+        Assert.True(solution.Solve(New SolverProgressWindow(New System.ComponentModel.BackgroundWorker With {.WorkerReportsProgress = True}), project.SolutionObjects, project.UserPathify(), ""))
+        project(project.Configurations.ActiveConfiguration, True) = solution
+        Dim formula = project.SolutionObjects.AddMacro(FieldVariableType.None, True)
+
+        Dim messages As New List(Of String)
+        Dim timer = Answer(Of frmFormula)(Sub(f)
+                                              f.rtbFormula.Text = "u.z*1000"
+                                              f.cmdOK.PerformClick()
+                                          End Sub, messages)
+        Assert.True(formula.EditUI(project.Configurations))
+        project.Configurations.GenerateAllChangedFieldVariables(project.SolutionObjects)
+        timer.Stop()
+
+        Assert.Empty(messages)
+        Assert.Equal(1000 * solution.FieldVariables.NodeValue(FieldVariableType.DisplacementZ, 5), solution.FieldVariables.NodeValue(formula.IncludedFieldVariables()(0), 5), 9)
+    End Sub
 End Class

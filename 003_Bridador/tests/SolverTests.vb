@@ -223,4 +223,61 @@ Public Class SolverTests
         Assert.Contains(messages, Function(m) m IsNot Nothing AndAlso m.StartsWith("Error:") AndAlso m.Contains("underconstrained"))
         Assert.Equal("Failed", messages.Last())
     End Sub
+
+    ''' <summary>
+    ''' A table that saves a CSV file after solving holds the displacement magnitude, which the
+    ''' solve derives from the components before it writes the save-on-solve outputs.
+    ''' </summary>
+    <Fact>
+    Public Sub SaveOnSolveTableHoldsTheDerivedMagnitude()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 2, nodes)
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+        AddProperty(New spForce(EndSelection(mw, nodes, 2, "tip"), New VectorDouble(0, 0, -1000), Configurations()))
+        Dim project = Global.Bridador.CommonCode.Project
+        project.SolutionObjects.AddMacro(FieldVariableType.DisplacementMag, False)
+        Dim table As New Table(project.Configurations)
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "BridadorTable" & Guid.NewGuid().ToString("N") & ".csv")
+        table.Options.SaveOnSolveFileName = fileName
+        table.Options.AddComponent(mw.components()(0))
+        table.Options.AddFieldVariable(FieldVariableType.DisplacementMag, New UnitClass(QuantityType.First))
+        project.SolutionObjects.Rename(table, "Table")
+        project.SolutionObjects.AddObject(table)
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim tip As Integer = nodes(2, 1, 1)
+        Dim row As String = File.ReadAllLines(fileName).Single(Function(line) line.StartsWith(tip & ","))
+        Dim expected As Double = Math.Sqrt(solution.FieldVariables.NodeValue(FieldVariableType.DisplacementX, tip) ^ 2 +
+                                           solution.FieldVariables.NodeValue(FieldVariableType.DisplacementY, tip) ^ 2 +
+                                           solution.FieldVariables.NodeValue(FieldVariableType.DisplacementZ, tip) ^ 2)
+        Assert.Equal(expected, Double.Parse(row.Split(","c)(1), Globalization.CultureInfo.InvariantCulture), 12)
+    End Sub
+
+    ''' <summary>
+    ''' A stress linearization line through the depth of the cantilever at mid-span lists its
+    ''' membrane plus bending stress along the beam (local y along X) at the two ends under its
+    ''' tree node: beam theory gives ±M·c/I = ±500 N·m · 0.05 m / I = ±3.0 MPa (the mesh ±3.05 MPa).
+    ''' </summary>
+    <Fact>
+    Public Sub StressLinearizationNodeShowsMembranePlusBending()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 4, nodes)
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+        AddProperty(New spForce(EndSelection(mw, nodes, 4, "tip"), New VectorDouble(0, 0, -1000), Configurations()))
+        Dim project = Global.Bridador.CommonCode.Project
+        project.SolutionObjects.AddMacro(FieldVariableType.StressXX, False)
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+        Assert.True(solved, String.Join(vbLf, messages))
+
+        Dim line As New StressLinearizationForModel(project.Configurations) With {
+            .FirstPoint = New VectorDouble(0.5, 0.05, 0), .LastPoint = New VectorDouble(0.5, 0.05, 0.1), .LocalYDirection = New VectorDouble(1, 0, 0)}
+        line.StressVariableIds(New StressLinearizationForModel.StressVariableId(FieldVariableType.StressYY, StressLinearizationForModel.LinearizationType.MembranePlusBending)) = 0
+        Dim node = line.ManagerTreeNode(solution)
+
+        Assert.Matches("^stress YY solids membrane \+ bending <-3(\.0\d)?×10⁶ Pa, 3(\.0\d)?×10⁶ Pa>$", Assert.Single(node.Nodes.Cast(Of TreeNode)()).Text)
+    End Sub
 End Class
