@@ -69,6 +69,10 @@ Friend Class ViewSettings
         ShowLoads = True
         ContourPlotColors = New ColorScale
         NumberOfColors = My.Settings.NumberOfColors
+        ' Symbols, labels and the colour key are sized in pixels at 96 DPI and scaled by the screen's DPI.
+        Using screen = Graphics.FromHwnd(IntPtr.Zero)
+            CommonScaleFactor = screen.DpiX / 96
+        End Using
         ContourRes = My.Settings.ContourPlotResolution
         ' Two stored booleans encode three contour styles. SmoothContours is checked first, so it
         ' wins if both are set.

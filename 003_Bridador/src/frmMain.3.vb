@@ -174,6 +174,7 @@ Partial Friend Class frmMain
 
         'Set up the graphics areas.
         GraphicsWindow = pnlRender.Handle
+        ManualDisplayScaleFactor = Project.DisplayInfo.CommonScaleFactor
 
         Me.RefreshRecentFileList()
 

@@ -150,4 +150,19 @@ Public Class DialogTests
             Assert.Equal(DialogResult.OK, dialog.DialogResult)
         End Using
     End Sub
+    ''' <summary>
+    ''' After the main window's start, a model-tree context menu shows its icons at 16 × 16 (96 DPI).
+    ''' </summary>
+    <Fact>
+    Public Sub ContextMenuIconsAreSixteenPixels()
+        Dim model = TetProject().ModelerModel
+        Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+        main.Show()
+        main.Hide()
+        Dim top = model.NamedSelections.AddFaceSelection("Top")
+        Dim menu = New NamedSelectionOperations(model, model.NamedSelections, top).GetMenu()
+        Assert.Equal(New Size(16, 16), menu.ImageScalingSize)
+        ' Later tests start from a main window that has not been loaded yet.
+        Global.Bridador.My.MyProject.Forms.frmMain = Nothing
+    End Sub
 End Class

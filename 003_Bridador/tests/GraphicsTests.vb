@@ -102,4 +102,19 @@ Public Class GraphicsTests
         Return New OctreeGeometricThingFace(face, vertices, 6)
     End Function
 
+    ''' <summary>
+    ''' Find max/min's labels stack in rows of 32 pixels below the edge-angle slider; with two
+    ''' labels their Clear button takes the third row (at 96 DPI).
+    ''' </summary>
+    <Fact>
+    Public Sub MaxMinLabelsPutTheirClearButtonBelowThem()
+        Dim labels As New GraphicsLabelCollection
+        labels.Add("Maximum", 1)
+        labels.Add("Minimum", 2)
+        Using clear As New Button
+            labels.RenderControls(clear, New ViewSettings)
+            Assert.Equal(Global.Bridador.My.MyProject.Forms.frmMain.TrkEdgeAngle.Bottom + 3 * 32, clear.Top)
+        End Using
+    End Sub
+
 End Class

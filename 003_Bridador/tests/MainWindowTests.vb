@@ -131,4 +131,114 @@ Public Class MainWindowTests
         Assert.True(main.tabConfigurations.TabPages(0).Contains(main.tvManager))
     End Sub
 
+    ''' <summary>
+    ''' The main window's start, then Create → Curve generator: the dialog opens without an error
+    ''' and Apply makes four line elements along x = p, y = 2p.
+    ''' </summary>
+    <Fact>
+    Public Sub CurveGeneratorMakesACurveFromAnEquation()
+        Dim errors As New List(Of Exception)
+        Dim recordError As Threading.ThreadExceptionEventHandler = Sub(sender, e) errors.Add(e.Exception)
+        AddHandler Application.ThreadException, recordError
+        Try
+            Global.Bridador.CommonCode.ResetProjectToDefault()
+            Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+            main.NewProject()
+            main.Show()
+            Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+            Dim before = model.AllRealElementIds.Count
+            main.mnuCurveGenerator.PerformClick()
+            Application.DoEvents()
+            Dim curve = Global.Bridador.My.MyProject.Forms.frmEquationCurve
+            curve.txtXeqn.Text = "p"
+            curve.txtYeqn.Text = "2*p"
+            curve.txtZeqn.Text = "0"
+            curve.txtPmin.Text = "0"
+            curve.txtPmax.Text = "1"
+            curve.txtNumElem.Text = "4"
+            curve.cmdApply.PerformClick()
+            curve.Close()
+            main.Hide()
+
+            Assert.Empty(errors)
+            Assert.Equal(before + 4, model.AllRealElementIds.Count)
+            ' Later tests start from a main window that has not been loaded yet.
+            Global.Bridador.My.MyProject.Forms.frmMain = Nothing
+        Finally
+            RemoveHandler Application.ThreadException, recordError
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A node's values against time, as the solution view adds them, are drawn as one curve.
+    ''' </summary>
+    <Fact>
+    Public Sub TimeGraphDrawsANodeCurve()
+        Global.Bridador.CommonCode.ResetProjectToDefault()
+        Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+        main.NewProject()
+        main.Show()
+        main.Hide()
+        Dim points As New ZedGraph.PointPairList From {{0, 0}, {0.001, -0.2}, {0.002, -0.5}}
+        Global.Bridador.CommonCode.WindowView.AddTimeGraphCurve(Me, Nothing, New UnitClass(QuantityType.First), "displacement Z node 5", points)
+
+        Assert.Equal(1, main.graphTime.GraphPane.CurveList.Count)
+        Assert.Equal(3, main.graphTime.GraphPane.CurveList(0).Points.Count)
+        ' Later tests start from a main window that has not been loaded yet.
+        Global.Bridador.My.MyProject.Forms.frmMain = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' File → Open of a Python script asks to run it, and Yes runs it: the script writes the
+    ''' model's node count.
+    ''' </summary>
+    <Fact>
+    Public Sub FileOpenOfAScriptRunsIt()
+        Global.Bridador.CommonCode.ResetProjectToDefault()
+        Global.Bridador.CommonCode.Project.ModelerModel.AddNode(0, 0, 0)
+        Dim directory As String = Path.Combine(Path.GetTempPath(), "bridador_open_" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(directory)
+        Dim script As String = Path.Combine(directory, "count.py")
+        Dim output As String = Path.Combine(directory, "count.txt")
+        File.WriteAllText(script, "f = open(r'" & output & "', 'w')" & vbLf & "f.write(str(len(mw.all_nodes())))" & vbLf & "f.close()" & vbLf)
+        Dim asked As New List(Of String)
+        Using main As New frmMain
+            ' Types the script's name into the Open dialog, answers Yes to the question and closes
+            ' any other message.
+            Dim answer As New Timer With {.Interval = 200}
+            AddHandler answer.Tick, Sub()
+                                        For Each openForm In Application.OpenForms.Cast(Of Form)().ToList()
+                                            If openForm Is main Then Continue For
+                                            Dim controls = Walk(openForm).ToList()
+                                            Dim yes = controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
+                                            If yes IsNot Nothing Then
+                                                asked.Add(openForm.Text)
+                                                yes.PerformClick()
+                                            ElseIf openForm.Text = "Open" Then
+                                                controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = script
+                                                controls.OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Open").PerformClick()
+                                            ElseIf openForm.Modal Then
+                                                openForm.Close()
+                                            End If
+                                        Next
+                                    End Sub
+            answer.Start()
+            main.mnuOpen.PerformClick()
+            answer.Stop()
+        End Using
+
+        Assert.Equal(1, asked.Count)
+        Assert.Equal(CStr(Global.Bridador.CommonCode.Project.ModelerModel.NumNodes), File.ReadAllText(output))
+        IO.Directory.Delete(directory, True)
+    End Sub
+
+    Private Shared Iterator Function Walk(parent As Control) As IEnumerable(Of Control)
+        For Each child As Control In parent.Controls
+            Yield child
+            For Each grandChild In Walk(child)
+                Yield grandChild
+            Next
+        Next
+    End Function
+
 End Class

@@ -223,4 +223,26 @@ Public Class SolverTests
         Assert.Contains(messages, Function(m) m IsNot Nothing AndAlso m.StartsWith("Error:") AndAlso m.Contains("underconstrained"))
         Assert.Equal("Failed", messages.Last())
     End Sub
+
+    ''' <summary>
+    ''' A solved cantilever's result shown as contours: the colour key's range slider spans the key,
+    ''' 25 pixels wide and 20 per colour plus 8 above and below at 96 DPI.
+    ''' </summary>
+    <Fact>
+    Public Sub ColourKeySliderSpansTheKeyOfAResult()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 2, nodes)
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+        AddProperty(New spForce(EndSelection(mw, nodes, 2, "tip"), New VectorDouble(0, 0, -1000), Configurations()))
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+        Dim project = Global.Bridador.CommonCode.Project
+        project.SolutionModel(project.Configurations.ActiveConfiguration, True) = solution
+        project.SolutionObjects.ActiveItem = project.SolutionObjects.TypeItems(Of ISolutionVariableMacro)().First(Function(m) m.ActiveMaxAndMin(solution.FieldVariableGroup.ActiveFieldVariablesSummary) IsNot Nothing)
+
+        Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+        main.UpdateColorKeyRangeAdjuster(project.DisplayInfo, project.ActiveSolutionModel)
+
+        Assert.Equal(New Size(25, 20 * project.DisplayInfo.NumberOfColors - 1 + 16), main.ColorKeyRangeAdjuster.Size)
+    End Sub
 End Class
