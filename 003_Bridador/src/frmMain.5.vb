@@ -231,6 +231,7 @@ Partial Friend Class frmMain
 
     Private Sub OpenFile(ByVal FileName As String)
         If FileName IsNot Nothing Then
+            If ExecuteIfScript(FileName, True, True) Then Exit Sub
             ' The file is opened only inside the callback, so it opens only when PromptSaveChanges
             ' invokes it.
             Project.PromptSaveChanges(Sub()

@@ -47,4 +47,20 @@ Public Class ScriptTests
         IO.Directory.Delete(directory, True)
     End Sub
 
+    ''' <summary>
+    ''' Help → API reference: every result name it gives as an example is one that
+    ''' solution.node_value and element_value accept.
+    ''' </summary>
+    <Fact>
+    Public Sub ApiReferenceExamplesNameResultsThatExist()
+        Dim reference As String = DocGenerator.Generate(True)
+        Dim examples = Text.RegularExpressions.Regex.Matches(reference, "Short name of the result[^\\]*?for example ([\w.]+?)(?: or ([\w.]+?))?\.(?!\w)")
+        Assert.NotEmpty(examples)
+        For Each example As Text.RegularExpressions.Match In examples
+            For Each name In {example.Groups(1).Value, example.Groups(2).Value}.Where(Function(n) n <> "")
+                Assert.NotEqual(FieldVariableType.None, FieldVariableNames.GetInstance.FieldVariableFromShortName(name))
+            Next
+        Next
+    End Sub
+
 End Class

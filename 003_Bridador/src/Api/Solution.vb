@@ -66,7 +66,7 @@ Public Class Solution
 
     Private Shared node_value_Section As DocGenerator.Section = DocGenerator.Section.Solution
     Private Shared node_value_Description As String = "Value of a result at a node, for the active time step or mode, in SI units."
-    Private Shared node_value_variable_Parameter As String = "Short name of the result, as in formulas, for example u.x or s.vm."
+    Private Shared node_value_variable_Parameter As String = "Short name of the result, as in the .liml file, for example displz or vonmises."
     Private Shared node_value_ReturnValue As String = "The value, or None where the result has no value at that node."
     Public Function node_value(variable As String, node_id As Integer) As Double?
         Common.NodeValidity(node_id)
@@ -75,7 +75,7 @@ Public Class Solution
 
     Private Shared element_value_Section As DocGenerator.Section = DocGenerator.Section.Solution
     Private Shared element_value_Description As String = "Value of a result at a node of an element, for the active time step or mode, in SI units."
-    Private Shared element_value_variable_Parameter As String = "Short name of the result, as in formulas, for example s.vm."
+    Private Shared element_value_variable_Parameter As String = "Short name of the result, as in the .liml file, for example vonmises."
     Private Shared element_value_local_node_Parameter As String = "Element node number, from 1."
     Private Shared element_value_ReturnValue As String = "The value, or None where the result has no value there."
     Public Function element_value(variable As String, element_id As Integer, local_node As Integer) As Double?
