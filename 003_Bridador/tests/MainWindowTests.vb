@@ -381,12 +381,4 @@ Public Class MainWindowTests
         IO.Directory.Delete(directory, True)
     End Sub
 
-    Private Shared Iterator Function Walk(parent As Control) As IEnumerable(Of Control)
-        For Each child As Control In parent.Controls
-            Yield child
-            For Each grandChild In Walk(child)
-                Yield grandChild
-            Next
-        Next
-    End Function
 End Class
