@@ -13,15 +13,14 @@ Partial Friend Class ModelData
     End Sub
 
     ''' <summary>
-    ''' An empty solution model without configurations, e.g. what a solver run installs when its
-    ''' results can't be read.
+    ''' An empty solution model, e.g. what a solver run installs when its results can't be read.
     ''' </summary>
     Public Sub New()
         Me.New(False)
     End Sub
 
     ''' <summary>
-    ''' An empty solution model without configurations, its results held in single precision when
+    ''' An empty solution model, its results held in single precision when
     ''' singlePrecision is True and in double when False, e.g. the results read from a .frd file;
     ''' also a scratch model for meshers.
     ''' </summary>
@@ -30,13 +29,14 @@ Partial Friend Class ModelData
     End Sub
 
     ''' <summary>
-    ''' An empty model without configurations. Unless forPreProcessing, it is a solution model
+    ''' An empty model with one configuration of its own, as solution copies have
+    ''' (ConfigurationCollectionSingle). Unless forPreProcessing, it is a solution model
     ''' whose results are held in double precision when doublePrecision is True (a results element
     ''' with precision="double", as the configuration reader passes it), single when it is False,
     ''' and double (the default) when it is Nothing, e.g. unknown before the file says.
     ''' </summary>
     Public Sub New(doublePrecision As Boolean?, forPreProcessing As Boolean)
-        MyBase.New(CType(Nothing, IConfigurationCollection), Not forPreProcessing, If(forPreProcessing, CType(Nothing, Boolean?), doublePrecision))
+        MyBase.New(New ConfigurationCollectionSingle(), Not forPreProcessing, If(forPreProcessing, CType(Nothing, Boolean?), doublePrecision))
     End Sub
 
     ''' <summary>

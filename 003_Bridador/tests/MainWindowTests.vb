@@ -131,4 +131,16 @@ Public Class MainWindowTests
         Assert.True(main.tabConfigurations.TabPages(0).Contains(main.tvManager))
     End Sub
 
+    <Fact>
+    Public Sub SolvedFileOpensWithItsSolutionBranch()
+        ' As File > Open does: the project is read, then the main window rebuilds its outline tree.
+        Dim main = Global.Bridador.My.MyProject.Forms.frmMain
+        Global.Bridador.CommonCode.Project.OpenProjectFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "cantilever_solved.liml"), True)
+        Global.Bridador.CommonCode.Project.SaveChanges = False
+
+        Dim solution = main.tvManager.Nodes.Cast(Of TreeNode)().Last()
+        Assert.Equal("Solution", solution.Text)
+        Assert.Contains("displacement", solution.Nodes.Cast(Of TreeNode)().Select(Function(n) n.Text))
+    End Sub
+
 End Class
