@@ -82,6 +82,12 @@ Partial Friend Class ModelData
     ''' </summary>
     Public Sub ImportCad(meshModel As ModelData, geomId As Integer, color As Color?)
         Dim firstNewComponent = Components.Count
+        ' The mesher's face selections of the geometry's surfaces are linked to geomId by
+        ' NamedSelections.ImportCad, which replaces those of an earlier mesh; the rest is merged.
+        NamedSelections.ImportCad(meshModel.NamedSelections, NumElements, geomId, Me)
+        For Each selection In meshModel.NamedSelections.Items(Of FaceSelection)().Where(Function(s) s.MasterLinked)
+            meshModel.DeleteNamedSelection(selection)
+        Next
         MergeFrom(meshModel, New Dictionary(Of Integer, Integer))
         For componentId = firstNewComponent To Components.Count - 1
             Dim component = Components.Item(componentId)

@@ -150,4 +150,71 @@ Public Class DialogTests
             Assert.Equal(DialogResult.OK, dialog.DialogResult)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Runs the Automesh dialog in the mode on every element of the project's model, as Mesh tools
+    ''' > Automesh does, and returns the texts of the messages it showed.
+    ''' </summary>
+    Private Shared Function Automesh(project As ProjectClass, mode As frmCADmesher.MesherMode) As List(Of String)
+        TetProject()
+        Global.Bridador.CommonCode.Project = project
+        Dim messages As New List(Of String)
+        Using mesher As New frmCADmesher
+            mesher.SetValues(mode, New MesherParameters(Global.Bridador.CommonCode.DefaultUnitSystem), Nothing)
+            mesher.Show()
+            ' No property editor opens: the timer only records and closes the message boxes.
+            Dim timer = Answer(Of frmSelectionPropertyEditor)(Nothing, messages)
+            mesher.cmdOK.PerformClick()
+            timer.Stop()
+        End Using
+        Return messages
+    End Function
+
+    <Fact>
+    Public Sub Automesh3DFillsAClosedSurfaceWithTetrahedra()
+        Dim project As New ProjectClass(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "tetra.stl"), True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True))
+        Assert.Empty(Automesh(project, frmCADmesher.MesherMode.Automesh3D))
+
+        Dim model = project.ModelerModel
+        Assert.All(model.AllRealElementIds(), Sub(id) Assert.Equal(ShapeType.TET10, model.Element(id).Shape))
+        Dim poses = model.ElementPoses()
+        Assert.Equal(1 / 6, model.AllRealElementIds().Sum(Function(id) model.ElementVolume(id, poses(id))), 9)
+    End Sub
+
+    <Fact>
+    Public Sub Automesh2DMeshesAPlanarBoundary()
+        ' A 4 × 2 rectangle of two triangles becomes one second-order quadrilateral (no size limit).
+        Dim project As New ProjectClass
+        Dim model = project.ModelerModel
+        For Each corner In {New VectorDouble(0, 0, 0), New VectorDouble(4, 0, 0), New VectorDouble(4, 2, 0), New VectorDouble(0, 2, 0)}
+            model.AddNode(corner)
+        Next
+        model.Mesh.AddElement(ShapeType.TRI3, {1, 2, 3})
+        model.Mesh.AddElement(ShapeType.TRI3, {1, 3, 4})
+        Assert.Empty(Automesh(project, frmCADmesher.MesherMode.Automesh2D))
+
+        Assert.Equal(ShapeType.QUAD8, model.Element(Assert.Single(model.AllRealElementIds())).Shape)
+        Assert.All(model.AllNodeIds(), Sub(id) Assert.InRange(model.Mesh.X(id), 0.0, 4.0))
+        Assert.All(model.AllNodeIds(), Sub(id) Assert.InRange(model.Mesh.Y(id), 0.0, 2.0))
+    End Sub
+
+    <Fact>
+    Public Sub StepPartShowsItsSurfacesAndMeshesToItsVolume()
+        TetProject()
+        ' A 10 × 6 × 4 mm box made by Gmsh, opened as File > Open opens it.
+        Dim project As New ProjectClass(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "box.step"), True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True))
+        Global.Bridador.CommonCode.Project = project
+        Dim part = project.Geometry.CadGeometries().Single()
+        Assert.Equal(6, part.Surfaces().Count)
+
+        Dim messages As New List(Of String)
+        Dim timer = Answer(Of frmSelectionPropertyEditor)(Nothing, messages)
+        MenuItem(CadGeometryContextMenu.MakeMenu(part, project.Geometry, project.ModelerModel, Nothing).Items, "Generate mesh").PerformClick()
+        timer.Stop()
+
+        Assert.Empty(messages)
+        Dim model = project.ModelerModel
+        Dim poses = model.ElementPoses()
+        Assert.Equal(0.00000024, model.AllRealElementIds().Sum(Function(id) model.ElementVolume(id, poses(id))), 12)
+    End Sub
 End Class
