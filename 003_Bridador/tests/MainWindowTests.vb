@@ -290,10 +290,7 @@ Public Class MainWindowTests
         Dim recordError As Threading.ThreadExceptionEventHandler = Sub(sender, e) errors.Add(e.Exception)
         AddHandler Application.ThreadException, recordError
         Try
-            Global.Bridador.CommonCode.ResetProjectToDefault()
-            Dim main = Global.Bridador.My.MyProject.Forms.frmMain
-            main.NewProject()
-            main.Show()
+            Dim main = ShownMainWindow()
             Dim model = Global.Bridador.CommonCode.Project.ModelerModel
             Dim before = model.AllRealElementIds.Count
             main.mnuCurveGenerator.PerformClick()
@@ -323,10 +320,7 @@ Public Class MainWindowTests
     ''' </summary>
     <Fact>
     Public Sub TimeGraphDrawsANodeCurve()
-        Global.Bridador.CommonCode.ResetProjectToDefault()
-        Dim main = Global.Bridador.My.MyProject.Forms.frmMain
-        main.NewProject()
-        main.Show()
+        Dim main = ShownMainWindow()
         main.Hide()
         Dim points As New ZedGraph.PointPairList From {{0, 0}, {0.001, -0.2}, {0.002, -0.5}}
         Global.Bridador.CommonCode.WindowView.AddTimeGraphCurve(Me, Nothing, New UnitClass(QuantityType.First), "displacement Z node 5", points)
