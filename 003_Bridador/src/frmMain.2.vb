@@ -184,7 +184,7 @@ Partial Friend Class frmMain
     End Sub
 
     Private Sub mnuHomepage_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
-        System.Diagnostics.Process.Start("http://homepage.example")
+        OpenWithDesktop("http://homepage.example")
     End Sub
 
     Private Sub mnuNew_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs)
@@ -206,7 +206,7 @@ Partial Friend Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Hands a document to the desktop's program for its type. Mono passes no document on to the desktop
+    ''' Hands a document or web address to the desktop's program for its type. Mono passes neither on to the desktop
     ''' itself, so outside Windows it goes to the desktop's opener, xdg-open.
     ''' </summary>
     Private Shared Sub OpenWithDesktop(fileName As String)

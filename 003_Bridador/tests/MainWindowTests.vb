@@ -133,7 +133,7 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub HelpManualsGoToTheDesktopOpener()
-        ' A stand-in opener first on the PATH writes down each file it is handed.
+        ' A stand-in opener first on the PATH writes down each file or address it is handed.
         Dim folder = Path.Combine(Path.GetTempPath(), "opener-" & Guid.NewGuid().ToString())
         Directory.CreateDirectory(folder)
         Dim handed = Path.Combine(folder, "handed.txt")
@@ -145,16 +145,19 @@ Public Class MainWindowTests
             Using main As New frmMain
                 main.mnuManual.PerformClick()
                 main.MnuManualSpanish.PerformClick()
+                main.mnuHomepage.PerformClick()
             End Using
             Dim deadline = Date.Now.AddSeconds(10)
-            While (Not File.Exists(handed) OrElse File.ReadAllLines(handed).Length < 2) AndAlso Date.Now < deadline
+            While (Not File.Exists(handed) OrElse File.ReadAllLines(handed).Length < 3) AndAlso Date.Now < deadline
                 Threading.Thread.Sleep(100)
             End While
         Finally
             Environment.SetEnvironmentVariable("PATH", searchPath)
         End Try
 
-        Dim files = File.ReadAllLines(handed)
+        Dim files = File.ReadAllLines(handed).ToList()
+        Assert.Contains("http://homepage.example", files)
+        files.Remove("http://homepage.example")
         Assert.Equal({"manual.pdf", "manual_spanish.pdf"}, files.Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
         Assert.All(files, Sub(f) Assert.StartsWith("%PDF", File.ReadAllText(f)))
         Directory.Delete(folder, True)
