@@ -615,8 +615,8 @@ Friend Class GeometryCad
         'set the mesh parameter units to the model we are importing into
         Dim instanceMesherParameters = Me.Parameters.TransformFromAssemblySpace(Me._OccurrenceInfo)
         Select Case instanceMesherParameters.Mesher
-            ' Default is meshed with Netgen. Any other mesher value throws.
-            Case Bridador.MesherParameters.MesherType.Netgen, Bridador.MesherParameters.MesherType.Default
+            ' Default and Netgen 6 are meshed with Netgen too. Any other mesher value throws.
+            Case Bridador.MesherParameters.MesherType.Netgen, Bridador.MesherParameters.MesherType.Default, Bridador.MesherParameters.MesherType.Netgen6
                 'netgen gets its elements as a relative to # of elements per edge.
                 success = AutoMesh.MeshFileWithNetgen(Me.GetStepFileName,
                                                            Nothing,

@@ -285,8 +285,10 @@ Public Class DialogTests
         Assert.All(model.AllNodeIds(), Sub(id) Assert.InRange(model.Mesh.Y(id), 0.0, 2.0))
     End Sub
 
-    <Fact>
-    Public Sub StepPartShowsItsSurfacesAndMeshesToItsVolume()
+    <Theory>
+    <InlineData("Netgen")>
+    <InlineData("Netgen 6")>
+    Public Sub StepPartShowsItsSurfacesAndMeshesToItsVolume(mesher As String)
         TetProject()
         ' A 10 × 6 × 4 mm box made by Gmsh, opened as File > Open opens it.
         Dim project As New ProjectClass(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "box.step"), True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True))
@@ -294,9 +296,18 @@ Public Class DialogTests
         Dim part = project.Geometry.CadGeometries().Single()
         Assert.Equal(6, part.Surfaces().Count)
 
+        ' The mesher is chosen in the part's Meshing parameters dialog.
+        Dim menu = CadGeometryContextMenu.MakeMenu(part, project.Geometry, project.ModelerModel, Nothing)
+        Dim chooser = Answer(Of frmCADmesher)(Sub(dialog)
+                                                  dialog.grpMesher.Controls.OfType(Of RadioButton)().Single(Function(o) o.Text = mesher).Checked = True
+                                                  dialog.cmdOK.PerformClick()
+                                              End Sub)
+        MenuItem(menu.Items, "Meshing parameters").PerformClick()
+        chooser.Stop()
+
         Dim messages As New List(Of String)
         Dim timer = Answer(Of frmSelectionPropertyEditor)(Nothing, messages)
-        MenuItem(CadGeometryContextMenu.MakeMenu(part, project.Geometry, project.ModelerModel, Nothing).Items, "Generate mesh").PerformClick()
+        MenuItem(menu.Items, "Generate mesh").PerformClick()
         timer.Stop()
 
         Assert.Empty(messages)
