@@ -161,6 +161,9 @@ Module CommonCode
                 Dim ProjectInfo As ProjectClass = Nothing
                 ' In GUI mode only the first file of a wildcard match is opened.
                 If args.Count = 1 Then
+                    ' The dialogs of the file's opening run on the main window's thread through its
+                    ' handle, so the handle is made here.
+                    Dim mainWindowHandle As IntPtr = frmMain.Handle
                     ProjectInfo = OpenAFile(fileNameList(0), True, False)
                 End If
                 If ProjectInfo IsNot Nothing Then

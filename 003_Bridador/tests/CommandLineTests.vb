@@ -25,6 +25,27 @@ Public Class CommandLineTests
         End Using
     End Function
 
+    Private Declare Function XOpenDisplay Lib "libX11" (name As IntPtr) As IntPtr
+    Private Declare Function XDefaultRootWindow Lib "libX11" (display As IntPtr) As IntPtr
+    Private Declare Function XQueryTree Lib "libX11" (display As IntPtr, window As IntPtr, ByRef root As IntPtr, ByRef parent As IntPtr, ByRef children As IntPtr, ByRef count As Integer) As Integer
+    Private Declare Function XFetchName Lib "libX11" (display As IntPtr, window As IntPtr, ByRef name As IntPtr) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11" (display As IntPtr) As Integer
+
+    ''' <summary>The titles of the top-level windows on the display, of every program.</summary>
+    Private Shared Function WindowTitles() As List(Of String)
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        Dim root, parent, children As IntPtr
+        Dim count As Integer
+        XQueryTree(display, XDefaultRootWindow(display), root, parent, children, count)
+        Dim titles As New List(Of String)
+        For i = 0 To count - 1
+            Dim name As IntPtr
+            If XFetchName(display, Runtime.InteropServices.Marshal.ReadIntPtr(children, i * IntPtr.Size), name) <> 0 Then titles.Add(Runtime.InteropServices.Marshal.PtrToStringAnsi(name))
+        Next
+        XCloseDisplay(display)
+        Return titles
+    End Function
+
     ''' <summary>A new empty folder holding copies of the named files of data/.</summary>
     Private Shared Function FolderWith(ParamArray dataFiles As String()) As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "BridadorCli" & Guid.NewGuid().ToString("N"))
@@ -99,5 +120,31 @@ Public Class CommandLineTests
         Assert.Contains("cantilever_solved.liml Configuration" & vbTab & "OK", report)
         Assert.Contains("doubled.liml Configuration" & vbTab & "displz", report)
         Assert.DoesNotContain("doubled.liml Configuration" & vbTab & "OK", report)
+    End Sub
+
+    ''' <summary>
+    ''' The GUI start with a file, as a file manager's "Open with" runs it: an STL file's opening
+    ''' asks for its length unit (the window titled "Length Unit" opens on the display).
+    ''' </summary>
+    <Fact>
+    Public Sub GuiStartWithAnStlAsksForItsUnit()
+        Dim folder = FolderWith("tetra.stl")
+        Dim start As New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Bridador.exe") & """ tetra.stl") With {
+            .WorkingDirectory = folder, .UseShellExecute = False}
+        ' A temp folder of its own, so no autosave of another session is offered first.
+        start.EnvironmentVariables("TEMP") = folder
+        Dim asked As Boolean = False
+        Using child As System.Diagnostics.Process = System.Diagnostics.Process.Start(start)
+            Try
+                Dim waited = System.Diagnostics.Stopwatch.StartNew()
+                While Not asked AndAlso waited.ElapsedMilliseconds < 60000
+                    Threading.Thread.Sleep(200)
+                    asked = WindowTitles().Contains("Length Unit")
+                End While
+            Finally
+                child.Kill()
+            End Try
+        End Using
+        Assert.True(asked)
     End Sub
 End Class
