@@ -77,14 +77,25 @@ Partial Friend Class ModelData
 
     ''' <summary>
     ''' Adds a mesh made from a geometry (by a mesher, in a separate model) to this model, with its
-    ''' materials and named selections. The components it brings are linked to geometry geomId
-    ''' (0 links none) and, when given, take the geometry's colour.
+    ''' materials and named selections, in place of the geometry's earlier mesh: the components
+    ''' linked to geometry geomId are deleted first, with their elements, and the selections linked
+    ''' to its surfaces take the new faces. The components it brings are linked to geomId (0 links
+    ''' none) and, when given, take the geometry's colour.
     ''' </summary>
     Public Sub ImportCad(meshModel As ModelData, geomId As Integer, color As Color?)
+        ' Done first, as NamedSelections.ImportCad numbers the new faces' elements from NumElements.
+        For i = Components.Count - 1 To 0 Step -1
+            If geomId > 0 AndAlso Components.LinkedGeomId(i) = geomId Then DeleteComponent(i)
+        Next
         Dim firstNewComponent = Components.Count
         ' The mesher's face selections of the geometry's surfaces are linked to geomId by
         ' NamedSelections.ImportCad, which replaces those of an earlier mesh; the rest is merged.
         NamedSelections.ImportCad(meshModel.NamedSelections, NumElements, geomId, Me)
+        ' The other selections linked to its surfaces (as those of loads put on them) take the
+        ' surfaces' new faces.
+        For Each selection In NamedSelections.Items(Of FaceSelection)().Where(Function(s) geomId > 0 AndAlso s.IsLinked AndAlso Not s.MasterLinked)
+            NamedSelections.AddToLinkedFaceSelection(selection, selection.LinkedSurfaces().Where(Function(id) id.GeomId = geomId).ToList())
+        Next
         For Each selection In meshModel.NamedSelections.Items(Of FaceSelection)().Where(Function(s) s.MasterLinked)
             meshModel.DeleteNamedSelection(selection)
         Next

@@ -304,4 +304,39 @@ Public Class DialogTests
         Dim poses = model.ElementPoses()
         Assert.Equal(0.00000024, model.AllRealElementIds().Sum(Function(id) model.ElementVolume(id, poses(id))), 12)
     End Sub
+
+    <Fact>
+    Public Sub StepPartMeshedAgainReplacesItsMeshAndKeepsItsLoads()
+        TetProject()
+        Dim project As New ProjectClass(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "box.step"), True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True))
+        Global.Bridador.CommonCode.Project = project
+        Dim part = project.Geometry.CadGeometries().Single()
+        Dim model = project.ModelerModel
+        Dim generateMesh = Sub()
+                               Dim meshTimer = Answer(Of frmSelectionPropertyEditor)(Nothing)
+                               MenuItem(CadGeometryContextMenu.MakeMenu(part, project.Geometry, model, Nothing).Items, "Generate mesh").PerformClick()
+                               meshTimer.Stop()
+                           End Sub
+        generateMesh()
+        Dim elementsOfOneMesh = model.NumElements
+
+        ' A force on a surface picked on the part, as its context menu puts it.
+        part.SurfaceSelected(part.Surfaces()(0)) = True
+        Dim loads = DirectCast(MenuItem(CadGeometryContextMenu.MakeMenu(part, project.Geometry, model, Nothing).Items, "Loads && constraints"), ToolStripMenuItem)
+        Dim timer = Answer(Of frmSelectionPropertyEditor)(Sub(editor)
+                                                              CType(editor.LoadControls(2), LoadComponentEditor).rtbData.Text = "-100"
+                                                              editor.cmdOK.PerformClick()
+                                                          End Sub)
+        MenuItem(loads.DropDownItems, spForce.DefaultNameShared).PerformClick()
+        timer.Stop()
+        generateMesh()
+
+        Assert.Equal(elementsOfOneMesh, model.NumElements)
+        Assert.Single(Enumerable.Range(0, model.Components.Count), Function(i) model.Components.LinkedGeomId(i) = part.GeomId)
+        ' The force's faces are the new mesh's faces of its surface.
+        Dim forceFaces = DirectCast(Assert.Single(Assert.Single(model.SelectionProperties.AllItems(Of spForce)()).NamedSelections()), FaceSelection)
+        Dim surfaceFaces = model.NamedSelections.MasterLinkedFaceSelection(forceFaces.LinkedSurfaces().Single()).Faces()
+        Assert.NotEmpty(surfaceFaces)
+        Assert.True(New HashSet(Of AFace)(surfaceFaces).SetEquals(forceFaces.Faces()))
+    End Sub
 End Class
