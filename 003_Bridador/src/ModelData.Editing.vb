@@ -77,16 +77,15 @@ Partial Friend Class ModelData
 
     ''' <summary>
     ''' Adds a mesh made from a geometry (by a mesher, in a separate model) to this model, with its
-    ''' materials and named selections, in place of the geometry's earlier mesh: the components
-    ''' linked to geometry geomId are deleted first, with their elements, and the selections linked
-    ''' to its surfaces take the new faces. The components it brings are linked to geomId (0 links
-    ''' none) and, when given, take the geometry's colour.
+    ''' materials and named selections, in place of the geometry's earlier mesh: the elements of
+    ''' the components linked to geometry geomId are replaced, and the selections linked to its
+    ''' surfaces take the new faces. The components it brings are linked to geomId (0 links none)
+    ''' and, when given, take the geometry's colour.
     ''' </summary>
     Public Sub ImportCad(meshModel As ModelData, geomId As Integer, color As Color?)
         ' Done first, as NamedSelections.ImportCad numbers the new faces' elements from NumElements.
-        For i = Components.Count - 1 To 0 Step -1
-            If geomId > 0 AndAlso Components.LinkedGeomId(i) = geomId Then DeleteComponent(i)
-        Next
+        Dim linkedComponents = Enumerable.Range(0, Components.Count).Where(Function(i) geomId > 0 AndAlso Components.LinkedGeomId(i) = geomId).ToList()
+        DeleteElements(Enumerable.Range(1, NumElements).Where(Function(e) linkedComponents.Contains(Mesh.Element(e).ComponentId)).ToList(), True)
         Dim firstNewComponent = Components.Count
         ' The mesher's face selections of the geometry's surfaces are linked to geomId by
         ' NamedSelections.ImportCad, which replaces those of an earlier mesh; the rest is merged.
@@ -104,6 +103,15 @@ Partial Friend Class ModelData
             Dim component = Components.Item(componentId)
             If geomId > 0 Then component.LinkedGeomId = geomId
             If color.HasValue Then component.SetColor(color.Value)
+        Next
+        ' The geometry's earlier components, which keep their materials, take the new ones'
+        ' elements in turn; new components beyond them stay.
+        Dim replaced = Math.Min(linkedComponents.Count, Components.Count - firstNewComponent)
+        For Each elemId In Enumerable.Range(1, NumElements).Where(Function(e) Mesh.Element(e).ComponentId >= firstNewComponent AndAlso Mesh.Element(e).ComponentId < firstNewComponent + replaced).ToList()
+            Mesh.Element(elemId).ComponentId = linkedComponents(Mesh.Element(elemId).ComponentId - firstNewComponent)
+        Next
+        For componentId = firstNewComponent + replaced - 1 To firstNewComponent Step -1
+            DeleteComponent(componentId)
         Next
         ViewChanges.Manager = True
         ViewChanges.HeavyGraphics = True

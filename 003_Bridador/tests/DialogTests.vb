@@ -319,6 +319,9 @@ Public Class DialogTests
                            End Sub
         generateMesh()
         Dim elementsOfOneMesh = model.NumElements
+        Dim linkedComponent = Function() model.Components.Item(Assert.Single(Enumerable.Range(0, model.Components.Count), Function(i) model.Components.LinkedGeomId(i) = part.GeomId))
+        ' The part's component, with its material, takes the new mesh.
+        Dim partComponent = linkedComponent()
 
         ' A force on a surface picked on the part, as its context menu puts it.
         part.SurfaceSelected(part.Surfaces()(0)) = True
@@ -332,7 +335,7 @@ Public Class DialogTests
         generateMesh()
 
         Assert.Equal(elementsOfOneMesh, model.NumElements)
-        Assert.Single(Enumerable.Range(0, model.Components.Count), Function(i) model.Components.LinkedGeomId(i) = part.GeomId)
+        Assert.Same(partComponent, linkedComponent())
         ' The force's faces are the new mesh's faces of its surface.
         Dim forceFaces = DirectCast(Assert.Single(Assert.Single(model.SelectionProperties.AllItems(Of spForce)()).NamedSelections()), FaceSelection)
         Dim surfaceFaces = model.NamedSelections.MasterLinkedFaceSelection(forceFaces.LinkedSurfaces().Single()).Faces()
