@@ -108,7 +108,7 @@ Partial Friend Class ModelData
         ' elements in turn; new components beyond them stay.
         Dim replaced = Math.Min(linkedComponents.Count, Components.Count - firstNewComponent)
         For Each elemId In Enumerable.Range(1, NumElements).Where(Function(e) Mesh.Element(e).ComponentId >= firstNewComponent AndAlso Mesh.Element(e).ComponentId < firstNewComponent + replaced).ToList()
-            Mesh.Element(elemId).ComponentId = linkedComponents(Mesh.Element(elemId).ComponentId - firstNewComponent)
+            SetElementComponent(elemId, linkedComponents(Mesh.Element(elemId).ComponentId - firstNewComponent))
         Next
         For componentId = firstNewComponent + replaced - 1 To firstNewComponent Step -1
             DeleteComponent(componentId)

@@ -49,20 +49,23 @@ Public Class DialogTests
         Return items.Cast(Of ToolStripItem)().First(Function(i) i.Text = text OrElse CStr(i.Tag) = text)
     End Function
 
-    <Fact>
-    Public Sub ForceDialogAddsForceToNamedFace()
-        Dim model = TetProject().ModelerModel
-        Dim top = model.NamedSelections.AddFaceSelection("Top")
-        top.Add(New AFace(1, model.Element(1).FaceIDs()(0)))
-        Dim menu = New NamedSelectionOperations(model, model.NamedSelections, top).GetMenu()
+    ''' <summary>A force with -100 in its third component, added through the menu's Loads &amp; constraints.</summary>
+    Private Shared Sub AddForce(menu As ContextMenuStrip)
         Dim loads = DirectCast(MenuItem(menu.Items, "Loads && constraints"), ToolStripMenuItem)
-
         Dim timer = Answer(Of frmSelectionPropertyEditor)(Sub(editor)
                                                               CType(editor.LoadControls(2), LoadComponentEditor).rtbData.Text = "-100"
                                                               editor.cmdOK.PerformClick()
                                                           End Sub)
         MenuItem(loads.DropDownItems, spForce.DefaultNameShared).PerformClick()
         timer.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub ForceDialogAddsForceToNamedFace()
+        Dim model = TetProject().ModelerModel
+        Dim top = model.NamedSelections.AddFaceSelection("Top")
+        top.Add(New AFace(1, model.Element(1).FaceIDs()(0)))
+        AddForce(New NamedSelectionOperations(model, model.NamedSelections, top).GetMenu())
 
         Dim force = Assert.Single(model.SelectionProperties.AllItems(Of spForce)())
         Assert.Contains(CType(top, INamedSelection), force.NamedSelections())
@@ -336,13 +339,7 @@ Public Class DialogTests
 
         ' A force on a surface picked on the part, as its context menu puts it.
         part.SurfaceSelected(part.Surfaces()(0)) = True
-        Dim loads = DirectCast(MenuItem(CadGeometryContextMenu.MakeMenu(part, project.Geometry, model, Nothing).Items, "Loads && constraints"), ToolStripMenuItem)
-        Dim timer = Answer(Of frmSelectionPropertyEditor)(Sub(editor)
-                                                              CType(editor.LoadControls(2), LoadComponentEditor).rtbData.Text = "-100"
-                                                              editor.cmdOK.PerformClick()
-                                                          End Sub)
-        MenuItem(loads.DropDownItems, spForce.DefaultNameShared).PerformClick()
-        timer.Stop()
+        AddForce(CadGeometryContextMenu.MakeMenu(part, project.Geometry, model, Nothing))
         generateMesh()
 
         Assert.Equal(elementsOfOneMesh, model.NumElements)
