@@ -281,7 +281,7 @@ Friend Class CoupledDofCollection
     End Sub
 
     Public Sub UpdateUnitSystem(ByVal system As UnitSystem)
-        If RotationX.Count > 0 And RotationY.Count > 0 And RotationZ.Count > 0 Then
+        If RotationX.Count > 0 Or RotationY.Count > 0 Or RotationZ.Count > 0 Then
             AngleUnit.UpdateUnitSystem(system)
         End If
     End Sub
