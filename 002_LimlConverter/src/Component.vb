@@ -20,11 +20,11 @@ Friend Class Component
             'Prevent colors too close to black.
             Dim black_r As Integer = 0
             Dim black_g As Integer = 0
-            Dim black_b As Integer = 255
+            Dim black_b As Integer = 0
             Dim distanceTooCloseToBlack As Double
             distanceTooCloseToBlack = Math.Sqrt(Math.Pow(r - black_r, 2) + Math.Pow(g - black_g, 2) + Math.Pow(b - black_b, 2))
-            ' Colours within distance 100 of the reference (0,0,255) have each channel inverted.
-            ' For example (10,20,240) lies about 27 away and becomes (245,235,15).
+            ' Colours within distance 100 of the reference (0,0,0) have each channel inverted.
+            ' For example (10,20,30) lies about 37 away and becomes (245,235,225).
             If distanceTooCloseToBlack < 100 Then
                 r = 255 - r
                 g = 255 - g
