@@ -36,7 +36,7 @@ Friend Class ComponentCollection
         Me.Items.Add(NewComponent)
 
         If newName.Trim = "" Then newName = "Component"
-        ' The new component is already in Items, so the name check also sees its own Name, which
+        ' The new component is already in Items, but the name check skips its own Name, which
         ' is still unset. The index returned is the value elements store in ComponentId.
         Me.Rename(NewComponent, newName)
 
@@ -61,10 +61,10 @@ Friend Class ComponentCollection
         Dim AllNames As New List(Of String)
         Dim c As Component
         For Each c In Me.Items
-            AllNames.Add(c.Name)
+            If c IsNot theComponent Then AllNames.Add(c.Name)
         Next
-        ' The component's own current name is in the list, so renaming "Beam" to "Beam" yields
-        ' "Beam(2)".
+        ' The component's own current name is not in the list, so renaming "Beam" to "Beam" keeps
+        ' "Beam".
         theComponent.Name = UniqueName(newName, AllNames)
     End Sub
 
