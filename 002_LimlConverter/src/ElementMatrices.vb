@@ -592,8 +592,8 @@ Friend Class ElementMatrices
                     ElementMatrices.BodyLoad1dof2D(thisElement, bP1, value, material.CalcThickNess, X, Y)
                 End If
 
-            ' MaxShape is handled together with the solid shapes.
-            Case ShapeType.TET4, ShapeType.TET10, ShapeType.PYR5, ShapeType.PYR13, ShapeType.WEDGE6, ShapeType.WEDGE15, ShapeType.HEX8, ShapeType.MaxShape
+            ' All solid shapes are integrated in 3D.
+            Case ShapeType.TET4, ShapeType.TET10, ShapeType.PYR5, ShapeType.PYR13, ShapeType.WEDGE6, ShapeType.WEDGE15, ShapeType.HEX8, ShapeType.HEX20
                 ElementMatrices.BodyLoad1dof3D(thisElement, value, bP1)
             Case Else
                 ' Any shape not listed here stops with an exception.
