@@ -82,7 +82,9 @@ Friend Class FieldValueCollection
         ' Local nodes are copied from 1 up to the highest index written, so index 0 is never
         ' transferred.
         For n As Integer = 1 To thisElementValues.NumberOfLocalNodes
-            ElementValue(fieldValue, elemId, n) = thisElementValues(fieldValue, n)
+            If thisElementValues(fieldValue, n) <> 1.0633823966279327E+37 Then
+                ElementValue(fieldValue, elemId, n) = thisElementValues(fieldValue, n)
+            End If
         Next
     End Sub
 
@@ -392,7 +394,7 @@ Friend Class FieldValuesOneElement
         Get
             Dim acc As Double() = Nothing
             ' An index outside 0 to 27, or an unset quantity, reads as the sentinel. Slots of a
-            ' known quantity that were never written read as 0.
+            ' known quantity that were never written also read as the sentinel.
             If localNodeOrPoint >= 0 AndAlso localNodeOrPoint <= MaxLocalNode AndAlso values.TryGetValue(fieldVal, acc) Then
                 Return acc(localNodeOrPoint)
             Else
@@ -406,6 +408,9 @@ Friend Class FieldValuesOneElement
             End If
             If Not values.ContainsKey(fieldVal) Then
                 Dim acc As Double() = New Double(MaxLocalNode) {}
+                For i As Integer = 0 To MaxLocalNode
+                    acc(i) = 1.0633823966279327E+37
+                Next
                 values(fieldVal) = acc
             End If
             values(fieldVal)(localNodeOrPoint) = Value
