@@ -222,8 +222,8 @@ Friend Class LoadComponent
                     UserTimeData.AddNextPair((lowNew + 1) * nativeTimeStepSize, 0)
                 End If
 
+                DataType = SpDataType.TimeList
             End If
-            DataType = SpDataType.TimeList
 
         End If
     End Sub
