@@ -447,10 +447,10 @@ Friend MustInherit Class ModelDataBase
             If xpiter.Current.MoveToChild("stats", "") Then
                 Dim ret = New SolveStatsClass
                 If Not Date.TryParseExact(xpiter.Current.GetAttribute("start", ""), "yyyy-MM-ddTHH:mm:ss.FF", _
-                                          Nothing, Globalization.DateTimeStyles.None, ret.StartTime) _
+                                          Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, ret.StartTime) _
                     Then ret.StartTime = Nothing
                 If Not Date.TryParseExact(xpiter.Current.GetAttribute("end", ""), "yyyy-MM-ddTHH:mm:ss.FF", _
-                                          Nothing, Globalization.DateTimeStyles.None, ret.EndTime) _
+                                          Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, ret.EndTime) _
                     Then ret.EndTime = Nothing
                 xpiter.Current.MoveToParent()
                 Return ret
@@ -461,8 +461,8 @@ Friend MustInherit Class ModelDataBase
             '<stats start="2000-01-30T12:59:00.00" end="2000-01-30T12:59:55.50" duration="55.5" />
             Writer.WriteStartElement("stats")
             ' Written with the same pattern the reader expects, so saved times read back.
-            Writer.WriteAttributeString("start", Me.StartTime.ToString("yyyy-MM-ddTHH:mm:ss.FF"))
-            Writer.WriteAttributeString("end", Me.EndTime.ToString("yyyy-MM-ddTHH:mm:ss.FF"))
+            Writer.WriteAttributeString("start", Me.StartTime.ToString("yyyy-MM-ddTHH:mm:ss.FF", Globalization.CultureInfo.InvariantCulture))
+            Writer.WriteAttributeString("end", Me.EndTime.ToString("yyyy-MM-ddTHH:mm:ss.FF", Globalization.CultureInfo.InvariantCulture))
             ' The # pattern drops leading zeros and trailing fraction zeros. For example, 55.5
             ' seconds gives "55.5" and 0.25 gives ".25".
             Writer.WriteAttributeString("duration", Me.EndTime.Subtract(Me.StartTime).TotalSeconds.ToString("########.##"))
