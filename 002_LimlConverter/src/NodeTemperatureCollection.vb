@@ -94,7 +94,7 @@ Friend Class NodeTemperatureCollection
                         If convertTemperatures Then TempValue += 273.15
 
                         ' "temperature" entries overwrite an earlier value for the same node.
-                        Me(NID) = TempValue
+                        NativeValue(NID) = TempValue
                     Loop While xpiter.Current.MoveToNext("temperature", "")
                     xpiter.Current.MoveToParent()
                 End If
@@ -110,7 +110,7 @@ Friend Class NodeTemperatureCollection
                     If Exists(NID) Then
                         FileReadError("More than one temperature is defined on node " & NID & ". Only one value will be retained. ")
                     Else
-                        Me(NID) = TempValue
+                        NativeValue(NID) = TempValue
                     End If
                 Loop While xpiter.Current.MoveToNext("temperaturets", "")
                 xpiter.Current.MoveToParent()
