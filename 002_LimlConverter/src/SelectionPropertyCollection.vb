@@ -127,7 +127,7 @@ Friend Class SelectionPropertyCollection
     End Sub
     Public Sub New(ByVal isInitialConditions As Boolean)
         ViewChanges.Manager = True
-        Me.m_IsInitialConditions = True
+        Me.m_IsInitialConditions = isInitialConditions
     End Sub
 #End Region
 #Region "Loads"
@@ -1805,9 +1805,9 @@ Friend Class SelectionPropertyCollection
                 Next
                 Dim currentDictionary As New Dictionary(Of Integer, Double)
                 ' Starts a new spTemperature whenever a step jumps by more than one from the one
-                ' before, in the order the steps were added. Example: steps 0, 1, 2, 5, 6 give two
+                ' before, in increasing step order. Example: steps 0, 1, 2, 5, 6 give two
                 ' properties, {0, 1, 2} and {5, 6}.
-                For Each ts As Integer In Temperature.Keys
+                For Each ts As Integer In SortedTemperature.Keys
                     If ts > firstTimeStep + 1 Then
                         selectionProperties.Add(New spTemperature(currentDictionary, timeStepSize, namedSelection))
                         currentDictionary.Clear()
