@@ -257,7 +257,11 @@ Friend Class TimeStepCollection
                 If index > 0 Then
                     previousTime = TimeValuesAndSteps(index - 1)
                 End If
-                If (nextTime.TimeValue - ActiveTimeValue) > (ActiveTimeValue - previousTime.TimeValue) Then
+                If index >= TimeValuesAndSteps.Count AndAlso index > 0 Then
+                    Return previousTime.TimeStepID
+                ElseIf index = 0 Then
+                    Return nextTime.TimeStepID
+                ElseIf (nextTime.TimeValue - ActiveTimeValue) > (ActiveTimeValue - previousTime.TimeValue) Then
                     Return previousTime.TimeStepID
                 Else
                     Return nextTime.TimeStepID
