@@ -924,8 +924,11 @@ Friend Class ModelData
             End If
 
             ' Each factor is the file's constant divided by the standard value used here. For
-            ' example, a file storing stefan = 5.670373E-08 gives a factor of 1. If there is no
-            ' physics element, all three stay 0 and the factors passed are 0.
+            ' example, a file storing stefan = 5.670373E-08 gives a factor of 1. A constant that is
+            ' missing or 0 counts as the standard one, so its values are left unchanged.
+            If stefan = 0 Then stefan = 5.670373E-08
+            If mu0 = 0 Then mu0 = 1.2566370614359173E-06
+            If eps0 = 0 Then eps0 = 8.854187817620389E-12
             SelectionProperties.AdjustEmissivities(stefan / 5.670373E-08)
             Materials.AdjustPermeabilities(mu0 / 1.2566370614359173E-06)
             Materials.AdjustPermittivities(eps0 / 8.854187817620389E-12)

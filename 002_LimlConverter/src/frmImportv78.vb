@@ -76,28 +76,28 @@ Public Class frmImportv78
                 5.670373E-08 _
                 / s.UserValue)
         Else
-            Project.MDLModel.SelectionProperties.AdjustEmissivities(0)
+            Project.MDLModel.SelectionProperties.AdjustEmissivities(1)
         End If
         If NonZero(oldK.UserValue) Then
             Project.MDLModel.Materials.AdjustPermeabilities( _
                 1.2566370614359173E-06 _
                 / oldK.UserValue)
         Else
-            Project.MDLModel.Materials.AdjustPermeabilities(0)
+            Project.MDLModel.Materials.AdjustPermeabilities(1)
         End If
         If NonZero(oldE0.UserValue) Then
             Project.MDLModel.Materials.AdjustPermittivities( _
                 8.854187817620389E-12 _
                 / oldE0.UserValue)
         Else
-            Project.MDLModel.Materials.AdjustPermittivities(0)
+            Project.MDLModel.Materials.AdjustPermittivities(1)
         End If
         'change the values to the new constants
-        Project.MDLModel.SelectionProperties.AdjustEmissivities( _
+        If NonZero(s.UserValue) Then Project.MDLModel.SelectionProperties.AdjustEmissivities( _
             s.NativeValue / 5.670373E-08)
-        Project.MDLModel.Materials.AdjustPermeabilities( _
+        If NonZero(oldK.UserValue) Then Project.MDLModel.Materials.AdjustPermeabilities( _
             oldK.NativeValue / 1.2566370614359173E-06)
-        Project.MDLModel.Materials.AdjustPermittivities( _
+        If NonZero(oldE0.UserValue) Then Project.MDLModel.Materials.AdjustPermittivities( _
             oldE0.NativeValue / 8.854187817620389E-12)
     End Sub
 
