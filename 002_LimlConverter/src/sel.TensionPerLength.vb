@@ -54,7 +54,7 @@ Class spTensionPerLength : Inherits SelectionlessPropertyBase
         If fileFormatVersion = LimlFormatVersion.v8 Then
             Writer.WriteStartElement(TypeName)
             If Me.Suppressed Then Writer.WriteAttributeString("suppressed", "", BoolToWord(True))
-            Me.ScalarValue.WriteLimlFile(Writer, "value")
+            Me.ScalarValue.WriteLimlFile(Writer, "tensionperlength")
             Writer.WriteEndElement() 'tensionPerLength
         End If
     End Sub
