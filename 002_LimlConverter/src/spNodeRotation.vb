@@ -57,6 +57,7 @@ Friend Class spNodeRotation
 		copy.ScalarValue = ScalarValue.DeepCopy
 		copy.VectorValue = VectorValue.DeepCopy
 		copy.ManagerNodeExpanded = Me.ManagerNodeExpanded
+		copy.IsV7or80 = Me.IsV7or80
 		Return copy
 	End Function
 
