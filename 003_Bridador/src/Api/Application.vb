@@ -222,12 +222,15 @@ Public Class Application
         ' Forced on so the solver window closes by itself. Otherwise the script would wait on a
         ' window that a user has to close.
         AutoCloseSolver = True
-        frmMain.Solve(True)
-        ' The solve produces new solution data, so cached state from before the solve must not be
-        ' reused.
-        Common.InvalidatePoses()
-        ' Puts back the setting saved in a, so the user's own later solves behave as before.
-        AutoCloseSolver = a
+        Try
+            frmMain.Solve(True)
+            ' The solve produces new solution data, so cached state from before the solve must not be
+            ' reused.
+            Common.InvalidatePoses()
+        Finally
+            ' Puts back the setting saved in a, so the user's own later solves behave as before.
+            AutoCloseSolver = a
+        End Try
     End Sub
 
     ''' <summary>
