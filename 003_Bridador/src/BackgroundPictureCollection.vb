@@ -60,6 +60,9 @@ Class BackgroundPictureCollection
         ' is set.
         Delete(newPicture)
       End If
+    Else
+      Items.Add(newPicture)
+      ViewChanges.Manager = True
     End If
   End Sub
 
