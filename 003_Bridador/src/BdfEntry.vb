@@ -171,7 +171,8 @@ Public Class BdfEntry
           Dim format2 As String = New String("#"c, fieldWidth - 7)
           If result1.Length = fieldWidth + 2 Then
             result1 = value.ToString(" 0.0" & format2 & "E+00;-0.0" & format2 & "E+00")
-          ElseIf result1.Length = fieldWidth + 3 Then
+          End If
+          If result1.Length >= fieldWidth + 2 Then
             Dim format3 As String = New String("#"c, fieldWidth - 8)
             result1 = value.ToString(" 0.0" & format3 & "E+000;-0.0" & format3 & "E+000")
           End If
