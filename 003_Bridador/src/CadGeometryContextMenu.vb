@@ -122,7 +122,7 @@ Friend Class CadGeometryContextMenu
             If IO.Directory.Exists(IO.Path.GetDirectoryName(cadGeometry.AbsolutePath)) Then
                 fileDialog.InitialDirectory = IO.Path.GetDirectoryName(cadGeometry.AbsolutePath)
             Else
-                fileDialog.InitialDirectory = IO.Path.GetFileName(cadGeometry.AbsolutePath)
+                fileDialog.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
             End If
             If IO.File.Exists(cadGeometry.AbsolutePath) Then
                 fileDialog.FileName = cadGeometry.AbsolutePath
