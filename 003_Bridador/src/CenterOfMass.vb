@@ -22,8 +22,10 @@ Friend Class CenterOfMass
       NumberOfZeroMassElements = 0
       NumberOfElements = elements.Count
       Dim poses As List(Of ElementPose) = model.ElementPoses()
+      Dim position As Integer = 0
       For Each elemNum In elements
-         bgw.ReportProgress(elemNum / NumberOfElements)
+         position += 1
+         bgw.ReportProgress(position / NumberOfElements)
          Try
             Dim mass As Double = model.ElementMass(elemNum, poses(elemNum))
             ' Zero-mass elements are counted but add nothing to nm or totalMass.
