@@ -80,6 +80,8 @@ Class CodeAsterSolverRunner
     End Sub
 
     Public Sub Start()
+        If Me.Running Then Return
+
         'Ensures configurations have been saved properly
         CommonCode.Project.Configurations.ResetDeepCopy(True)
 
@@ -92,8 +94,6 @@ Class CodeAsterSolverRunner
             MsgBox("Cannot solve. " & vbNewLine & CanSolveText)
             Exit Sub
         End If
-
-        If Me.Running Then Return
 
         CommonUtilities.Autosave()
 
