@@ -136,14 +136,37 @@ Partial Friend Class CommFileBuilder
         Dim shellGroupNames = NameTuple(groups.Select(Function(group) group.GroupName))
         Dim valueIndex = 0
 
-        Dim formateTempVal = Function(val As Double?) As String
-                                 If val Is Nothing Then Return shellGroupNames
+        Dim formatTemp = Function(temp As Double) As String
+                             ' For shells the same value is written to all four components,
+                             ' e.g. 20 gives "20, 20, 20, 20", so the temperature is uniform
+                             ' through the thickness.
+                             If isShell Then Return AsterNumber(temp) & ", " & AsterNumber(temp) & ", " & AsterNumber(temp) & ", " & AsterNumber(temp)
+                             Return AsterNumber(temp)
+                         End Function
 
-                                 ' For shells the same value is written to all four components,
-                                 ' e.g. 20 gives "(20, 20, 20, 20)", so the temperature is uniform
-                                 ' through the thickness.
-                                 If isShell Then Return "(" & AsterNumber(val.Value) & ", " & AsterNumber(val.Value) & ", " & AsterNumber(val.Value) & ", " & AsterNumber(val.Value) & ")"
-                                 Return AsterNumber(val.Value)
+        Dim formateTempVal = Function(val As Double?) As String
+                                 valueIndex += 1
+                                 Dim fieldName = "tfld_" & valueIndex
+                                 If val Is Nothing Then
+                                     WriteTempField(fieldName, "NOEU_TEMP_R", formatTemp(refTemp))
+                                     Return fieldName
+                                 End If
+
+                                 Sb.AppendLine(fieldName & " = CREA_CHAMP(")
+                                 Sb.AppendLine("    TYPE_CHAM='NOEU_TEMP_R',")
+                                 Sb.AppendLine("    OPERATION='AFFE',")
+                                 Sb.AppendLine("    MAILLAGE=mesh,")
+                                 Sb.AppendLine("    AFFE=(")
+                                 Sb.AppendLine("        _F(TOUT='OUI', " & operands & "VALE=" & If(isShell, "(" & formatTemp(refTemp) & ")", formatTemp(refTemp)) & "),")
+                                 For g = 0 To nodeGroupNames.Count - 1
+                                     Dim groupSource = temperatureSources(g)
+                                     Dim groupTemp As Double = If(groupSource.TimeFunction Is Nothing, groupSource.Constant, groupSource.TimeFunction.NativeValue(val.Value, Nothing))
+                                     Sb.AppendLine("        _F(GROUP_NO='" & nodeGroupNames(g) & "', " & operands & "VALE=" & If(isShell, "(" & formatTemp(groupTemp) & ")", formatTemp(groupTemp)) & "),")
+                                 Next
+                                 Sb.AppendLine("    ),")
+                                 Sb.AppendLine(")")
+                                 Sb.AppendLine()
+                                 Return fieldName
                              End Function
 
         Dim Series As New List(Of KeyValuePair(Of Double, Double?))
