@@ -365,7 +365,7 @@ Partial Friend Class CommFileBuilder
         ' The step limit is merged in as an extra time. Period 10, maximum step 2 and outputs
         ' {2.5, 5} give the times 0, 2, 2.5, 5 and 10.
         For Each time As Double In outputTimes.Concat({stepLimit}).OrderBy(Function(t) t)
-            If time < timePeriod - epsilon Then
+            If time > epsilon AndAlso time < timePeriod - epsilon Then
                 ' Times within epsilon of the previous one, or of the end, are skipped. The end is
                 ' always appended on its own.
                 If times.Count = 0 OrElse time > times(times.Count - 1) + epsilon Then times.Add(time)
