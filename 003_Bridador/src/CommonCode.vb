@@ -143,10 +143,11 @@ Class TimeProfiler
 
 	Public Function Report() As String
 		Dim output As New System.Text.StringBuilder
-		' A report is made only when every begun section has ended. Ending the root here adds its
-		' time again on each further call.
+		' A report is made only when every begun section has ended. The root is restarted after
+		' ending, so a further call adds only the time since the last report.
 		If CurrentNode Is Root Then
 			CurrentNode.EndSection()
+			CurrentNode.Restart()
 			output.Append(Root.Report(0))
 		Else
 			output.Append("Error: Root section not completed." & vbCrLf)
