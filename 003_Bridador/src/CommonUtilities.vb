@@ -303,6 +303,7 @@ Module CommonUtilities
             End If
         Next
         nameTidy = sb.ToString
+        If nameTidy = "" Then nameTidy = "Unnamed"
 
 
         If firstCharNotANumber And Char.IsNumber(nameTidy.Chars(0)) Then
