@@ -220,8 +220,8 @@ Friend Class ConfigurationCollection
             For Each h As EventHandler In frmMain.TabEnterHandlers
                 RemoveHandler TabPage.Enter, h
             Next
-            frmMain.TabEnterHandlers.Clear()
         Next
+        frmMain.TabEnterHandlers.Clear()
 
         ' The focus leaves the pages first; a focused control removed with its page makes the
         ' tab strip take the focus part-way through the clear.
