@@ -1677,9 +1677,9 @@ Friend MustInherit Class CurvedShell
         Case ElementMatrices.IntegralMode.NormalPressure
           Dim pDtau As Double = scalar.Invoke(xAtIP)
           For localNode = 1 To Me.ThisElement.Etype
-            ' tInt sets the pressure direction: along g1 × g2 for face 5 and against it for face
+            ' The face sets the pressure direction: along g1 × g2 for face 5 and against it for face
             ' 6.
-            Dim contribution As VectorDouble = dA.Times(N(localNode) * rsWeight * pDtau * tInt)
+            Dim contribution As VectorDouble = dA.Times(N(localNode) * rsWeight * pDtau * If(faceId = 6, -1.0, 1.0))
             integral(localNode * 3 - 2, 1) += contribution.X
             integral(localNode * 3 - 1, 1) += contribution.Y
             integral(localNode * 3 - 0, 1) += contribution.Z
