@@ -260,7 +260,7 @@ Class DocGenerator
                     ' System.Void maps to an empty list, so methods with no return value get no
                     ' Returns row.
                     If returnPythonTypeList.Count > 0 Then
-                        sb.Append("{\pardd\li5000\fi-4280\tx3000\tx5000 Returns\tab ")
+                        sb.Append("{\pard\li5000\fi-4280\tx3000\tx5000 Returns\tab ")
 
                         Dim or_needed As String = ""
                         For Each pythonType As String In returnPythonTypeList
