@@ -75,16 +75,13 @@ Friend Class DxfArcOrCircle
         Dim nodes(numNodes) As Integer
         For i As Integer = 0 To numNodes - 1
             Dim angle As Double = (endRad - startRad) * i / (numNodes - 1) + startRad
-            nodes(i) = model.AddNode(Radius * Cos(angle), Radius * Sin(angle), 0)
+            nodes(i) = model.AddNode(Radius * Cos(angle) + CenterX, Radius * Sin(angle) + CenterY, CenterZ)
         Next
-        ' Points are made around the origin, so turning them into the extrusion's plane does not
-        ' move the center, which is added afterwards.
+        ' Points are made in the entity's own plane, center included, so turning them into the
+        ' extrusion's plane places the center along with them.
         Dim rotationMatrix As LittleMatrix = DxfFile.RotationMatrix(New VectorDouble(ExtrusionX, ExtrusionY, ExtrusionZ))
         For i As Integer = 0 To numNodes - 1
             rotationMatrix.Times(model.Mesh.Coordinates(nodes(i)))
-            model.Mesh.X(nodes(i)) += CenterX
-            model.Mesh.Y(nodes(i)) += CenterY
-            model.Mesh.Z(nodes(i)) += CenterZ
         Next
         For i As Integer = 0 To numElem - 1
             model.AddElement(ShapeType.LINE3, nodes(i * 2), nodes(i * 2 + 1), nodes(i * 2 + 2))
