@@ -41,7 +41,7 @@ Friend Class ElementCoordinateSystem
                 d1 = d1.Minus(edgeDirection1.Plus(edgeDirection4))
                 Dim x0 As VectorDouble = d1.Normalized()
 
-                Dim z As VectorDouble = x0.Cross(x1)
+                Dim z As VectorDouble = x0.Cross(x1).Normalized()
 
                 ' x bisects x0 and x1. Example with the usual cross product: x0 = (1,0,0) and x1 =
                 ' (0,1,0) give z = (0,0,1), x ≈ (0.707,0.707,0), y = (1,0,0) and y1 = (0,1,0).
