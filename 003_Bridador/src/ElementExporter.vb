@@ -4,7 +4,12 @@ Friend Class ElementExporter
     Public Sub New(elementFileName As String, matrixFileName As String)
         ' False overwrites existing files.
         ElementFile = My.Computer.FileSystem.OpenTextFileWriter(elementFileName, False, System.Text.Encoding.ASCII)
-        MatrixFile = My.Computer.FileSystem.OpenTextFileWriter(matrixFileName, False, System.Text.Encoding.ASCII)
+        Try
+            MatrixFile = My.Computer.FileSystem.OpenTextFileWriter(matrixFileName, False, System.Text.Encoding.ASCII)
+        Catch
+            ElementFile.Close()
+            Throw
+        End Try
     End Sub
 
     Public Sub ExportElement(etype As Integer, coordinates As VectorDouble(), matrix As LittleMatrix)
