@@ -449,9 +449,9 @@ Friend Class ElementImplementation
             Return _TopologyError
         End Get
         Set(value As Boolean?)
-            ' A nullable comparison with a Nothing operand is not True, so the HasValue check is
-            ' what makes setting Nothing always invalidate the bad-element display.
-            If value <> _TopologyError OrElse Not value.HasValue Then _DisplayInvalidator.InvalidateBadElemIds()
+            ' Equals treats an unknown stored value as different from True or False, and the
+            ' HasValue check is what makes setting Nothing always invalidate the bad-element display.
+            If Not value.Equals(_TopologyError) OrElse Not value.HasValue Then _DisplayInvalidator.InvalidateBadElemIds()
             _TopologyError = value
         End Set
     End Property
