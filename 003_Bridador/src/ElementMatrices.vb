@@ -1240,6 +1240,8 @@ Friend Class ElementMatrices
                 localMatrix = New LittleMatrix(numNodesFace, 1)
             Case IntegralMode.ScalarToMatrix
                 localMatrix = New LittleMatrix(numNodesFace, numNodesFace)
+            Case IntegralMode.VectorToVector
+                localMatrix = New LittleMatrix(3, 1)
         End Select
         Dim coordinates2() As VectorDouble = If(deformedCoordinates, thisElement.GetAllCoordinatesNonDeformed(Nothing))
         Dim faceToElementNode(numNodesFace) As Integer
@@ -1327,6 +1329,11 @@ Friend Class ElementMatrices
                     Next
                 Case IntegralMode.ScalarToSingleScalar
                     localMatrix(1, 1) += weight * radius * scalar(position)
+                Case IntegralMode.VectorToVector
+                    Dim multiple As VectorDouble = vector(position).Times(weight * radius)
+                    localMatrix(1, 1) += multiple.X
+                    localMatrix(2, 1) += multiple.Y
+                    localMatrix(3, 1) += multiple.Z
             End Select
         Next gaussPoint
         Return localMatrix
