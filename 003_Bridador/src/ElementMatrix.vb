@@ -230,15 +230,15 @@ Friend Class ElementMatrix
 		Get
 			Dim row As Integer = Index(nodeRow, dofRow)
 			Dim col As Integer = Index(nodeCol, dofCol)
-			' A zero index means the dof type is not listed for node 1; reading gives 0 and
-			' writing does nothing.
-			If row > 0 And col > 0 Then Return Matrix(row, col)
+			' A zero index or a dof type that is not listed means the entry is absent; reading
+			' gives 0 and writing does nothing.
+			If row > 0 And col > 0 And DofReverse(CInt(dofRow)) > 0 And DofReverse(CInt(dofCol)) > 0 Then Return Matrix(row, col)
 			Return 0
 		End Get
 		Set(ByVal value As Double)
 			Dim row As Integer = Index(nodeRow, dofRow)
 			Dim col As Integer = Index(nodeCol, dofCol)
-			If row > 0 And col > 0 Then
+			If row > 0 And col > 0 And DofReverse(CInt(dofRow)) > 0 And DofReverse(CInt(dofCol)) > 0 Then
 				Matrix(row, col) = value
 				If EnforceSymmetry Then Matrix(col, row) = value
 			End If
@@ -289,7 +289,7 @@ Friend Class ElementMatrix
 							nc_low = 1
 						End If
 						For nc = nc_low To NumberOfNodes
-							Value(nr, row, nc, col) += otherMatrix.Value(nr, row, nc, col)
+							If Not EnforceSymmetry OrElse nc > nr OrElse CInt(col) >= CInt(row) Then Value(nr, row, nc, col) += otherMatrix.Value(nr, row, nc, col)
 						Next
 					Next
 				Next
