@@ -31,6 +31,7 @@ Friend Class ElementStressFunctions
                     jacobian(2, 2) += ps(n) * nodeCoordinates(n).Y
                 Next
                 Dim inverseJacobian As LittleMatrix = jacobian.Inverse(False, False)
+                If inverseJacobian Is Nothing Then Throw New SolverException("Invalid element shape for element " & thisElement.ElemId)
                 For row As Integer = 1 To 2
                     For col As Integer = 1 To 2
                         gradMat(row, col) = inverseJacobian(row, col)
