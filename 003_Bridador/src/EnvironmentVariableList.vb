@@ -9,7 +9,7 @@ Friend Class EnvironmentVariableList
         ' alike.
         Dim lines() As String = multilineText.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
         For Each line As String In lines
-            Dim parts() As String = line.Split(New Char() {"="c})
+            Dim parts() As String = line.Split(New Char() {"="c}, 2)
             ' Lines without "=" are skipped; names and values are trimmed, and a repeated name
             ' keeps the last value.
             If parts.Length >= 2 Then
