@@ -372,6 +372,7 @@ Friend Class ExternalSolver
             messageWindow.TxtMessage.Text = "Error opening solution file " & SolutionFullFileName & vbCrLf & vbCrLf & ex.Message
             'make message window closer to top
             CommonCode.UIState.ShowForm(messageWindow, True)
+            Return
         End Try
         Dim originalProject = New ProjectClass(Me.StoredProject, True)
         'Deal with reinterpretations.
