@@ -25,7 +25,7 @@ Class F06Common
     Dim result As Double
     ' Blank or clipped text fails to parse and throws. A field read past the end of a short line
     ' is an error, not zero.
-    If Not Double.TryParse(text, result) Then
+    If Not Double.TryParse(text, System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, result) Then
       Throw New Exception("Cannot parse number at position " & startIndex1 & " of line" & vbCrLf & line)
     End If
     Return result
