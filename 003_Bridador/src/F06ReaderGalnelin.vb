@@ -167,8 +167,8 @@ Class F06ReaderGalnelin
 
       ElseIf line.Contains("S T R E S S E S   I N   T H R E E - D I M E N S I O N A L   S O L I D") Or
              line.Contains("S T R E S S E S   I N   S O L I D   T E T R A H E D R O N   E L E M E N T S") Then
-        ' Two lines are skipped, and the third gives the element id in columns 2-9. The id is read
-        ' once per title, not once per row group.
+        ' Two lines are skipped, and the third gives the element id in columns 2-9. Each point-0
+        ' row then gives the id of the element it starts.
         If SolidStress Is Nothing Then SolidStress = New Dictionary(Of Integer, List(Of Vector6))
         GetNextLine()
         GetNextLine()
@@ -184,6 +184,7 @@ Class F06ReaderGalnelin
           ' That row's own values are not kept, and its two following lines are skipped. If a
           ' table's first row is not a point-0 row, the dictionary lookup below throws.
           If F06Common.Number(line, 10, 8) = 0 Then
+            elementId = F06Common.Number(line, 2, 8)
             SolidStress(elementId) = New List(Of Vector6)
             SolidStress(elementId).Add(New Vector6)
             point = 0
@@ -217,6 +218,7 @@ Class F06ReaderGalnelin
 
           ' Same row layout as the solid stress table.
           If F06Common.Number(line, 10, 8) = 0 Then
+            elementId = F06Common.Number(line, 2, 8)
             SolidStrain(elementId) = New List(Of Vector6)
             SolidStrain(elementId).Add(New Vector6)
             point = 0
