@@ -68,8 +68,9 @@ Friend Class FaceTriangle
         If direction Is Nothing Then
             direction = Normal() 'Do a hit test in the face parallel direction (projected)
         Else
-            direction.Value.Normalize() 'projecting the direction onto the face and normalize
-            direction = direction.Value.Times(direction.Value.Dot(Normal()))
+            Dim unitDirection = direction.Value
+            unitDirection.Normalize() 'projecting the direction onto the face and normalize
+            direction = unitDirection.Times(unitDirection.Dot(Normal()))
         End If
         Dim directionMagnitudeSquared = direction.Value.Magnitude() ^ 2
         ' Each weight is a sub-triangle area over the whole area, found with triple products. With
