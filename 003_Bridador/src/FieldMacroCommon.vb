@@ -384,7 +384,7 @@ Partial Class FieldMacroCommon
     End Sub
 
     Private Sub GenerateTwistAngle(model As ModelData, fieldVariables As SolutionVariableCollection, poses As List(Of ElementPose))
-        If fieldVariables.ElementItem(FieldVariableType.TwistAngle) Is Nothing AndAlso (model.AnalysisType = AnalysisTypeType.Static3D Or model.AnalysisType = AnalysisTypeType.DynResp3D) Then
+        If fieldVariables.ElementItem(FieldVariableType.TwistAngle) Is Nothing AndAlso (model.AnalysisType = AnalysisTypeType.Static3D Or model.AnalysisType = AnalysisTypeType.Eigen3D Or model.AnalysisType = AnalysisTypeType.DynResp3D) Then
             For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Beam Or ElementType.SpringDamperGap)
                 If element.HasMechanics() Then
                     ' Trusses carry no rotation degrees of freedom, so their twist is written as
@@ -1151,7 +1151,7 @@ Partial Class FieldMacroCommon
             Case FieldVariableType.SectionForceU
                 Select Case solver
                     Case SolverType.Internal
-                        Return analysisType = AnalysisTypeType.MinCode Or analysisType = AnalysisTypeType.Static3D Or analysisType = AnalysisTypeType.Nonlinear3D Or analysisType = AnalysisTypeType.DynResp2D Or analysisType = AnalysisTypeType.DynResp3D
+                        Return analysisType = AnalysisTypeType.MinCode Or analysisType = AnalysisTypeType.Static3D Or analysisType = AnalysisTypeType.DynResp2D Or analysisType = AnalysisTypeType.DynResp3D
                     Case SolverType.CCX
                         Return analysisType = AnalysisTypeType.MinCode Or analysisType = AnalysisTypeType.Static3D Or analysisType = AnalysisTypeType.Nonlinear3D Or analysisType = AnalysisTypeType.DynResp2D Or analysisType = AnalysisTypeType.DynResp3D Or analysisType = AnalysisTypeType.NonlinearDynResp3D Or analysisType = AnalysisTypeType.Eigen3D
                     Case SolverType.Radioss
