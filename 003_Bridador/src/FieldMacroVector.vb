@@ -256,7 +256,7 @@ Partial Friend Class FieldMacroVector
             For Each element As ElementWrapper In New FilteredElements(model, Dimension._3D, ElementType.Continuum)
                 If element.Dofs().Contains(PointLoad.PointLoadType.ElectricPotential) Then
                     Dim electricField() As VectorDouble = fieldVariables.GradOfFieldVariable(element, FieldVariableType.ElectricPotential)
-                    Dim piezoElectricStrains() As Vector6
+                    Dim piezoElectricStrains() As Vector6 = Nothing
                     If element.IsPiezoElectric() Then
                         ' Strains need nodal displacements. Without them, only the dielectric
                         ' term is used.
