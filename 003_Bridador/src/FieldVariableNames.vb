@@ -83,8 +83,8 @@ Friend Class FieldVariableNames
     'Function to test if a variable is a user-defined value
     Public Shared Function IsUserDefined(fieldVariableId As FieldVariableType) As Boolean
         ' Only the position inside a 400-id block counts, so a ply id whose base is above 200 is
-        ' also user-defined. An exact multiple of 400 gives 0 and counts as predefined.
-        Return (fieldVariableId Mod VariablesPerSubLayer > PredefinedVariablesPerSubLayer) 'Value is user defined if we are above the block reserved for predefined variables
+        ' also user-defined. An exact multiple of 400 is the last id of its block.
+        Return (BaseVariableId(fieldVariableId) > PredefinedVariablesPerSubLayer) 'Value is user defined if we are above the block reserved for predefined variables
     End Function
 
     ''' <summary>
