@@ -61,7 +61,7 @@ Class FormulaToPiecewise
                 maxIndex = index
             End If
         Next
-        If maxDistance > Epsilon Then
+        If maxDistance > Epsilon AndAlso Epsilon > 0 Then
             SubDivide(startIndex, maxIndex)
             Keep(maxIndex)
             SubDivide(maxIndex, endIndex)
