@@ -303,7 +303,7 @@ Friend Class FrdFile
                     Dim numEntities As Integer = 0
                     Dim lstr As Integer = ValInt(GetField(ln, 18, 5, Lines, Index))
 
-                    ' Indexed by component number 1 to ncomps; slot 0 is unused.
+                    ' Indexed by present-component count 1 to numEntities; slot 0 is unused.
                     Dim fieldVariableTypes(ncomps) As FieldVariableType
                     Dim ictype As Integer
 
@@ -501,7 +501,7 @@ Friend Class FrdFile
                                 ' same variable when the name appears again.
                                 If fieldVar = 0 Then fieldVar = FieldVariableNames.GetInstance.
                                     AddOrFindUserDefinedVariable(aname & "_" & ty)
-                                fieldVariableTypes(cn) = fieldVar
+                                fieldVariableTypes(numEntities) = fieldVar
                             Else
                                 If ictype = 12 Then
                                     Throw New System.Exception("Entity """ & ty &
