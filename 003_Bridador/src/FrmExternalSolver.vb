@@ -615,6 +615,10 @@ Friend Class FrmExternalSolver
 
     ''' <remarks>Called by main from non gui thread</remarks>
     Public Sub SolveFinished()
+        If InvokeRequired Then
+            Invoke(New MethodInvoker(AddressOf SolveFinished))
+            Return
+        End If
         ' With Finished set, UpdatePartialSolutionButton always disables the load button. Turning
         ' off the watcher first stops later file events from running it again.
         Finished = True
