@@ -7,13 +7,16 @@ Public Class FrmLinkRenvonix
         CboRenvonixDirectory.Text = My.Settings.RenvonixDirectory
 
         Dim renvonixSubKey = "SOFTWARE\Renvonix, Inc.\Renvonix Design"
-        Dim renvonixKey = Registry.LocalMachine.OpenSubKey(renvonixSubKey)
-        If renvonixKey IsNot Nothing Then
-            For Each versionSubKey In renvonixKey.GetSubKeyNames
-                Dim version As String = CStr(Microsoft.Win32.Registry.LocalMachine.OpenSubKey(renvonixSubKey & "\" & versionSubKey).GetValue("HomeDirectory"))
-                CboRenvonixDirectory.Items.Add(version)
-            Next
-        End If
+        Using renvonixKey = Registry.LocalMachine.OpenSubKey(renvonixSubKey)
+            If renvonixKey IsNot Nothing Then
+                For Each versionSubKey In renvonixKey.GetSubKeyNames
+                    Using versionKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(renvonixSubKey & "\" & versionSubKey)
+                        Dim version As String = CStr(versionKey.GetValue("HomeDirectory"))
+                        If version IsNot Nothing Then CboRenvonixDirectory.Items.Add(version)
+                    End Using
+                Next
+            End If
+        End Using
         If CboRenvonixDirectory.Items.Count = 0 Then 'Renvonix is not installed
             CboRenvonixDirectory.Items.Add(RenvonixInterface.RenvonixName & " is not installed.")
             CboRenvonixDirectory.Enabled = False
