@@ -296,9 +296,10 @@ Friend Class GeomArea
                 ' Mirror of un, fine at the far end: for n = 4, ue = 0, 0.4, 0.7, 0.9, 1.
                 ue(segstartU) = 1 - un(segmentsU - segstartU)
             Next segstartU
+            p = segmentsV / 2 * (segmentsV + 1)
             For segstartV = 0 To segmentsV
-                vn(segstartV) = un(segstartV)
-                ve(segstartV) = ue(segstartV)
+                vn(segstartV) = segstartV * (segstartV + 1) / 2 / p
+                ve(segstartV) = 1 - (segmentsV - segstartV) * (segmentsV - segstartV + 1) / 2 / p
             Next
         End If
 
