@@ -120,7 +120,7 @@ Friend Class GeometryAssemblyOperations
                 fd.InitialDirectory = System.IO.Path.GetDirectoryName(Assembly.AbsolutePath)
             Else
                 'The directory may have been renamed making the path invalid
-                fd.InitialDirectory = System.IO.Path.GetFileName(Assembly.AbsolutePath)
+                fd.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
             End If
             If System.IO.File.Exists(Assembly.AbsolutePath) Then
                 fd.FileName = Assembly.AbsolutePath
