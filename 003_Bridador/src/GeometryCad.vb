@@ -708,7 +708,7 @@ Friend Class GeometryCad
 
                     Else
                         badMatch = True
-                        DebugLog.GetInstance.AppendLine("      " & If(triExists, surfaceId, "-").PadRight(14, " ") & If(mesExists, surfaceId, "-").PadRight(5, " "), DebugLog.LogLevel.Info)
+                        DebugLog.GetInstance.AppendLine("      " & If(triExists, surfaceId.ToString, "-").PadRight(14, " ") & If(mesExists, surfaceId.ToString, "-").PadRight(5, " "), DebugLog.LogLevel.Info)
                     End If
                 Next
                 DebugLog.GetInstance.AppendLine("Count " & meshPreviewSurfaces.Count.ToString.PadRight(14, " ") & meshedSurfaceIds.Count.ToString.PadRight(5, " "), DebugLog.LogLevel.Info)
