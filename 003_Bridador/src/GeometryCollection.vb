@@ -45,6 +45,7 @@ Friend Class GeometryCollection
         For Each Assembly As GeometryAssembly In incomingGeometry.Assemblies
             Assemblies.Add(Assembly.DeepCopy(spareIds, mapping))
         Next
+        Me.InvalidateExploder()
         ViewChanges.Manager = True
         Return mapping
     End Function
@@ -420,7 +421,7 @@ Friend Class GeometryCollection
     End Sub
 
     Public Sub UpdateUnitSystem(system As UnitSystem)
-        For Each item In Items.Values
+        For Each item In CadGeometries()
             item.UpdateUnitSystem(system)
         Next
     End Sub
