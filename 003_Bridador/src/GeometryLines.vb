@@ -119,7 +119,7 @@ Class GeometryLines
                 'Loop through triangles and find out whether the ray intersects any triangle.
                 If RayTriangleIntersect(vector, rayDirection, vertexArray(i * 3 + 0).position, vertexArray(i * 3 + 1).position, vertexArray(i * 3 + 2).position, 0, 0, localDistance) Then
                     'If so, add the triangle's entity to the possible pick list
-                    entityDictionary(e) = localDistance
+                    entityDictionary(e) = -localDistance
                     ' Only the first triangle hit is recorded for an entity, so its stored value
                     ' comes from that triangle rather than the nearest one.
                     Exit For
