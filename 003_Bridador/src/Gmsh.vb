@@ -40,9 +40,9 @@ Class Gmsh
 
             ' A zero size means the option is left unset. Sizes are written in millimetres, the
             ' same unit the ball fields use.
-            If parameters.MaxElementSize.NativeValue <> 0 Then output.AppendLine("Mesh.MeshSizeMax = " & parameters.MaxElementSize.ValueInMillimeter.ToString & ";")
-            If parameters.MinElementSize.NativeValue <> 0 Then output.AppendLine("Mesh.MeshSizeMin = " & parameters.MinElementSize.ValueInMillimeter.ToString & ";")
-            If parameters.ElementSizeFactor <> 0 Then output.AppendLine("Mesh.MeshSizeFactor = " & parameters.ElementSizeFactor.ToString & ";")
+            If parameters.MaxElementSize.NativeValue <> 0 Then output.AppendLine("Mesh.MeshSizeMax = " & parameters.MaxElementSize.ValueInMillimeter.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
+            If parameters.MinElementSize.NativeValue <> 0 Then output.AppendLine("Mesh.MeshSizeMin = " & parameters.MinElementSize.ValueInMillimeter.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
+            If parameters.ElementSizeFactor <> 0 Then output.AppendLine("Mesh.MeshSizeFactor = " & parameters.ElementSizeFactor.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
             If parameters.SizeFromCurvature Then output.AppendLine("Mesh.MeshSizeFromCurvature = 1;")
             If parameters.MeshAlgorithm <> 0 Then output.AppendLine("Mesh.Algorithm = " & parameters.MeshAlgorithm.ToString & ";")
             If parameters.SecondOrder Then output.AppendLine("Mesh.SecondOrderIncomplete = 1;")
@@ -95,12 +95,12 @@ Class Gmsh
         maxSize *= 1000
         position = position.Times(1000)
         commandList.AppendLine("Field[" & fieldId.ToString & "] = Ball;")
-        commandList.AppendLine("Field[" & fieldId.ToString & "].Radius = " & radius.ToString & ";")
-        commandList.AppendLine("Field[" & fieldId.ToString & "].VIn = " & maxSize.ToString & ";")
-        commandList.AppendLine("Field[" & fieldId.ToString & "].VOut = " & outerRadius.ToString & ";")
-        commandList.AppendLine("Field[" & fieldId.ToString & "].XCenter = " & position.X.ToString & ";")
-        commandList.AppendLine("Field[" & fieldId.ToString & "].YCenter = " & position.Y.ToString & ";")
-        commandList.AppendLine("Field[" & fieldId.ToString & "].ZCenter = " & position.Z.ToString & ";")
+        commandList.AppendLine("Field[" & fieldId.ToString & "].Radius = " & radius.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
+        commandList.AppendLine("Field[" & fieldId.ToString & "].VIn = " & maxSize.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
+        commandList.AppendLine("Field[" & fieldId.ToString & "].VOut = " & outerRadius.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
+        commandList.AppendLine("Field[" & fieldId.ToString & "].XCenter = " & position.X.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
+        commandList.AppendLine("Field[" & fieldId.ToString & "].YCenter = " & position.Y.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
+        commandList.AppendLine("Field[" & fieldId.ToString & "].ZCenter = " & position.Z.ToString(Globalization.CultureInfo.InvariantCulture) & ";")
         If fieldId > 1 Then fieldIds.Append(", ")
         fieldIds.Append(fieldId.ToString)
         fieldId += 1
