@@ -318,7 +318,8 @@ Class GmshFile
                                     ' Each line holds the element id, the value count, then the
                                     ' values node by node. For example, with 3 components, node k
                                     ' = 2 and component j = 1 read token (2 - 1) * 3 + 1 + 1 = 5.
-                                    model.TimeSteps.ElementValue(timeStep, fieldVariableIds(j), elemNum, k) =
+                                    model.TimeSteps.ElementValue(timeStep, fieldVariableIds(j), elemNum,
+                                        GmshToNativeNode(model.Element(elemNum).Shape, k)) =
                                         ValDbl(gmshSplit((k - 1) * numberOfComponents + j + 1))
                                 Next k
                             Next j
@@ -502,6 +503,8 @@ Class GmshFile
             Select Case i
                 Case 1
                     variableName = Regex.Replace(reader.ReadLine, "\s+", " ").Trim(""""c, " "c, vbTab)
+                Case Else
+                    reader.ReadLine()
             End Select
         Next i
 
@@ -511,6 +514,8 @@ Class GmshFile
             Select Case i
                 Case 1
                     NativeTimestepTime = ValDbl(Regex.Replace(reader.ReadLine, "\s+", " "))
+                Case Else
+                    reader.ReadLine()
             End Select
         Next i
 
@@ -526,6 +531,8 @@ Class GmshFile
                     numberOfComponents = ValInt(Regex.Replace(reader.ReadLine, "\s+", " "))
                 Case 3 'Number of nodes in view
                     numberOfNodesOrElementsInView = ValInt(Regex.Replace(reader.ReadLine, "\s+", " "))
+                Case Else
+                    reader.ReadLine()
             End Select
         Next i
 
