@@ -46,6 +46,8 @@ Friend Class InpBlockBeamGeneralSection
         ElsetName = rawBlock(ParamELSET)
         MaterialName = rawBlock(ParamMATERIAL)
         SectionName = rawBlock(ParamSECTION)
+        If Not String.IsNullOrEmpty(rawBlock(ParamOFFSET1)) Then Offset1 = CommonCode.ParseFortranDouble(rawBlock(ParamOFFSET1))
+        If Not String.IsNullOrEmpty(rawBlock(ParamOFFSET2)) Then Offset2 = CommonCode.ParseFortranDouble(rawBlock(ParamOFFSET2))
         Dim NumberOfGeometryItems As Integer
         ' Any prefix of PIPE, such as P or PI, is accepted and stored as PIPE.
         If SectionPipe.StartsWith(SectionName) Then
@@ -117,6 +119,8 @@ Friend Class InpBlockBeamGeneralSection
                         mecwaymat.GeometricType = MaterialTypeType.UniformGeneralSection
                 End Select
 
+            Else
+                conversionErrors.Add(InpFile.MessageHeader(Me) & "Material " & MaterialName & " does not exist.")
             End If
             Dim component = model.Components.Add(KeyWord)
             model.Components.Material(component) = mecwaymat

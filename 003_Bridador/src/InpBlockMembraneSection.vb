@@ -60,8 +60,8 @@ Friend Class InpBlockMembraneSection
         ' An unknown ELSET skips the whole section without adding a conversion error.
         If elset Is Nothing Then Return
         Dim material As MaterialProperties = Nothing
-        ' If the material is undefined, the component is still created and its elements assigned,
-        ' with a Nothing material.
+        ' If the material is undefined, it is reported and the component is still created and its
+        ' elements assigned, with a Nothing material.
         If inpModel.Material(MaterialName) IsNot Nothing Then
             material = model.Materials.Add(MaterialName)
             inpModel.Material(MaterialName).ToModel(material, conversionErrors)
@@ -69,6 +69,8 @@ Friend Class InpBlockMembraneSection
             ' The thickness is stored as the plate's first geometric property.
             material.Prop(Bridador.MaterialProp.FirstGeometric) = Thickness
 
+        Else
+            conversionErrors.Add(InpFile.MessageHeader(Me) & "Material " & MaterialName & " does not exist.")
         End If
 
         ' The component is named after the keyword, not the section or set.

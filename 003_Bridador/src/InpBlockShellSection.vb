@@ -166,8 +166,8 @@ Friend Class InpBlockShellSection
 
         'Material for components
         Dim newMaterial As MaterialProperties
-        ' If the material is not found, newMaterial stays Nothing and the component gets no
-        ' material.
+        ' If the material is not found, newMaterial stays Nothing, the component gets no
+        ' material and the missing material is reported.
         If inpModel.Material(MaterialName) IsNot Nothing Then
             'Material
             newMaterial = model.Materials.Add(MaterialName)
@@ -176,6 +176,8 @@ Friend Class InpBlockShellSection
             ' The shell thickness is carried as the first geometric property of a plate
             ' material.
             newMaterial.Prop(MaterialProp.FirstGeometric) = Thickness
+        ElseIf Not IsComposite Then
+            conversionErrors.Add(InpFile.MessageHeader(Me) & "Material " & MaterialName & " does not exist.")
         End If
 
         'New component
