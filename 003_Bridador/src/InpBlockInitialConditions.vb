@@ -78,7 +78,7 @@ Friend Class InpBlockInitialConditions
 
         ' TYPE may be given as any leading part of TEMPERATURE, for example TEMP. Any other type
         ' is reported and its data lines are skipped.
-        If TypeTEMPERATURE.StartsWith(typeValue) Then
+        If typeValue IsNot Nothing AndAlso TypeTEMPERATURE.StartsWith(typeValue) Then
             InitialConditionsType = InitialConditionsTypeType.Temperature
         Else
             InitialConditionsType = InitialConditionsTypeType.None
