@@ -142,8 +142,17 @@ Friend Class InpBlockNset
     End Function
     Public Sub FillRawBlock(ByVal rawBlock As InpRawBlock) Implements IInpBlock.FillRawBlock
         rawBlock(ParamNSET) = NsetName
-        For Each s In NodeAndNSetList
-            rawBlock.AddDataLine({s})
-        Next
+        If ElsetName <> "" Then
+            rawBlock(ParamELSET) = ElsetName
+        ElseIf Generate Then
+            rawBlock(ParamGENERATE) = ""
+            For Each g As GenerateType In GenerateData
+                rawBlock.AddDataLine({InpFile.NumStr(g.FirstNode, False), InpFile.NumStr(g.LastNode, False), InpFile.NumStr(g.Increment, False)})
+            Next
+        Else
+            For Each s In NodeAndNSetList
+                rawBlock.AddDataLine({s})
+            Next
+        End If
     End Sub
 End Class
