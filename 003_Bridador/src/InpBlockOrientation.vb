@@ -143,6 +143,7 @@ Friend Class InpBlockOrientation
             b = PointB.Minus(PointC)
         Else
             conversionErrors.Add(InpFile.MessageHeader(Me) & "SYSTEM=" & SystemShape & " is not supported.")
+            Return
         End If
         ' Order matters: line elements are rejected first, then flat elements split by model
         ' dimension, and everything else is handled as a solid.
