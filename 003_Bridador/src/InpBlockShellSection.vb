@@ -200,14 +200,14 @@ Friend Class InpBlockShellSection
                 conversionErrors.Add(InpFile.MessageHeader(Me) & "No ORIENTATION specified for element set " & ElsetName & ". Assuming default. This may be incorrect for Calculix files.")
                 For Each i In inpModel.ElemSets.GetSet(ElsetName).Items() '***Not using sorted version
                     ' Non-flat elements get no orientation.
-                    If model.Element(i).IsFlat Then
+                    If i <= model.NumElements AndAlso model.Element(i).IsFlat Then
                         Dim localNormal As VectorDouble = model.Element(i).Face(5).NormalApprox(Nothing)
                         Dim primaryNormal As New VectorDouble(1.0, 0.0, 0.0)
                         Dim dotProduct As Double = localNormal.Dot(primaryNormal)
                         ' 0.0017453292519943296 rad is 0.1 degrees. When the normal lies
-                        ' within that of +X, X cannot serve as an in-plane reference, so Z is
+                        ' within that of +X or -X, X cannot serve as an in-plane reference, so Z is
                         ' used instead.
-                        Dim angle As Double = Math.Acos(dotProduct)
+                        Dim angle As Double = Math.Acos(Math.Min(1.0, Math.Abs(dotProduct)))
                         Dim vu As VectorDouble
                         If angle < 0.0017453292519943296 Then 'Degrees to 0.1
                             'Aligned with (1,0,0) just set to (0,0,1)
