@@ -170,7 +170,7 @@ Class InpDLoadLine
     Private Shared Function SolidFaceIdToInpFaceNo(ByVal shape As ShapeType, ByVal faceId As Integer) As Integer
         Select Case shape
             ' These shapes already share the file's face numbering.
-            Case ShapeType.TET4, ShapeType.TET10, ShapeType.WEDGE6, ShapeType.WEDGE15, ShapeType.HEX8, ShapeType.MaxShape
+            Case ShapeType.TET4, ShapeType.TET10, ShapeType.WEDGE6, ShapeType.WEDGE15, ShapeType.HEX8, ShapeType.HEX20
                 Return faceId
             Case ShapeType.PYR5, ShapeType.PYR13
                 ' Pyramid face order differs from the file's: the square face becomes 1 and the
@@ -388,11 +388,22 @@ Class InpDLoadLine
                         faceIdx = 0
                 End Select
             Else
-                ' Volume faces pass through. FaceNo 0 gives faceIdx 0, which adds nothing.
+                ' Volume faces pass through, except pyramids, whose export mapping is undone.
+                ' FaceNo 0 gives faceIdx 0, which adds nothing.
                 If Me.FaceNo <= 6 Then
                     faceIdx = Me.FaceNo 'for all other shapes face numbering transposition is not required
                 Else
                     faceIdx = 0
+                End If
+                If shape = ShapeType.PYR5 Or shape = ShapeType.PYR13 Then
+                    Select Case faceIdx
+                        Case 1 ' 4 node square face
+                            faceIdx = 5
+                        Case 3, 4, 5, 6 ' 3 node faces
+                            faceIdx = faceIdx - 2
+                        Case Else
+                            faceIdx = 0
+                    End Select
                 End If
             End If
             If faceIdx > 0 Then
