@@ -246,17 +246,17 @@ Friend NotInheritable Class InpElementType
     Public Shared ReadOnly MCL9 As New InpElementType("MCL9", 9, ShapeType.QUAD8, 3, FeatureType.None)
 
     ''' <summary>
-    ''' Feature is set per keyword, not by keyword prefix. In this group CPS3 carries PlaneStrain,
-    ''' while CPS3E and CPS4 carry None. Code that needs the feature must read Feature from the
+    ''' Feature is set per keyword, not by keyword prefix. In this group CPE3 carries PlaneStrain,
+    ''' while CPS3 and CPS4 carry None. Code that needs the feature must read Feature from the
     ''' entry rather than parse the keyword.
     ''' </summary>
     Public Shared ReadOnly CPE3 As New InpElementType("CPE3", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain)
     Public Shared ReadOnly CPE3H As New InpElementType("CPE3H", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain)
-    Public Shared ReadOnly CPS3 As New InpElementType("CPS3", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain)
+    Public Shared ReadOnly CPS3 As New InpElementType("CPS3", 3, ShapeType.TRI3, 2, FeatureType.None)
     Public Shared ReadOnly CPEG3 As New InpElementType("CPEG3", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain)
     Public Shared ReadOnly CPEG3H As New InpElementType("CPEG3H", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain)
     Public Shared ReadOnly CPE3T As New InpElementType("CPE3T", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain) ' undocumented!
-    Public Shared ReadOnly CPS3T As New InpElementType("CPS3T", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain) ' undocumented!
+    Public Shared ReadOnly CPS3T As New InpElementType("CPS3T", 3, ShapeType.TRI3, 2, FeatureType.None) ' undocumented!
     Public Shared ReadOnly CPEG3T As New InpElementType("CPEG3T", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain) ' undocumented!
     Public Shared ReadOnly CPEG3HT As New InpElementType("CPEG3HT", 3, ShapeType.TRI3, 2, FeatureType.PlaneStrain) ' undocumented!
     Public Shared ReadOnly DC2D3 As New InpElementType("DC2D3", 3, ShapeType.TRI3, 2, FeatureType.None)
