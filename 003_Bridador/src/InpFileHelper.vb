@@ -69,6 +69,7 @@ Class InpBlockSurface
         Me.Name = name
         TypeName = TypeNode
         NodeSets = New List(Of String)
+        NodeIds = New List(Of Integer)
         NodeSets.Add(nodeSetName)
     End Sub
     Public Sub New(rawBlock As InpRawBlock)
@@ -150,7 +151,7 @@ Class InpBlockSurface
         Return _ErrorMessages
     End Function
     Public Function ToModel(model As ModelData, inpModel As InpModel, conversionErrors As IList(Of String)) As INamedSelection
-        If TypeElement.StartsWith(TypeName) Then
+        If String.IsNullOrEmpty(TypeName) OrElse TypeElement.StartsWith(TypeName) Then
             Dim sel = model.NamedSelections.AddFaceSelection(Name, False)
             For Each dll In ElementLines
                 dll.ToModel(model, inpModel, conversionErrors, sel)
@@ -177,12 +178,17 @@ Class InpBlockSurface
 
     Public Sub FillRawBlock(rawBlock As InpRawBlock) Implements IInpBlock.FillRawBlock
         rawBlock(ParamNAME) = Name
-        If TypeName = TypeNode Then rawBlock(ParamTYPE) = TypeName
+        If Not String.IsNullOrEmpty(TypeName) AndAlso TypeNode.StartsWith(TypeName) Then rawBlock(ParamTYPE) = TypeNode
         If ElementLines IsNot Nothing Then
             For Each dll In ElementLines
                 rawBlock.AddDataLine(dll.ToInpLine)
             Next
         ElseIf NodeSets IsNot Nothing Then
+            If NodeIds IsNot Nothing Then
+                For Each ni In NodeIds
+                    rawBlock.AddDataLine(New String() {ni.ToString(System.Globalization.CultureInfo.InvariantCulture)})
+                Next
+            End If
             For Each nsn In NodeSets
                 rawBlock.AddDataLine(New String() {nsn})
             Next
@@ -355,6 +361,7 @@ Class InpBlockTransform
 
     Public Sub FillRawBlock(rawBlock As InpRawBlock) Implements IInpBlock.FillRawBlock
         rawBlock(ParamNSET) = NodeSetName
+        If Not String.IsNullOrEmpty([Type]) Then rawBlock(ParamTYPE) = [Type]
         ' All six coordinates are always written, including zeros.
         rawBlock.AddDataLine(New String() {InpFile.NumStr(PointA.X, False), InpFile.NumStr(PointA.Y, False), InpFile.NumStr(PointA.Z, False),
                                            InpFile.NumStr(PointB.X, False), InpFile.NumStr(PointB.Y, False), InpFile.NumStr(PointB.Z, False)})
