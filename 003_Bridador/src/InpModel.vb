@@ -96,6 +96,7 @@ Friend Class InpModel
             ' without a type.
             If Not Elements.ContainsKey(elemId) Then
                 Elements(elemId) = New InpElement(value)
+                MaxElemNumber = Math.Max(MaxElemNumber, elemId)
             Else
                 Elements(elemId).Type = value
             End If
@@ -113,6 +114,7 @@ Friend Class InpModel
         Set(value As Integer)
             If Not Elements.ContainsKey(elemId) Then
                 Elements(elemId) = New InpElement()
+                MaxElemNumber = Math.Max(MaxElemNumber, elemId)
             End If
             Elements(elemId).Links(localNode) = value
         End Set
