@@ -21,11 +21,10 @@ Friend Class InpRawBlock
             ' Text after a second "=" is lost, and such a parameter is stored with an empty value.
             Dim parambits() As String = linebits(paramIndex).Split("="c)
             If parambits.Length = 2 Then
-                ' Keys keep the case and spacing written in the file, while the indexer
-                ' upper-cases the name it looks up.
-                Parameters(parambits(0)) = parambits(1)
+                ' Keys are trimmed and upper-cased, matching the name the indexer looks up.
+                Parameters(parambits(0).Trim.ToUpper) = parambits(1)
             Else
-                Parameters(parambits(0)) = ""
+                Parameters(parambits(0).Trim.ToUpper) = ""
             End If
         Next
         currentLineNo += 1
