@@ -139,8 +139,8 @@ Class IntegrandShellShearQuad4
                     RI = 1.0 / Math.Sqrt(3.0)
                     SI = -1.0
             End Select
-            RR = (SI + 1) / 2.0
-            SS = (RI + 1) / 2.0
+            RR = (RI + 1) / 2.0
+            SS = (SI + 1) / 2.0
 
             thisElement.ShapeFunctionDerivatives(RR, SS, 0.0, SFDV1, SFDV2, Nothing)
             ZERO = 0.0
@@ -185,8 +185,8 @@ Class IntegrandShellShearQuad4
                     SI = 1.0 / Math.Sqrt(3.0)
                     RI = -1.0
             End Select
-            RR = (SI + 1) / 2.0
-            SS = (RI + 1) / 2.0
+            RR = (RI + 1) / 2.0
+            SS = (SI + 1) / 2.0
 
             thisElement.ShapeFunctionDerivatives(RR, SS, 0.0, SFDV1, SFDV2, Nothing)
             ZERO = 0.0
