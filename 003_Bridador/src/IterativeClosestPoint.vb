@@ -156,14 +156,14 @@ Class LoadableVector
         Return
     End Sub
     ''' <summary>
-    ''' Only diagonal terms are stored, and by assignment, so a node shared by several elements
-    ''' keeps the last element's value.
+    ''' Only diagonal terms are stored, and they are added, so a node shared by several elements
+    ''' sums every element's value.
     ''' </summary>
     Public Sub ApplyMassMatrix(ByVal matrix As ElementMatrix) Implements ILoadable.ApplyMassMatrix
         If IsMassMatrix Then
             For n = 1 To matrix.NumberOfNodes
                 For Each dof In matrix.Dofs()
-                    _Vector.Value(matrix.GlobalNode(n), dof) = matrix.Value(n, dof, n, dof)
+                    _Vector.Value(matrix.GlobalNode(n), dof) += matrix.Value(n, dof, n, dof)
                 Next
             Next
         End If
