@@ -452,7 +452,7 @@ Friend Class LittleMatrix
 
     Public Sub NormalizeColumns()
         Dim total As Double
-        For col = 1 To NumRows
+        For col = 1 To NumColumns
             total = 0
             ' Each column is divided by its Euclidean norm. An all-zero column becomes NaN.
             For row = 1 To NumRows
