@@ -173,7 +173,7 @@ Friend Class LoadableEigenValue
                     For litDof2 = 1 To matrix.DofsPerNode
                         lelDof2 = (litNode2 - 1) * matrix.DofsPerNode + litDof2
                         gblDof2 = GetGlobalDof(matrix.GlobalNode(litNode2), matrix.Dof(litDof2))
-                        Equations.StiffnessReal(gblDof1, gblDof2) += matrix.ValueByIndex(lelDof1, lelDof2)
+                        If gblDof1 >= 0 And gblDof2 >= 0 Then Equations.StiffnessReal(gblDof1, gblDof2) += matrix.ValueByIndex(lelDof1, lelDof2)
                     Next
                 Next
             Next
