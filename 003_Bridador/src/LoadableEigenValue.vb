@@ -117,7 +117,8 @@ Friend Class LoadableEigenValue
             For Each slave In Equations.GetLinkedDofs(DofKnower.GetGlobalDof(mpc.CondensedTerm.NodeId, mpc.CondensedTerm.Dof))
                 For Each mt In mpc.RetainedTerms
                     If Not nz.ContainsKey(slave) Then nz(slave) = New Dictionary(Of Integer, Integer)
-                    nz(slave)(DofKnower.GetGlobalDof(mt.NodeId, mt.Dof)) = 0
+                    Dim retainedCol As Integer = DofKnower.GetGlobalDof(mt.NodeId, mt.Dof)
+                    If retainedCol > 0 Then nz(slave)(retainedCol) = 0
                 Next
             Next
 

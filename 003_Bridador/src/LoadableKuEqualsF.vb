@@ -351,7 +351,10 @@ Friend Class LoadableKuEqualsF
                     If (Not terms.ContainsKey(col)) Then
                         terms(col) = New Dictionary(Of Integer, Integer)
                     End If
-                    terms(col)(DofKnower.GetGlobalDof(term.NodeId, term.Dof)) = 0
+                    Dim retainedCol = DofKnower.GetGlobalDof(term.NodeId, term.Dof)
+                    If (retainedCol > 0) Then
+                        terms(col)(retainedCol) = 0
+                    End If
                 Next
             Next
             'Get all the terms multiplied by terms in retained terms
