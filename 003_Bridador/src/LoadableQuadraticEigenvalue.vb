@@ -77,6 +77,7 @@ Class LoadableQuadraticEigenvalue : Implements ILoadable
             For Each idof In DOFsOnNode(j)
                 jdof = globalIDs(j)
                 Equations.SetNonZeroInStructureStiffness(idof, jdof)
+                Equations.MassMatrix.SetNonZeroInStructure(idof, idof)
                 For l = 1 To element.Etype
                     For Each kdof In DOFsOnNode(l)
                         ldof = globalIDs(l)
