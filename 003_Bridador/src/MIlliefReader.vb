@@ -210,7 +210,7 @@ Class StyReader
                         ' The node number is in columns 0-9 and the value in columns 10-29. A
                         ' repeated node number also throws.
                         Dim nodeNum = Integer.Parse(line.Substring(0, 10))
-                        Dim value = Double.Parse(line.Substring(10, 20))
+                        Dim value = Double.Parse(line.Substring(10, 20), System.Globalization.CultureInfo.InvariantCulture)
                         result.NodalScalars(name).Add(nodeNum, value)
                     Loop
 
@@ -363,7 +363,7 @@ Class StyReader
                         Next
                     Loop
 
-                ElseIf keyword.StartsWith("/SPRING     /SCALAR    ") Then
+                ElseIf keyword.StartsWith("/SPRING    /SCALAR    ") Then
                     ' Found spring scalar line
                     Dim name = lines(i).Trim
                     i += 1
