@@ -92,6 +92,7 @@ Friend Class ManagerCustomTreeNode
                     item.PerformClick()
                 End If
             Next
+            menu.Dispose()
         End If
     End Sub
 
