@@ -281,7 +281,7 @@ Partial Friend Class MaterialProperties
         ' Mechanical
         If Not categoriesWithFatalErrors.ContainsKey(CategoryType.mechanical) And MaterialTypeValidity.UsefulForAny(MechanicalType, model.AnalysisType, model.Solver, shapesAndTrussOrPlyWithMaterial) Then ' don't report an error because an error was already reported by checking the allowed type combinations.
             ' 0.5 itself is rejected.
-            If MechanicalType = MaterialTypeType.Isotropic AndAlso (Prop(MaterialProp.PoissonRatio) < -1.0 Or Prop(MaterialProp.PoissonRatio) >= 0.5) Then
+            If MechanicalType = MaterialTypeType.Isotropic AndAlso (Prop(MaterialProp.PoissonRatio) <= -1.0 Or Prop(MaterialProp.PoissonRatio) >= 0.5) Then
                 errList.Add(New ErrorMessageWithSeverity("Poisson's ratio is " & Prop(MaterialProp.PoissonRatio) & ". It must be greater than -1 and less than 0.5.", ErrorSeverity.Fatal))
             End If
             If isComposite AndAlso MechanicalType = MaterialTypeType.Isotropic AndAlso Prop(MaterialProp.ThermalExpansionCoeff) <> 0.0 Then
