@@ -542,6 +542,7 @@ Partial Class MaterialProperties
         Dim ElasticityTensor As LittleMatrix = ElasticityTensorSolid.Matrix
         Dim ComplianceTensor As LittleMatrix = ElasticityTensor.Inverse(True, False)
         If ComplianceTensor Is Nothing Then
+          PermittivityMatrix = Nothing
           Throw New SolverException("Material stiffness matrix cannot be inverted.")
         End If
 
