@@ -89,7 +89,7 @@ Partial Friend Class MaterialProperties
             dofMatrix(1, 2) = nuBar * YoungsModulusU / (1 - PoissonRatioUV * nuBar)
             dofMatrix(2, 1) = nuBar * YoungsModulusU / (1 - PoissonRatioUV * nuBar)
             dofMatrix(2, 2) = YoungsModulusV / (1 - PoissonRatioUV * nuBar)
-            dofMatrix(3, 3) = 2 * Prop(MaterialProp.ShearModulusUV)
+            dofMatrix(3, 3) = Prop(MaterialProp.ShearModulusUV)
         ElseIf Not IsPlaneStrain Then
             ' This is isotropic plane stress, which divides by zero at a Poisson ratio of +1 or
             ' -1. For example, E = 200 and nu = 0.25 give D11 of about 213.3 and D12 of about
