@@ -232,7 +232,7 @@ Friend Class MaterialWrapper
                 rtrn(1, 2) = Nf21 * Ef1 / (1 - Nf12 * Nf21)
                 rtrn(2, 1) = Nf21 * Ef1 / (1 - Nf12 * Nf21)
                 rtrn(2, 2) = Ef2 / (1 - Nf12 * Nf21)
-                rtrn(3, 3) = 2 * G12
+                rtrn(3, 3) = G12
 
             Else
 
