@@ -13,11 +13,12 @@ Partial Friend Class MathDll
             x(0, 0) = obscure_x_value
             SetPardisoRamLimitEnvVars()
             PardisoSymmetric64(n, a, ia, ja, nrhs, b, x, error1)
-            ' This case is only logged. Execution carries on to ThrowPardisoError, which does not
+            ' This case is logged and then thrown here, because ThrowPardisoError does not
             ' throw for error1 = 0.
             If x(0, 0) = obscure_x_value And error1 = 0 Then
                 'safeguard against pardiso failing to write values to x, but still returning 0 for error, which does occur
                 DebugLog.GetInstance.AppendLine("Pardiso failed." & n & ".", DebugLog.LogLevel.Error)
+                Throw New Exception("P" & error1 & " Matrix solver returned no solution")
             End If
             ' Any nonzero code throws here, after the sentinel check has run.
             ThrowPardisoError(error1)
