@@ -249,7 +249,7 @@ Friend Class MathExpression
                 'in decreasing magnitude from 40 to 1 (40 digits for a number is more than enough)
                 For i As Integer = System.Math.Min(40, expression.Length - expPos) To 1 Step -1
                     'test out the first i characters in expression at location expPos, going in descending order of length
-                    If Double.TryParse(expression.Substring(expPos, i), temp) Then
+                    If Double.TryParse(expression.Substring(expPos, i), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, temp) Then
                         found = tokentype.number
                         matchSymbolLength = i
                         Exit For
@@ -389,6 +389,7 @@ Friend Class MathExpression
                             SetError(t.startPosition)
                         End If
                     Loop Until p.type = tokentype.openbracket Or opStack.Count = 0
+                    If p.type <> tokentype.openbracket Then SetError(t.startPosition)
 
                     'if token at the top of the stack is a function then pop it onto the output
                     If opStack.Count > 0 Then
