@@ -17,9 +17,11 @@ Friend Class MaxAndMinClass
 
         Public Function DeepCopy() As ComponentMaxAndMin
             Dim c = New ComponentMaxAndMin()
-            c.Max = CType(Max.Clone(), Double())
-            c.Min = CType(Min.Clone(), Double())
-            c.HasAValue = CType(HasAValue.Clone(), Boolean())
+            If Max IsNot Nothing Then
+                c.Max = CType(Max.Clone(), Double())
+                c.Min = CType(Min.Clone(), Double())
+                c.HasAValue = CType(HasAValue.Clone(), Boolean())
+            End If
             c.maxIndex = maxIndex
             Return c
         End Function
