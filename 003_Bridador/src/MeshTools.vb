@@ -85,11 +85,11 @@ Partial Class MeshTools
                             ' one of its own corners, is the corner of a neighbouring block. This
                             ' is how blocks grow across the selection.
                             For Each e2 In model.Mesh.ElementsConnectedToNode(nodeId)
-                                If Not unrefinedNodeElementPairs.ContainsKey(e2 * maxNumNodes + j) AndAlso
+                                Dim e2j = model.Element(e2).LocalNodeFromGlobal(nodeId)
+                                If Not unrefinedNodeElementPairs.ContainsKey(e2 * maxNumNodes + e2j) AndAlso
                                     Not elementsToBeRemoved.ContainsKey(e2) AndAlso
                                     model.Element(e2).Shape = unrefineShape AndAlso
                                     unrefinedElemIds.ContainsKey(e2) Then 'was not refined
-                                    Dim e2j = model.Element(e2).LocalNodeFromGlobal(nodeId)
                                     If model.Element(e2).IsCorner(e2j) Then
                                         possibleStartLocalNodeList.Add(e2j)
                                         possibleStartElementIdList.Add(e2)
