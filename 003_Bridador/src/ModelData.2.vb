@@ -249,7 +249,7 @@ Partial Class ModelData
                 'The BC on elements that are in multiple face selections is undefined.
                 Dim facesFromNetgenMapping As New Dictionary(Of ASurfaceId, INamedSelection)
                 Dim surfaceNumber As Integer
-                If SubDomains IsNot Nothing Then ReDim SubDomains(volFile.NumberOfSurfaceElements)
+                If SubDomains IsNot Nothing Then ReDim SubDomains(model.NumElements() + volFile.NumberOfSurfaceElements)
                 For i = 1 To volFile.NumberOfSurfaceElements
                     If volFile.SurfaceElementNumLinks(i) = 3 Then
                         model.AddElement(ShapeType.TRI3, ConvertVolLinkOrderToInternal(ShapeType.TRI3, volFile.SurfaceElementLinks(i)))
@@ -526,13 +526,16 @@ Partial Class ModelData
         CommonCode.Project.SaveForUndo()
         Dim newComponentId As Integer = Components.Add("")
         Dim sharedMaterial As MaterialProperties
+        Dim selectionIsMixed As Boolean = False
         For Each elementId In SelectedElements(False, True)
             ' The first non-empty material is remembered. A later element with a different
             ' material clears it, so a mixed selection gets no copied material.
-            If sharedMaterial Is Nothing Then
+            If selectionIsMixed Then
+            ElseIf sharedMaterial Is Nothing Then
                 If [Element](elementId).MaterialCanBeNone IsNot Nothing Then sharedMaterial = [Element](elementId).MaterialCanBeNone
             ElseIf sharedMaterial IsNot [Element](elementId).MaterialCanBeNone() Then
                 sharedMaterial = Nothing 'Selection is mixed.
+                selectionIsMixed = True
             End If
             SetElementComponent(elementId, newComponentId)
         Next
