@@ -576,7 +576,7 @@ Partial Class ModelData
         _FaceTree.Split()
     End Sub
 
-    Private Sub MakeFaceForPicking(displayInfo As ViewSettings, theFace As AFace, ByRef vertexIndex As Integer, faceVertices() As SlimDXCommon.VertexPositionNormalColorTexture2,
+    Private Sub MakeFaceForPicking(displayInfo As ViewSettings, theFace As AFace, ByRef vertexIndex As Integer, ByRef faceVertices() As SlimDXCommon.VertexPositionNormalColorTexture2,
                                    thisElement As ElementWrapper, nodeCoords As SlimDX.Vector3(), extraThick As Boolean)
         Dim faceVertices_ As New List(Of SlimDXCommon.VertexPositionNormalColorTexture2)
 
