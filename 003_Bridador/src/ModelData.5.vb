@@ -355,7 +355,7 @@ Partial Friend Class ModelData
             symbolsNormColorSize(vertex).color = -1
             symbolsNormColorSize(vertex).position = displayInfo.UnProjectPoint(symbolsNormColorSize(vertex).position)
             symbolsNormColorSize(vertex).normal = displayInfo.UnProjectPoint(symbolsNormColorSize(vertex).normal)
-            SlimDX.Vector3.Normalize(symbolsNormColorSize(vertex).normal)
+            symbolsNormColorSize(vertex).normal = SlimDX.Vector3.Normalize(symbolsNormColorSize(vertex).normal)
         Next
 
         ' This counts vertices, three per symbol, not faces.
