@@ -92,7 +92,7 @@ Partial Friend Class ModelData
             End If
             'also load decimationnumber for old files
             Dim DecimOld As Object = CommonUtilities.ValInt(xpiter.Current.GetAttribute("decimationnumber", ""))
-            If DecimOld > 0 AndAlso TimeStepSettings.KeepEveryNthTimeStep = TimeStepSettingsClass.KeepEveryNthTimeStepDefaultValue Then
+            If DecimOld > 1 AndAlso TimeStepSettings.KeepEveryNthTimeStep = TimeStepSettingsClass.KeepEveryNthTimeStepDefaultValue Then
                 TimeStepSettings.KeepEveryNthTimeStep = CInt(System.Math.Ceiling(NumberOfTimeStepsRequested / (DecimOld - 1)))
                 If Not IsSolution Then FileReadError("'Decimation number of time steps' is no longer available. It will be converted to 'Keep solution every " & TimeStepSettings.KeepEveryNthTimeStep & " time steps'.")
             End If
