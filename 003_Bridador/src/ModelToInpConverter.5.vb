@@ -174,6 +174,7 @@ Partial Class ModelToInpConverter
                 Dim loadValue As Double
                 Dim dloadBlock As InpBlockDload
                 For Each axis In {X, Y, Z}
+                    dloadBlock = Nothing
                     If loadItem.ForcePerMassLoadVector(axis).IsConstantUniform() Then
                         loadValue = CType(loadItem.ForcePerMassLoadVector(axis).NativeValue(), Double)
                         dloadBlock = New InpBlockDload(InpBlockDload.FaceLoadKeyword.Dload, "")
