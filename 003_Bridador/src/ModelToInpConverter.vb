@@ -226,13 +226,14 @@ Partial Friend Class ModelToInpConverter
                                     model.Element(i)(5), model.Element(i)(5), model.Element(i)(5), model.Element(i)(5)}
                 ElseIf el.Shape = ShapeType.PYR13 Then
                     ' The 13-node pyramid is written as a degenerate 20-node hex: corners 1-4,
-                    ' apex 5 four times, mid-side nodes 6-13, then apex 5 four more times. That
+                    ' apex 5 four times, base mid-side nodes 6-9, apex 5 four more times for the
+                    ' collapsed top-face edges, then apex-edge mid-side nodes 10-13. That
                     ' gives 20 links, matching exType 20.
                     ele.Links = {Nothing, model.Element(i)(1), model.Element(i)(2), model.Element(i)(3), model.Element(i)(4),
                                     model.Element(i)(5), model.Element(i)(5), model.Element(i)(5), model.Element(i)(5), model.Element(i)(6),
-                                    model.Element(i)(7), model.Element(i)(8), model.Element(i)(9), model.Element(i)(10), model.Element(i)(11),
-                                    model.Element(i)(12), model.Element(i)(13), model.Element(i)(5), model.Element(i)(5), model.Element(i)(5),
-                                    model.Element(i)(5)}
+                                    model.Element(i)(7), model.Element(i)(8), model.Element(i)(9), model.Element(i)(5), model.Element(i)(5),
+                                    model.Element(i)(5), model.Element(i)(5), model.Element(i)(10), model.Element(i)(11), model.Element(i)(12),
+                                    model.Element(i)(13)}
                 Else
                     ele.Links = model.Element(i).Links
                 End If
