@@ -62,7 +62,7 @@ Friend Class NamedSelectionProvider
         ' instance. The surface ids themselves are never compared.
         If other.GeomSurfaceIds IsNot Nothing And Me.GeomSurfaceIds IsNot Nothing And other.LoadName = Me.LoadName Then Return True
         If other.NamedSelection IsNot Nothing And Me.NamedSelection IsNot Nothing And other.NamedSelection Is Me.NamedSelection Then Return True
-        If other.NamedSelections IsNot Nothing And Me.NamedSelections IsNot Nothing And other.LoadName = Me.LoadName Then Return True
+        If other.NamedSelections IsNot Nothing And Me.NamedSelections IsNot Nothing And other.GeomSurfaceIds Is Nothing And Me.GeomSurfaceIds Is Nothing And other.LoadName = Me.LoadName Then Return True
         If other.WholeModel And Me.WholeModel Then Return True
         If other.IsNone And Me.IsNone Then Return True
         Return False
