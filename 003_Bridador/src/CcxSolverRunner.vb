@@ -333,7 +333,7 @@ Class CcxSolverRunner
         ' The culture is set on whichever thread runs this handler.
         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture
 
-        If DetailsForm.HasError Then
+        If DetailsForm?.HasError Then
             ShowProgress("Solver reports error.")
             ' In asynchronous mode this handler runs off the UI thread, so control updates go
             ' through Invoke.
@@ -344,7 +344,7 @@ Class CcxSolverRunner
         End If
 
         ' After a cascade error no solution is loaded.
-        If Not DetailsForm.HasCcxCascadeError Then
+        If Not DetailsForm?.HasCcxCascadeError Then
             UIControl.Invoke(New DelegateParameterlessSub(Sub()
                                                               LoadSolution(False)
                                                           End Sub))

@@ -83,6 +83,7 @@ Class NastranSolverRunner
     Public Sub Start()
         'Attempts to run nastran
 
+        If Running Then Exit Sub
         CommonCode.Project.Configurations.ResetDeepCopy(True)
         'make any references first to ModelerModel in this method go via SolvingModel
         SolvingModel = New ModelData(CommonCode.Project.ModelerModel, False, False)
@@ -268,7 +269,7 @@ Class NastranSolverRunner
         Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture
 
         ' HasError picks only the colour and the status text; loading follows in both cases.
-        If DetailsForm.HasError Then
+        If DetailsForm?.HasError Then
             ShowProgress("Error or warning reported.")
             UIControl.Invoke(New DelegateSetBackgroundColor(AddressOf SetBackgroundColor), CommonCode.SolverFailColor)
         Else

@@ -330,7 +330,7 @@ Class RadiossSolverRunner
         'This stops an exception being thrown in the call to UIControl.Invoke below
         System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.InvariantCulture
 
-        If DetailsForm.HasError Then
+        If DetailsForm?.HasError Then
             ShowProgress("Error or warning reported.")
             UIControl.Invoke(New DelegateSetBackgroundColor(AddressOf SetBackgroundColor), CommonCode.SolverFailColor)
         Else
