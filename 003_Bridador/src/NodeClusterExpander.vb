@@ -49,9 +49,9 @@ Class NodeClusterExpander
 		EventTimer?.BeginSection("node search")
 		Dim nodeIdsInRange = NodesWithinDistance(Me.InitialNodePosition, searchDistanceWorld)
 		EventTimer?.EndSection()
-		NodeDeltas.Clear()
+		Clear()
 		' The picked node is normally in the list itself, so a count of one means there is nothing
-		' to fan out and no redraw happens.
+		' to fan out and no new fan-out is drawn.
 		If nodeIdsInRange.Count > 1 Then
 			Dim meanNodeDirections = New Dictionary(Of Integer, VectorDouble)
 			For Each nodeId In nodeIdsInRange
