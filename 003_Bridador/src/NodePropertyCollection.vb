@@ -126,7 +126,7 @@ Friend Class NodePropertyCollection
 
             Writer.WriteStartElement(type)
             Writer.WriteAttributeString("nid", "", thisLoad.Node)
-            Writer.WriteAttributeString("value", "", value)
+            Writer.WriteAttributeString("value", "", value.ToString(Globalization.CultureInfo.InvariantCulture))
             Writer.WriteEndElement()
 
             thisLoad = GetNext()
