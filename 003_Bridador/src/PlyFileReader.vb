@@ -83,7 +83,7 @@ Partial Friend Class PlyFileReader
 			Dim parts = line.Split({" "}, StringSplitOptions.RemoveEmptyEntries)
 			CountType = TypeFromName(parts(2).Trim)
 			ValueType = TypeFromName(parts(3).Trim)
-			If isFace AndAlso parts(4).Trim = "vertex_index" Or parts(4).Trim = "vertex_indices" Then IsVertexIndices = True
+			If isFace AndAlso (parts(4).Trim = "vertex_index" Or parts(4).Trim = "vertex_indices") Then IsVertexIndices = True
 		End Sub
 	End Class
 	Private Class PlyElement
@@ -166,8 +166,8 @@ Partial Friend Class PlyFileReader
 	End Function
 
 	''' <summary>
-	''' Skips the header by counting CR or LF bytes until the count reaches numberOfCRInHeader;
-	''' index is left just past the last counted byte.
+	''' Skips the header by counting line breaks (CR, LF, or a CR LF pair counted once) until the
+	''' count reaches numberOfCRInHeader; index is left just past the last line break.
 	''' </summary>
 	Private Shared Sub ReadContentsBinary(fileName As String, model As ModelData, elements As IList(Of PlyElement), numberOfCRInHeader As Integer, bigEndian As Boolean)
 		Dim bytes = System.IO.File.ReadAllBytes(fileName)
@@ -177,6 +177,7 @@ Partial Friend Class PlyFileReader
 			If index >= bytes.Length Then Throw New Exception("PLY file ends before the end of the header.")
 			If bytes(index) = Asc(vbCr) Or bytes(index) = Asc(vbLf) Then
 				nCR += 1
+				If bytes(index) = Asc(vbCr) AndAlso index + 1 < bytes.Length AndAlso bytes(index + 1) = Asc(vbLf) Then index += 1
 
 			End If
 			index += 1
