@@ -92,7 +92,7 @@ Friend Class ProjectClass
             ' converted first.
             Using reader As Xml.XmlReader = Xml.XmlReader.Create(FileName)
                 Do
-                    reader.Read()
+                    If Not reader.Read() Then Exit Do
 
                     If reader.NodeType = Xml.XmlNodeType.Element Then
                         If reader.Name = "liml8" Then
@@ -707,7 +707,9 @@ Friend Class ProjectClass
                         End If
                         InpModel = (New ModelToInpConverter).Convert(Me.ModelerModel, Me.SolutionObjects, inpUnits, Nothing)
                     Else
-                        ShowMsgBox(unitMessage, MsgBoxStyle.OkOnly, Nothing)
+                        If Not silent Then
+                            ShowMsgBox(unitMessage, MsgBoxStyle.OkOnly, Nothing)
+                        End If
                         InpModel = (New ModelToInpConverter).Convert(Me.ModelerModel, Me.SolutionObjects, Nothing, Nothing)
                     End If
                     InpModel.ToInpFile.WriteInpFile(FileName)
