@@ -19,6 +19,8 @@ Friend Class RadiossWriter
     ''' NamedSelections starts.
     ''' </summary>
     Dim NextGroupId As Integer = 1
+    'ids of the composite shell groups, which named selection groups skip
+    Dim CompositeGroupIds As New HashSet(Of Integer)
     Dim NextMatId As Integer = 1
     ''' <summary>
     ''' One counter serves parts, properties, functions, node groups, frames and the other options.
@@ -604,7 +606,7 @@ Friend Class RadiossWriter
                             Reinterpretations.ElementTypes(elem_id) = ElementType.Shell
                             If mat.GeometricType = MaterialTypeType.Composite Then
                                 partComposites.Add(elem_id)
-                            ElseIf mat.GeometricType = MaterialTypeType.Plate Then
+                            Else
                                 partShells.Add(elem_id)
                             End If
                         Case ShapeType.TET4
@@ -851,6 +853,8 @@ Friend Class RadiossWriter
 
         Dim shellTri3GroupId As Integer = 0
         If hasTri3 Then shellTri3GroupId = GetOptionId()
+        CompositeGroupIds.Add(shellQuad4GroupId)
+        CompositeGroupIds.Add(shellTri3GroupId)
 
         'Hopefully gap is not an issue. Doubtful for quad4 elements with large distortions
         Dim pointsPerSpan As Integer
@@ -1439,6 +1443,9 @@ Friend Class RadiossWriter
             Return NamedSelectionIds(selection.Name)
         End If
 
+        Do While CompositeGroupIds.Contains(NextGroupId)
+            NextGroupId += 1
+        Loop
         If selection.MatchesType(SelectionType.Nodes) Then
             Dim block As StarterBlock
             block = New StarterBlock("/GRNOD/NODE", NextGroupId.ToString)
