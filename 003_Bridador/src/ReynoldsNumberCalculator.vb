@@ -23,8 +23,8 @@ Friend Class ReynoldsNumberCalculator
         vector.ApplyMpcs(model.ApplyMpcs().MpcsForSolver(), False)
         Dim maxFlow As Double = 0
         For j As Integer = 1 To model.NumNodes
-            ' Z velocity is dropped, so (3, 4, 12) counts as 5.
-            Dim flowPerNode As VectorDouble = New VectorDouble(vector.Vector.Value(j, PointLoad.PointLoadType.VelX), vector.Vector.Value(j, PointLoad.PointLoadType.VelY), 0)
+            ' Z velocity is included, so (3, 4, 12) counts as 13.
+            Dim flowPerNode As VectorDouble = New VectorDouble(vector.Vector.Value(j, PointLoad.PointLoadType.VelX), vector.Vector.Value(j, PointLoad.PointLoadType.VelY), vector.Vector.Value(j, PointLoad.PointLoadType.VelZ))
             maxFlow = Math.Max(maxFlow, flowPerNode.Magnitude())
         Next
         ' The three maxima may come from different materials and nodes.
