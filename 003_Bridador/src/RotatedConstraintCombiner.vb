@@ -315,10 +315,14 @@ Friend Class RotatedConstraintCombiner
                             'product of the first 2 for convenience of implementation. Also,
                             'don't introduce a constraining effect on an axis that no
                             'constraint refers to. (A linear combination will be found later.)
+                            Dim second = 2
+                            For jj = 3 To ConstrEquations.Count
+                                If ColumnOf(constrOnAxesMat, 1).Cross(ColumnOf(constrOnAxesMat, jj)).Magnitude > ColumnOf(constrOnAxesMat, 1).Cross(ColumnOf(constrOnAxesMat, second)).Magnitude Then second = jj
+                            Next
                             TransformationMatrix = New LittleMatrix(3, 3)
                             For ii = 1 To 3
                                 TransformationMatrix(ii, 1) = constrOnAxesMat(ii, 1)
-                                TransformationMatrix(ii, 2) = constrOnAxesMat(ii, 2)
+                                TransformationMatrix(ii, 2) = constrOnAxesMat(ii, second)
                             Next
                             For ii = 1 To 3
                                 Dim allZeros = True
@@ -327,7 +331,7 @@ Friend Class RotatedConstraintCombiner
                                 Next
                                 If allZeros Then TransformationMatrix(ii, 1) = 0 : TransformationMatrix(ii, 2) = 0
                             Next
-                            ' Local X and Y are the first two constraint directions and need not
+                            ' Local X and Y are the first and the least parallel constraint directions and need not
                             ' be orthogonal. The third column is normal to both.
                             TransformationMatrix.ColumnVector(3) = TransformationMatrix.ColumnVector(1).Cross(TransformationMatrix.ColumnVector(2))
                             'We must still find the linear combinations of X and Y
@@ -337,13 +341,13 @@ Friend Class RotatedConstraintCombiner
                             Dim tmpRHS = New Double(2) {}
                             For ii = 1 To 3
                                 For jj = 1 To 2
-                                    tmpmat(ii, jj) = constrMat(ii, jj)
+                                    tmpmat(ii, jj) = constrMat(ii, If(jj = 1, 1, second))
                                 Next
                                 tmpmat(ii, 3) = TransformationMatrix(ii, 3)
                             Next
                             ' The third right-hand side is zero, so the normal direction carries
                             ' no prescribed value.
-                            tmpRHS(0) = constrMat(4, 1) : tmpRHS(1) = constrMat(4, 2) : tmpRHS(2) = 0
+                            tmpRHS(0) = constrMat(4, 1) : tmpRHS(1) = constrMat(4, second) : tmpRHS(2) = 0
                             tmpmat.SolveColumnEquations(tmpRHS, Coefficients)
                             Constraints.Add(New ConstraintAndValue(AxisType.X, _
                                             TransformationMatrix(1, 1) * Coefficients(0) + _
@@ -360,11 +364,18 @@ Friend Class RotatedConstraintCombiner
                             Dim rhs = New Double(2) {}
                             ' Three independent directions fix the whole vector. It is solved
                             ' directly and stored on global axes, without a transformation matrix.
+                            Dim cols = New Integer() {1, 2, 3}
+                            For jj = 2 To ConstrEquations.Count
+                                If ColumnOf(constrMat, 1).Cross(ColumnOf(constrMat, jj)).Magnitude > ColumnOf(constrMat, 1).Cross(ColumnOf(constrMat, cols(1))).Magnitude Then cols(1) = jj
+                            Next
+                            For jj = 2 To ConstrEquations.Count
+                                If Math.Abs(ColumnOf(constrMat, 1).Cross(ColumnOf(constrMat, cols(1))).Dot(ColumnOf(constrMat, jj))) > Math.Abs(ColumnOf(constrMat, 1).Cross(ColumnOf(constrMat, cols(1))).Dot(ColumnOf(constrMat, cols(2)))) Then cols(2) = jj
+                            Next
                             For c = 1 To 3
                                 For r = 1 To 3
-                                    tmpmat(r, c) = constrMat(r, c)
+                                    tmpmat(r, c) = constrMat(r, cols(c - 1))
                                 Next
-                                rhs(c - 1) = constrMat(4, c)
+                                rhs(c - 1) = constrMat(4, cols(c - 1))
                             Next
                             Dim sln = New Double(2) {}
                             tmpmat.SolveColumnEquations(rhs, sln)
@@ -422,6 +433,14 @@ Friend Class RotatedConstraintCombiner
 
         End Function
 
+        Private Shared Function ColumnOf(m As LittleMatrix, c As Integer) As VectorDouble
+            Dim v = New VectorDouble()
+            For ii = 1 To 3
+                v(CType(ii, AxisType)) = m(ii, c)
+            Next
+            Return v
+        End Function
+
         ''' <summary>
         ''' This is the direction of the DOF at this node corresponding to the given axis.
         ''' </summary>
@@ -464,7 +483,15 @@ Friend Class RotatedConstraintCombiner
             For Each c In Constraints
                 start(c.Axis) = c.Value
             Next
-            If TransformationMatrix Is Nothing Then Return start Else Return TransformationMatrix.Times(start)
+            If TransformationMatrix Is Nothing Then Return start
+            ' Local axes need not be orthogonal, so the global vector is solved from the values along them.
+            Dim sln = New Double(2) {}
+            TransformationMatrix.SolveColumnEquations(New Double() {start.X, start.Y, start.Z}, sln)
+            Dim result = New VectorDouble()
+            For ii = 1 To 3
+                result(CType(ii, AxisType)) = sln(ii - 1)
+            Next
+            Return result
         End Function
 
 
@@ -537,6 +564,15 @@ Friend Class RotatedConstraintCombiner
                 If Math.Abs(XYZ(2).A) > largest And biggestCoefficient <> 1 Then sndBiggestCoefficient = 1 : largest = Math.Abs(XYZ(2).A)
                 If Math.Abs(XYZ(2).B) > largest And biggestCoefficient <> 2 Then sndBiggestCoefficient = 2 : largest = Math.Abs(XYZ(2).B)
                 If Math.Abs(XYZ(2).C) > largest And biggestCoefficient <> 3 Then sndBiggestCoefficient = 3 : largest = Math.Abs(XYZ(2).C)
+                If sndBiggestCoefficient = 0 Then
+                    ' The second constraint lies only along the first one's largest axis, so the two swap roles.
+                    Dim swapEqn = XYZ(1)
+                    XYZ(1) = XYZ(2)
+                    XYZ(2) = swapEqn
+                    If Math.Abs(XYZ(2).A) > largest And biggestCoefficient <> 1 Then sndBiggestCoefficient = 1 : largest = Math.Abs(XYZ(2).A)
+                    If Math.Abs(XYZ(2).B) > largest And biggestCoefficient <> 2 Then sndBiggestCoefficient = 2 : largest = Math.Abs(XYZ(2).B)
+                    If Math.Abs(XYZ(2).C) > largest And biggestCoefficient <> 3 Then sndBiggestCoefficient = 3 : largest = Math.Abs(XYZ(2).C)
+                End If
                 Dim otherCoefficient As Integer
                 If biggestCoefficient = 1 And sndBiggestCoefficient = 2 Then otherCoefficient = 3
                 If biggestCoefficient = 1 And sndBiggestCoefficient = 3 Then otherCoefficient = 2
