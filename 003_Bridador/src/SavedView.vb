@@ -262,9 +262,10 @@ Class SavedView
             Me.SetToggleIfEnabled(Toggle.DeformedView, My.Forms.frmMain.DeformedView, setEvenIfDisabled)
             Me.SetToggleIfEnabled(Toggle.UndeformedShape, .UndeformedOutline, setEvenIfDisabled)
             If project.AModelActive Then
-                ' A new set drops earlier names. Without it, names are added to the existing set.
+                ' A new set drops earlier names. Without it, the existing set is cleared and refilled.
                 If setEvenIfDisabled Then HiddenComponents = New SortedSet(Of String)
                 If HiddenComponents IsNot Nothing Then
+                    HiddenComponents.Clear()
                     For Each cp As Component In project.ActiveModel.Components.Items
                         If Not cp.Visible Then HiddenComponents.Add(cp.Name)
                     Next
