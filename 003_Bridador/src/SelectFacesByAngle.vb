@@ -225,7 +225,7 @@ Friend Class SelectFacesByAngle
                If coveredElementBack(n) = currentFace.NodeId(2) Then indexNode2 = n
             Next
             ' True when node 1 directly follows node 2 in the neighbor, including the wrap-around
-            ' from the last corner to the first.
+            ' from the last node (a midside node on six- and eight-node faces) to the first.
             If indexNode1 = indexNode2 + 1 Or (indexNode1 = 1 And indexNode2 = Math.Min(coveredElementBack.EType, 8)) Then
                Dim newFace As Integer
                Select Case (adjacentFace.FaceID)
@@ -264,9 +264,9 @@ Friend Class SelectFacesByAngle
          Case ShapeType.TRI6, ShapeType.QUAD8
             'find corners of the next element that coincide with cornerNodes of the current element(startElement)
             'coincide indicates if its the node 2 of the face of the same element
-            startElement.Node_R(startFace.LocalNode(2))
-            startElement.Node_S(startFace.LocalNode(2))
-            startNormal = startElement.Face(5).NormalAtMiddle()
+            Dim startR As Double = startElement.Node_R(startFace.LocalNode(2))
+            Dim startS As Double = startElement.Node_S(startFace.LocalNode(2))
+            startNormal = startElement.Face(5).NormalAtPoint(startR, startS)
       End Select
 
       Select Case nextElement.Shape
