@@ -41,7 +41,8 @@ Friend Class SelectionPropertyCollection
         ManagerNodeExpandedNastran = True
     End Sub
     Public Sub New(ByVal isInitialConditions As Boolean)
-        _IsInitialConditions = True
+        Me.New()
+        _IsInitialConditions = isInitialConditions
     End Sub
 
     ''' <summary>
