@@ -119,8 +119,8 @@ Friend MustInherit Class SelectionPropertyNodeValuesBase : Inherits SelectionPro
     Public Sub ShiftAllNodeIds(ByVal nodeOffset As Integer)
         'called from NodalLoadPropertyBase
         ViewChanges.Manager = True
-        ' Keys are copied to a list first because the loop adds and removes entries, and changing
-        ' a Dictionary while enumerating its Keys throws. For example, an offset of 100 moves node
+        ' Keys are copied to a list first, and the shifted values are gathered in a new Dictionary
+        ' so no value is overwritten before it is moved. For example, an offset of 100 moves node
         ' 5's value to node 105.
         Dim keysList As New List(Of Integer)
 
@@ -128,10 +128,11 @@ Friend MustInherit Class SelectionPropertyNodeValuesBase : Inherits SelectionPro
             keysList.Add(nodeNumber)
         Next
 
+        Dim shiftedValues As New Dictionary(Of Integer, Double)
         For Each nodeNumber In keysList
-            DuplicateNode(nodeNumber, nodeNumber + nodeOffset)
-            ValuesByNode.Remove(nodeNumber)
+            shiftedValues(nodeNumber + nodeOffset) = ValuesByNode(nodeNumber)
         Next
+        ValuesByNode = shiftedValues
     End Sub
 
     Public Overrides Function EditUI(allowTimeDependence As Boolean, namedSelections As NamedSelectionCollection, maxNodeId As Integer, solver As SolverType, analysisType As AnalysisTypeType, ic As Boolean) As Boolean
