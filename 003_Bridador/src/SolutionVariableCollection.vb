@@ -63,6 +63,7 @@ Friend Class SolutionVariableCollection
     Public Sub Clear()
         NodeItems.Clear()
         ElementItems.Clear()
+        ComplexModulusNodeItems.Clear()
         SingleValueItems.Clear()
         GlobalItems.Clear()
         Me.ViewChanges.LightGraphics = True
@@ -1642,7 +1643,9 @@ Friend Class SolutionVariableCollection
     ''' </summary>
     Public Sub RenderGraphicsVectorFieldArrows(ByVal model As ModelData, ByVal displayInfo As ViewSettings, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal magFieldVariableId As FieldVariableType, ByVal xFieldVariableId As FieldVariableType, ByVal yFieldVariableId As FieldVariableType, ByVal zFieldVariableId As FieldVariableType, ByVal maxAndMin As MaxAndMinClass)
         Dim vertexBufferWrapper As VertexBufferWrapper = Me.CreateVectorFieldArrows(displayInfo, model, slimDXDevice, maxAndMin, magFieldVariableId, xFieldVariableId, yFieldVariableId, zFieldVariableId)
-        vertexBufferWrapper.Render(True, False)
+        If vertexBufferWrapper IsNot Nothing Then
+            vertexBufferWrapper.Render(True, False)
+        End If
 
         SlimDXCommon.InvalidateContourPlotTextures()
         maxAndMin.ViewChanges = False
@@ -3187,7 +3190,7 @@ Friend Class SolutionVariableCollection
     ''' Returns Nothing when it exists in both, in neither, or only as a global.
     ''' </summary>
     Public Function OnlyThingId(ByVal fieldVariableId As FieldVariableType) As FieldVariableThingType?
-        If HasVariable(fieldVariableId) Then
+        If NodeItems.ContainsKey(fieldVariableId) OrElse ElementItems.ContainsKey(fieldVariableId) Then
             If Me.Item(fieldVariableId, FieldVariableThingType.NodeValues) Is Nothing Then
                 Return SolutionVariableCollection.FieldVariableThingType.ElementValues
             End If
