@@ -247,7 +247,7 @@ Module Solver1DOF
 
                 If progress.AddMessage("Applying loads") Then Return False
 
-                Model.SelectionProperties.ApplyLoadsAtTime(Model, Equations, ts, solution0.GetAll1Dof, Nothing, poses)
+                Model.SelectionProperties.ApplyLoadsAtTime(Model, Equations, (timeStepNo - 1) * Model.TimeStepSize, solution1.GetAll1Dof, Nothing, poses)
 
 
                 ' +2*([C0]/dt){T0}
