@@ -203,7 +203,7 @@ Module SolverEigenvalue
                     Case AnalysisTypeType.Modal2D, AnalysisTypeType.Eigen3D
                         ' f = √λ / 2π. For example, λ = 394784 gives ω ≈ 628.3 rad/s, which is 100
                         ' Hz.
-                        model.Modes.NativeFrequency(modeNumber) = Math.Sqrt(equations.Eigenvalue(modeNumber)) / (2 * Math.PI)
+                        model.Modes.NativeFrequency(nodalDiameter * equations.ActualNumberOfModes + modeNumber) = Math.Sqrt(equations.Eigenvalue(modeNumber)) / (2 * Math.PI)
                     Case AnalysisTypeType.Buckling3D
                         ' Indexed by nodalDiameter * ActualNumberOfModes + modeNumber. For
                         ' example, with 10 modes, mode 3 of diameter 2 is stored at 23.
