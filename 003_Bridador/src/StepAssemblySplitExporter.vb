@@ -13,6 +13,7 @@ Friend Class StepAssemblySplitExporter
     Private OccurrenceUniqueNames As New Dictionary(Of StepAssemblySplitter.AssemblyNode, String)
     Private BodyUniqueNames As New Dictionary(Of StepAssemblySplitter.AssemblyNode.BodyNode, String)
     Private BodyFileNames As New Dictionary(Of StepAssemblySplitter.AssemblyNode.BodyNode, String)
+    Private ExportCancelled As Boolean = False
 
     Public Sub New(ByVal fileName As String)
         InputFileName = fileName
@@ -52,6 +53,7 @@ Friend Class StepAssemblySplitExporter
         Dim alreadyPrompted As Boolean = False
         ' Without prompting, existing files are overwritten from the start.
         Dim overWrite As Boolean = Not promptOverwrite
+        ExportCancelled = False
         WriteBodyFiles(FileTree, alreadyPrompted, overWrite)
     End Sub
 
@@ -110,9 +112,9 @@ Friend Class StepAssemblySplitExporter
                     Dim PromptResult As MsgBoxResult = CommonCode.ShowMsgBox("Overwrite existing files beginning with " & BodyFileName & "?", MsgBoxStyle.YesNoCancel, Nothing)
                     Select Case PromptResult
                         Case MsgBoxResult.Cancel
-                            ' Cancel only leaves this node's body loop; children are still
-                            ' visited.
-                            Exit For
+                            ' Cancel stops the whole tree walk; no further files are written.
+                            ExportCancelled = True
+                            Exit Sub
                         Case MsgBoxResult.Yes
                             overWriteFiles = True
                             alreadyPrompted = True
@@ -126,6 +128,7 @@ Friend Class StepAssemblySplitExporter
         Next
         For Each ChildNode In node.Children
             WriteBodyFiles(ChildNode, alreadyPrompted, overWriteFiles)
+            If ExportCancelled Then Exit Sub
         Next
     End Sub
 
