@@ -517,9 +517,11 @@ Friend NotInheritable Class StepAssemblySplitter
 				Dim product_definition As String = GetParameter(dataSection, childId, New String() {"PRODUCT_DEFINITION"}, 2, AddressOf errors.Fail)
 				Dim childPdfId As String = GetParameter(dataSection, product_definition, New String() {"PRODUCT_DEFINITION_FORMATION", "PRODUCT_DEFINITION_FORMATION_WITH_SPECIFIED_SOURCE"}, 2, AddressOf errors.Fail)
 
-				productDefinitionRelationshipToInstances(instance) = New Tuple(Of String, String)(parentPdfId, childPdfId)
-				allChildren(parentPdfId) = 0
-				allChildren(childPdfId) = 0
+				If parentPdfId IsNot Nothing AndAlso childPdfId IsNot Nothing Then
+					productDefinitionRelationshipToInstances(instance) = New Tuple(Of String, String)(parentPdfId, childPdfId)
+					allChildren(parentPdfId) = 0
+					allChildren(childPdfId) = 0
+				End If
 			End If
 		Next
 		If Not String.IsNullOrEmpty(errors.Message) Then
