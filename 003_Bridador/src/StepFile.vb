@@ -139,18 +139,21 @@ Friend Class StepFile
         End Function
         ''' <summary>The parents of each entity instance are assigned. Therefore, the parents must not already have been assigned, or they will be added twice.</summary>
         Public Sub AssignParents(parentInstanceName As String, myInstanceName As String, allEntityInstances As Dictionary(Of String, EntityInstance))
-            ' A root is passed no parent, so it gets no entry. The dictionary stores a parent
-            ' reached twice only once.
-            If Not String.IsNullOrEmpty(parentInstanceName) Then ParentInstanceNames(parentInstanceName) = Nothing
+            ' A root is passed no parent, so it gets no entry. A parent reached twice is stored
+            ' once, and the second visit stops here because its subtree is already walked.
+            If Not String.IsNullOrEmpty(parentInstanceName) Then
+                If ParentInstanceNames.ContainsKey(parentInstanceName) Then Return
+                ParentInstanceNames(parentInstanceName) = Nothing
+            End If
             For Each childInstanceReference In ChildInstanceReferences()
-                ' Skipping a direct self-reference stops endless recursion on that case only.
-                ' Longer cycles below a root are not caught here.
+                ' Skipping a direct self-reference stops endless recursion on that case.
+                ' Longer cycles end at the parent check above.
                 If childInstanceReference = myInstanceName Then Continue For
                 Dim childInstance As EntityInstance
                 ' A reference to a name that is not in the section is ignored.
                 If allEntityInstances.TryGetValue(childInstanceReference, childInstance) Then
-                    ' A child shared by several paths is walked once per path, along with its
-                    ' whole subtree.
+                    ' A child shared by several parents is walked once per parent, along with
+                    ' its whole subtree.
                     childInstance.AssignParents(myInstanceName, childInstanceReference, allEntityInstances)
                 End If
             Next
