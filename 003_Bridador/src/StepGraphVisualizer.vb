@@ -15,13 +15,15 @@ Friend Class StepGraphVisualizer
         ' dot.exe must exist at this fixed path.
         Dim graphvizPath = "C:\users\devuser\documents\apps\graphviz\bin\dot.exe"
         Dim outFile = IO.Path.ChangeExtension(dotOutputFileName, "svg")
-        Dim dotProcess = New Process()
-        ' Paths are quoted so ones that contain spaces stay single arguments.
-        dotProcess.StartInfo = New ProcessStartInfo(graphvizPath, """" & dotOutputFileName & """ -Tsvg -o """ & outFile & """")
-        '<anchor id='430365e4486777d208ee373f6fb7ac80'/>
-        dotProcess.Start()
-        ' Waiting makes sure the SVG is finished before it is opened with its associated program.
-        dotProcess.WaitForExit()
+        Using dotProcess = New Process()
+            ' Paths are quoted so ones that contain spaces stay single arguments.
+            dotProcess.StartInfo = New ProcessStartInfo(graphvizPath, """" & dotOutputFileName & """ -Tsvg -o """ & outFile & """")
+            '<anchor id='430365e4486777d208ee373f6fb7ac80'/>
+            dotProcess.Start()
+            ' Waiting makes sure the SVG is finished before it is opened with its associated program.
+            dotProcess.WaitForExit()
+            If dotProcess.ExitCode <> 0 Then Throw New InvalidOperationException("Graphviz exited with code " & dotProcess.ExitCode & ".")
+        End Using
         Process.Start(outFile)
     End Sub
 
