@@ -51,30 +51,30 @@ Friend Class StlFile
         ' The layout must be exactly one keyword per line, with seven lines per facet. The loop
         ' stops at the first line not starting with "facet". A file that ends with no closing line
         ' makes S Nothing, and Trim then throws.
-        Dim file = New System.IO.StreamReader(FileName, System.Text.Encoding.ASCII)
-        file.ReadLine()
-        S = file.ReadLine()
-        Do While S.Trim.ToLower.StartsWith("facet")
-            file.ReadLine() ' Say "outer loop"
-            For i = 1 To 3
-                S = file.ReadLine()
-                Words.Clear()
-                ' Only spaces separate words, so runs of spaces are fine but tabs are not split.
-                ' Words(0) is "vertex".
-                s1 = Split(S, " ")
-                For J = 0 To UBound(s1)
-                    If s1(J).Trim.Length > 0 Then
-                        Words.Add(s1(J))
-                    End If
+        Using file = New System.IO.StreamReader(FileName, System.Text.Encoding.ASCII)
+            file.ReadLine()
+            S = file.ReadLine()
+            Do While S.Trim.ToLower.StartsWith("facet")
+                file.ReadLine() ' Say "outer loop"
+                For i = 1 To 3
+                    S = file.ReadLine()
+                    Words.Clear()
+                    ' Only spaces separate words, so runs of spaces are fine but tabs are not split.
+                    ' Words(0) is "vertex".
+                    s1 = Split(S, " ")
+                    For J = 0 To UBound(s1)
+                        If s1(J).Trim.Length > 0 Then
+                            Words.Add(s1(J))
+                        End If
+                    Next
+                    modelData.AddNode(ValDbl(Words(1)), ValDbl(Words(2)), ValDbl(Words(3)))
                 Next
-                modelData.AddNode(ValDbl(Words(1)), ValDbl(Words(2)), ValDbl(Words(3)))
-            Next
-            file.ReadLine() ' Say "endloop"
-            file.ReadLine() ' Say "endfacet"
-            S = file.ReadLine() ' Say "facet normal"
-            modelData.AddElement(ShapeType.TRI3, modelData.NumNodes - 2, modelData.NumNodes - 1, modelData.NumNodes - 0)
-        Loop
-        file.Close()
+                file.ReadLine() ' Say "endloop"
+                file.ReadLine() ' Say "endfacet"
+                S = file.ReadLine() ' Say "facet normal"
+                modelData.AddElement(ShapeType.TRI3, modelData.NumNodes - 2, modelData.NumNodes - 1, modelData.NumNodes - 0)
+            Loop
+        End Using
 
         ' Merge nodes that are identical (or very close).
         MeshTools.MergeNearbyNodes(modelData, 0.0, modelData.AllNodeIds(), False, False, New SlowThreadBgw())
@@ -143,15 +143,15 @@ Friend Class StlFile
         For ie As Integer = 1 To onlyTriangles.NumElements
             Dim n As VectorDouble = onlyTriangles.Element(ie).Face(5).NormalApprox
             ' The "e" format gives six decimals in scientific notation, and its decimal separator
-            ' follows the current thread culture.
-            file.WriteLine(" facet normal " & CType(n.X, Single).ToString("e") & " " & CType(n.Y, Single).ToString("e") & " " & CType(n.Z, Single).ToString("e"))
+            ' is the invariant culture's point.
+            file.WriteLine(" facet normal " & CType(n.X, Single).ToString("e", System.Globalization.CultureInfo.InvariantCulture) & " " & CType(n.Y, Single).ToString("e", System.Globalization.CultureInfo.InvariantCulture) & " " & CType(n.Z, Single).ToString("e", System.Globalization.CultureInfo.InvariantCulture))
             file.WriteLine("  outer loop")
             For iV As Integer = 1 To 3
                 Dim coord As VectorDouble = onlyTriangles.Element(ie).GetCoordinatesNonDeformed(iV)
                 coord.X = lengthUnit.ConvertToUser(coord.X)
                 coord.Y = lengthUnit.ConvertToUser(coord.Y)
                 coord.Z = lengthUnit.ConvertToUser(coord.Z)
-                file.WriteLine("   vertex " & CType(coord.X, Single).ToString("e") & " " & CType(coord.Y, Single).ToString("e") & " " & CType(coord.Z, Single).ToString("e"))
+                file.WriteLine("   vertex " & CType(coord.X, Single).ToString("e", System.Globalization.CultureInfo.InvariantCulture) & " " & CType(coord.Y, Single).ToString("e", System.Globalization.CultureInfo.InvariantCulture) & " " & CType(coord.Z, Single).ToString("e", System.Globalization.CultureInfo.InvariantCulture))
             Next
             file.WriteLine("  endloop")
             file.WriteLine(" endfacet")
