@@ -87,10 +87,10 @@ Friend Class StressStrainCurve
 
         Dim nvals As List(Of Double()) = Me.NativeValues()
         If nvals.Count < 2 Then Return Nothing
-        ' The curve is sorted by strain, so this is the slope from the origin to the next point,
-        ' e.g. strain 0.002 with native stress 400 gives 200000.
-        Dim nstr As Double = nvals(1)(0)
-        Dim nativeModulus As Double = nvals(1)(1) / nstr  ' The native modulus (that is, the unitless modulus showing how many native stress units are needed for each strain unit)
+        ' The curve is sorted by strain, so this is the slope from the first point to the next point,
+        ' e.g. from (0, 0) to strain 0.002 with native stress 400 gives 200000.
+        Dim nstr As Double = nvals(1)(0) - nvals(0)(0)
+        Dim nativeModulus As Double = (nvals(1)(1) - nvals(0)(1)) / nstr  ' The native modulus (that is, the unitless modulus showing how many native stress units are needed for each strain unit)
         If CommonUtilities.IsNaNOrInfinity(nativeModulus) Then Return Nothing
         Return nativeModulus
     End Function
@@ -99,7 +99,7 @@ Friend Class StressStrainCurve
     Public Sub WriteLimlFile(ByRef Writer As XmlWriter)
         For Each k As Double In Me.Curve.Keys
             Writer.WriteStartElement(limlName)
-            Writer.WriteAttributeString("strain", k)
+            Writer.WriteAttributeString("strain", k.ToString(Globalization.CultureInfo.InvariantCulture))
             Writer.WriteAttributeString("stress", Me.stressUnit.MakeString(Me.Curve(k), ""))
             Writer.WriteEndElement()
         Next
@@ -126,7 +126,7 @@ Friend Class StressStrainCurve
         Dim ctrl As New ListEditorControl()
 
         For Each k As Double In Me.Curve.Keys
-            ctrl.txtList.Text &= k & ", " & Me.Curve(k) & vbCrLf
+            ctrl.txtList.Text &= k.ToString(Globalization.CultureInfo.InvariantCulture) & ", " & Me.Curve(k).ToString(Globalization.CultureInfo.InvariantCulture) & vbCrLf
         Next
         ctrl.AddUnitControl(Me.stressUnit.UIEditControl)
         Return ctrl
