@@ -169,7 +169,7 @@ Friend Class TableData
                 For iCol = 1 To Me._NumberOfColumns
                     If Not firstColumn Then sWrite.Write(usedCulture.TextInfo.ListSeparator)
                     ' Only headers are quoted; values are written bare.
-                    sWrite.Write(Chr(34) & Headers(iCol) & Chr(34))
+                    sWrite.Write(Chr(34) & If(Headers.ContainsKey(iCol), Headers(iCol), "") & Chr(34))
                     firstColumn = False
                 Next
 
