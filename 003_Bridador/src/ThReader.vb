@@ -193,8 +193,8 @@ Class ThReader
                         'nodal variables
                         For i As Integer = 0 To nvarx - 1
                             Dim ignore As Integer = br.ReadInt32
-                            For j As Integer = 0 To nmax1(i)
-                                For k As Integer = 0 To nmax2(i)
+                            For j As Integer = 0 To nmax1(i) - 1
+                                For k As Integer = 0 To nmax2(i) - 1
                                     Dim val As Single = br.ReadSingle
                                 Next
                             Next
