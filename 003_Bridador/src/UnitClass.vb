@@ -930,10 +930,11 @@ Friend Class UnitClass
     ' always catches ArgumentExceptions.
     Try
       ' Only ArgumentException is caught; any other exception type passes to the caller. After a
-      ' bad unit the caller gets 0.0, and the object holds the SI unit.
+      ' bad unit the caller gets the parsed number, and the object holds the SI unit.
       Return ParseString(textValue)
     Catch ex As ArgumentException
       CommonCode.FileReadError(ex.Message)
+      If ex.Data.Contains("value") Then Return CDbl(ex.Data("value"))
       Return 0.0
     End Try
   End Function
@@ -962,7 +963,9 @@ Friend Class UnitClass
         ' The unit is reset before the message is built, so MakeString shows the SI symbol that
         ' the value falls back to.
         _UnitId = SIUnits(QuantityId)
-        Throw New ArgumentException("Incorrect unit in """ & normalized & """. It will be treated as """ & MakeString(val, "") & """.")
+        Dim unitError = New ArgumentException("Incorrect unit in """ & normalized & """. It will be treated as """ & MakeString(val, "") & """.")
+        unitError.Data("value") = val
+        Throw unitError
       End If
       Return val
     End If
