@@ -133,7 +133,7 @@ Friend Class UnvFileReader
           For n = 1 To numIds
             Dim whatCode As Integer = ValInt(s.Substring((n - 1) * 40, 10))
             Dim objectId As Integer = ValInt(s.Substring((n - 1) * 40 + 10, 10))
-            If objectId > 0 And whatCode = selectionWhatCode Then
+            If objectId > 0 And whatCode = selectionWhatCode AndAlso selection IsNot Nothing Then
               If isVolumeSelection Then
                 If model.Element(objectId).IsFlat Then
                   selection.Add(New AFace(objectId, 5))
@@ -145,7 +145,7 @@ Friend Class UnvFileReader
           Next
         End If
         i += 2
-        i += (numIds - 1) \ 2 + 1
+        i += (numIds + 1) \ 2
       End While
 
     End If
@@ -316,6 +316,7 @@ Friend Class UnvFileReader
 
   Private Sub ReadNextDataSet()
     FindNextDelimiter()
+    If CurrentLine >= Lines.Length Then Return
     Dim firstLineNumber = CurrentLine
     FindNextDelimiter()
     Dim lastLineNumber = CurrentLine - 2
