@@ -90,7 +90,7 @@ Friend Class V33StrainConverter
           If thisFileIsC = False And AnyCVersionIsLGD = False Then
             strainConversion = Meaning.LinearLog
           End If
-          If thisFileIsC = True And AnyCVersionIsLGD = False And AnyCVersionIsNotLGD = False Then
+          If thisFileIsC = True And AnyCVersionIsNotLGD = False Then
             strainConversion = Meaning.GreenLagrange
           End If
         End If
