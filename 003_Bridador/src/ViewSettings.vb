@@ -149,7 +149,7 @@ Friend Class ViewSettings
             Return _MinBeamRes
         End Get
         Set(value As Integer)
-            If _MinBeamRes <> value Then
+            If (Not _MinBeamRes.HasValue) OrElse (_MinBeamRes.Value <> value) Then
                 ViewChanges.HeavyGraphics = True
                 Dim NewRes = CInt(2 ^ Math.Round(Math.Log(value) / Math.Log(2)))
                 My.Settings.MinBeamResolution = Math.Min(Math.Max(1, value), 16)
@@ -298,7 +298,7 @@ Friend Class ViewSettings
         _MatWorldInverse.Invert()
 
         If UIState IsNot Nothing AndAlso UIState.Perspective Then
-            _MatProj = Matrix.PerspectiveRH(_WorldUnitsPerPixel * GraphicsWidth, _WorldUnitsPerPixel * GraphicsHeight, NearClipZWorld / 2, FarClipZWorld)
+            _MatProj = Matrix.PerspectiveRH(_WorldUnitsPerPixel * GraphicsWidth, _WorldUnitsPerPixel * GraphicsHeight, NearClipZWorld / 2, NearClipZWorld - FarClipZWorld)
         Else
             ' The orthographic width is _WorldUnitsPerPixel × GraphicsWidth, so one pixel spans
             ' exactly WorldUnitsPerPixel. Example: 0.02 units per pixel on an 800-pixel-wide view
