@@ -190,9 +190,11 @@ Class _3dConnexionMouse
   End Function
 
   Private Sub CloseSiApp()
-    ' Both calls depend on a device handle having been obtained.
+    ' Closing depends on a device handle having been obtained; terminating depends on a successful initialisation.
     If devHdl <> IntPtr.Zero Then
       _3Dconnexion.SiApp.SiClose(devHdl)
+    End If
+    If res = _3Dconnexion.SiApp.SpwRetVal.SPW_NO_ERROR Then
       _3Dconnexion.SiApp.SiTerminate()
     End If
   End Sub
