@@ -606,7 +606,7 @@ Friend Class f06Reader
         Dim parsedNumber As Double
         ' A field that is blank, cut short or not numeric throws, and the message names the
         ' column and the whole line.
-        If (Not Double.TryParse(numberString, parsedNumber)) Then
+        If (Not Double.TryParse(numberString, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, parsedNumber)) Then
             Throw New Exception("Cannot parse number at position " & startIndex1 & " of line" & vbCrLf & line)
         End If
         Return parsedNumber
