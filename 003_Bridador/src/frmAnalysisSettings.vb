@@ -300,7 +300,9 @@ Friend Class frmAnalysisSettings
         ' Empty entries are dropped, so a trailing comma or ", ," adds no extra points.
         Dim values As String() = TxtList.Text.Split(New String() {","}, StringSplitOptions.RemoveEmptyEntries)
         For Each v As String In values
-            ltps.Add(CommonUtilities.ValDbl(v))
+            If v.Trim().Length > 0 Then
+                ltps.Add(CommonUtilities.ValDbl(v))
+            End If
         Next
         md.TimeStepSettings.ListTimePointsUser = ltps
         md.TimeStepSettings.ListTimePointsUnit = ControlListTimePointsUnit.GetUnit()
