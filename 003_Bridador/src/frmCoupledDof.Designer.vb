@@ -82,6 +82,7 @@ Partial Class frmCoupledDof
             Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.txtRotations.Location = New System.Drawing.Point(12, 254)
         Me.txtRotations.Multiline = True
+        Me.txtRotations.AcceptsReturn = True
         Me.txtRotations.Name = "txtRotations"
         Me.txtRotations.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.txtRotations.Size = New System.Drawing.Size(444, 76)
