@@ -139,9 +139,8 @@ Friend Class frmElementList
         'delete elements from last to first as numbers are changed
         For selEnum As Integer = LstElements.SelectedIndices.Count - 1 To 0 Step -1
             Dim selIndex As Integer = LstElements.SelectedIndices(selEnum)
-            ' The element number here is the row position plus one, not the id shown in the row's
-            ' first column.
-            Dim numE As Integer = selIndex + 1
+            ' The element number here is the id shown in the row's first column.
+            Dim numE As Integer = ValInt(LstElements.Items(selIndex).SubItems(0).Text)
             model.DeleteElement(numE)
         Next
         WindowView.RefreshAll(False, True, Nothing, True)
