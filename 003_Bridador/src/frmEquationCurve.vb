@@ -278,10 +278,10 @@ Friend Class frmEquationCurve
                     Z = StartPt.Minus(Center).Cross(EndPt.Minus(Center))
                     Z.Normalize()
                     ' Fallback for a zero normal, as when start, center and end lie on one line. A
-                    ' start point more than 10 times higher in Z than its XY distance from the
-                    ' center gives the YZ plane; anything else gives the XY plane.
+                    ' start point more than 10 times farther from the center along Z than its XY
+                    ' distance from the center gives the YZ plane; anything else gives the XY plane.
                     If Z.Magnitude = 0 Then
-                        If StartPt.Z - Center.Z > Math.Sqrt((StartPt.X - Center.X) ^ 2 + (StartPt.Y - Center.Y) ^ 2) * 10 Then
+                        If Math.Abs(StartPt.Z - Center.Z) > Math.Sqrt((StartPt.X - Center.X) ^ 2 + (StartPt.Y - Center.Y) ^ 2) * 10 Then
                             'Circle is in YZ plane
                             Z = VectorDouble.UnitAxis(AxisType.X)
                         Else
@@ -403,6 +403,7 @@ Friend Class frmEquationCurve
 
         'Restore UnitControl
         grpGeometry.Controls.Remove(UnitControl)
+        UnitControl.Dispose()
         ' This runs after every click, including a cancelled input box, and resets the unit to SI,
         ' whereas Load uses CommonCode.DefaultUnitSystem.
         Dim LengthUnit = New UnitClass(QuantityType.First)
