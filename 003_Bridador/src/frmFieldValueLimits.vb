@@ -57,6 +57,8 @@ Friend Class frmFieldValueLimits
     Private Sub InstallControls(ByVal maxValueWithUnit As ValueWithUnit, ByVal minValueWithUnit As ValueWithUnit)
         Controls.Remove(MaxControl)
         Controls.Remove(MinControl)
+        If MaxControl IsNot Nothing Then MaxControl.Dispose()
+        If MinControl IsNot Nothing Then MinControl.Dispose()
 
         MaxControl = maxValueWithUnit.GetEditControl
         MinControl = minValueWithUnit.GetEditControl

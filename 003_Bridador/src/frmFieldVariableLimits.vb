@@ -97,6 +97,8 @@ Partial Friend Class frmFieldVariableLimits
     Private Sub InstallControls(maxValueWithUnit As ValueWithUnit, minValueWithUnit As ValueWithUnit)
         Controls.Remove(MaxControl)
         Controls.Remove(MinControl)
+        If MaxControl IsNot Nothing Then MaxControl.Dispose()
+        If MinControl IsNot Nothing Then MinControl.Dispose()
         MaxControl = maxValueWithUnit.GetEditControl(DoublePrecision)
         MinControl = minValueWithUnit.GetEditControl(DoublePrecision)
         Controls.Add(MaxControl)
