@@ -174,6 +174,7 @@ Friend Class frmIntegral
         If ResultControl IsNot Nothing AndAlso
                 ResultControl.UnitChooser.GetUnit.Quantity <> quantityId Then
             Me.Controls.Remove(ResultControl)
+            ResultControl.Dispose()
             ResultControl = Nothing
         End If
 
