@@ -516,10 +516,11 @@ Partial Friend Class frmMain
                 End If
                 If ClickNodeId > 0 Then
                     ' Deformation is switched on only to read the displayed node position, and is
-                    ' left False afterwards whatever it was before.
+                    ' restored to its previous state afterwards.
+                    Dim wasDeformEnabled = Project.ActiveModel.DeformEnabled
                     Project.ActiveModel.DeformEnabled = True
                     ClickItemModel = Project.ActiveModel.NodeCoordinatesDisplay(ClickNodeId)
-                    Project.ActiveModel.DeformEnabled = False
+                    Project.ActiveModel.DeformEnabled = wasDeformEnabled
                     ClickItemScreen = Project.DisplayInfo.ProjectPoint(ClickItemModel.ToVector3())
                 Else
                     ClickItemModel = Nothing
