@@ -372,6 +372,8 @@ Partial Friend Class frmMain
     ''' True if mouse is over a part of the graphics panel that would get the mouse to return to 
     ''' </summary>
     Private Sub SetGraphicsAreaCursor(onTriad As Boolean)
+        Static tapeMeasureCursorSource As Object
+        Static tapeMeasureCursor As Cursor
         If onTriad Then
             pnlRender.Cursor = Cursors.Hand
             Exit Sub
@@ -379,7 +381,12 @@ Partial Friend Class frmMain
 
         Select Case UIState.MouseMode
             Case = MouseModeType.TapeMeasure
-                pnlRender.Cursor = New Cursor(My.Resources.tapemeasurecursor.Handle)
+                If tapeMeasureCursor Is Nothing Then
+                    Dim source = My.Resources.tapemeasurecursor
+                    tapeMeasureCursorSource = source
+                    tapeMeasureCursor = New Cursor(source.Handle)
+                End If
+                pnlRender.Cursor = tapeMeasureCursor
             Case Else
                 pnlRender.Cursor = Cursors.Default 'default cursor
         End Select
