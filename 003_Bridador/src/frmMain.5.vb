@@ -406,7 +406,9 @@ Partial Friend Class frmMain
             cms.Items.Add("Max/min...", Nothing, AddressOf mnuColorKeyMinMax_Click)
             NamedSelectionCollection.AddFitContourScaleToSelectionMenuItem(cms, Project.ActiveSolutionModel)
             cms.Items.Add("Contour plot options...", Nothing, AddressOf mnuColorKeyColors_Click)
+            Dim oldCms = ColorKeyRangeAdjuster.ContextMenuStrip
             ColorKeyRangeAdjuster.ContextMenuStrip = cms
+            oldCms?.Dispose()
 
             ColorKeyRangeAdjuster.Visible = True
             ColorKeyRangeAdjuster.ChangeEventsDisabled = False
