@@ -588,18 +588,18 @@ Partial Class frmMaterial
             AddControl(grpFaTsaiWu, MaterialProp.LastFailure, txtTsaiWuFStar12)
 
             Dim eunits As UnitClass = Nothing
-            For m = MaterialProp.FirstPiezoelectric To MaterialProp.LastPiezoelectric
+            For m = MaterialProp.FirstPiezoelectric To MaterialProp.LastPiezoE
                 If .Prop(m) = 0 Then Continue For
                 Dim eunit = .Item(m).Unit
-                ' Every nonzero entry across FirstPiezoelectric To LastPiezoelectric must have an
+                ' Every nonzero entry across FirstPiezoelectric To LastPiezoE must have an
                 ' equivalent unit, because one unit selector serves the whole E matrix. This range
-                ' also reaches the D-matrix entries, since LastPiezoelectric is the d312 key
-                ' below. Zero entries are skipped, so they never cause a mismatch. A mismatch
+                ' stops at the E-matrix entries and leaves the D-matrix entries out. Zero entries
+                ' are skipped, so they never cause a mismatch. A mismatch
                 ' throws "E173452" and the form does not finish loading.
                 If (eunits IsNot Nothing) And Not eunit.IsEquivalentTo(eunits) Then Throw New System.Exception("E173452")
                 eunits = eunit
             Next
-            ' If every piezoelectric entry is zero, no unit was found, so the selector falls back
+            ' If every E-matrix entry is zero, no unit was found, so the selector falls back
             ' to an ElectricFluxDensity unit.
             If eunits Is Nothing Then eunits = New UnitClass(QuantityType.ElectricFluxDensity)
             ControlPiezoEMatrixUnit = eunits.UIEditControl
