@@ -446,7 +446,7 @@ Partial Friend Class frmMaterial
     End Sub
 
     Private Sub PasteCompositeTable()
-        Dim firstrowi As Integer = DgvComposite.CurrentCell.RowIndex
+        Dim firstrowi As Integer = If(DgvComposite.CurrentCell IsNot Nothing, DgvComposite.CurrentCell.RowIndex, 0)
 
         ' Lines split on CRLF or a bare LF, so text copied from other programs pastes the same
         ' way. A lone CR is not a separator.
@@ -533,7 +533,9 @@ Partial Friend Class frmMaterial
                 sb.Append(vbCrLf)
             End If
         Next
-        Clipboard.SetText(sb.ToString)
+        If sb.Length > 0 Then
+            Clipboard.SetText(sb.ToString)
+        End If
     End Sub
 
     Private Sub ChkLAxisAligned_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ChkLAxisAligned.CheckedChanged
