@@ -96,12 +96,15 @@ Partial Friend Class frmModel
         WindowView.RenderToFile(TempFile)
         WindowView.RefreshAll()
         i = New System.Drawing.Bitmap(TempFile)
-        My.Computer.Clipboard.Clear()
-        My.Computer.Clipboard.SetImage(i)
-        ' The bitmap keeps its source file open until disposed, so it must be disposed before the
-        ' file is deleted.
-        i.Dispose()
-        My.Computer.FileSystem.DeleteFile(TempFile)
+        Try
+            My.Computer.Clipboard.Clear()
+            My.Computer.Clipboard.SetImage(i)
+        Finally
+            ' The bitmap keeps its source file open until disposed, so it must be disposed before the
+            ' file is deleted.
+            i.Dispose()
+            My.Computer.FileSystem.DeleteFile(TempFile)
+        End Try
     End Sub
 
     Public Sub CopyMove_Click( _
