@@ -148,6 +148,7 @@ LoadErr:
         CommonCode.WindowView.RenderToFile(Tempfile)
 
         Print_Image = Image.FromFile(Tempfile)
+        Try
 
         ' Redraws the view after rendering the capture to file.
         CommonCode.WindowView.RefreshAll()
@@ -162,8 +163,10 @@ LoadErr:
         ' Image.FromFile keeps the file locked until the image is disposed, so Dispose must come
         ' before DeleteFile. The image must also stay alive until Print returns, because PrintPage
         ' draws it.
+        Finally
         Print_Image.Dispose()
         My.Computer.FileSystem.DeleteFile(Tempfile)
+        End Try
     End Sub
 
     Private Sub PrintDocument1_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles PrintDocument1.PrintPage
