@@ -292,9 +292,11 @@ Partial Friend Class frmModel
             Dim r As Double = Math.Sqrt( _
                         (eventArgs.X - ClickMouseX) ^ 2 + _
                         (eventArgs.Y - ClickMouseY) ^ 2)
-            Project.CurrentModel.NamedSelections.PickByCircle( _
-                Project.CurrentModel, Project.DisplayInfo, _
-                Me.ClickMouseX, Me.ClickMouseY, r)
+            If Not Project.GeometryActive Then
+                Project.CurrentModel.NamedSelections.PickByCircle( _
+                    Project.CurrentModel, Project.DisplayInfo, _
+                    Me.ClickMouseX, Me.ClickMouseY, r)
+            End If
             'drag-clicked so do the internal rubber band pick in model.pickedby... other modes
         End If
 
