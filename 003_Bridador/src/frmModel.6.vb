@@ -554,7 +554,9 @@ Partial Friend Class frmModel
 
 
     Private Sub mnuAnimationDuration_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAnimationDuration.Click
-        Project.Timeline.AnimationDuration = ValDbl(InputBox("Cycle time (s)", "", CStr(Project.Timeline.AnimationDuration)))
+        Dim ret As String = InputBox("Cycle time (s)", "", CStr(Project.Timeline.AnimationDuration))
+        If ret = "" Then Exit Sub
+        Project.Timeline.AnimationDuration = ValDbl(ret)
     End Sub
 
     Private Sub mnuShowOrigin_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ShowOriginToolStripMenuItem.Click
