@@ -407,6 +407,7 @@ Partial Class frmMain
                     End If
                     form.ShowDialog()
                     DefaultUnitSystem.SuggestUnits(locatorEditor, deformedLocatorEditor)
+                    form.Dispose()
                 End If
             Catch ex As SolverException
                 MsgBox("Cannot calculate volume. " & ex.Message, MsgBoxStyle.Exclamation, "Error")
@@ -506,6 +507,7 @@ Partial Class frmMain
             form.ShowDialog()
 
             DefaultUnitSystem.SuggestUnits(locatorEditor, locatorDeformedEditor)
+            form.Dispose()
         End If
     End Sub
 

@@ -77,6 +77,7 @@ Partial Friend Class frmModel
 
         ' ShowDialog blocks, so this runs only after the dialog closes and gets both editors.
         Project.MDLModel.DefaultUnitSystem.SuggestUnits(x, y)
+        f.Dispose()
     End Sub
     Private Sub NodeElementListToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
         If Project.GeometryActive Then Exit Sub
@@ -319,6 +320,7 @@ Partial Friend Class frmModel
 
         f.ShowDialog()
         Project.MDLModel.DefaultUnitSystem.SuggestUnits(X, x2)
+        f.Dispose()
     End Sub
     Private Sub DeleteElementsAndRetainNodesToolStripMenuItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles DeleteElementsAndRetainNodesToolStripMenuItem.Click
         If Project.GeometryActive Then Exit Sub
@@ -504,7 +506,8 @@ Partial Friend Class frmModel
 
     Private Sub CycleTimeToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CycleTimeToolStripMenuItem.Click
         ' The current cycle time is offered as the default answer.
-        UIState.AnimationTime = ValDbl(InputBox("Cycle time (seconds)", , UIState.AnimationTime))
+        Dim answer As String = InputBox("Cycle time (seconds)", , UIState.AnimationTime)
+        If answer <> "" Then UIState.AnimationTime = ValDbl(answer)
     End Sub
 
     Private Sub mnuSaveVideoToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuSaveVideoToFile.Click
