@@ -87,6 +87,7 @@ Partial Friend Class frmModel
                              "Y", 0, QuantityType.First, _
                              "Z", 0, QuantityType.First)
         If Pos IsNot Nothing Then
+            Project.SaveForUndo()
             Dim Loc As New VectorDouble(Pos(0), Pos(1), Pos(2))
             Project.Geometry.LineGeometry.AddEntity(New GeomPoint(Loc))
             Project.SetGeometryActive()
