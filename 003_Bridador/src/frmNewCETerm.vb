@@ -32,6 +32,7 @@ Friend Class frmNewCETerm
 
     Private Sub SetCoefficientQuantity()
         Me.Controls.Remove(CoefficientControl)
+        If CoefficientControl IsNot Nothing Then CoefficientControl.Dispose()
 
         ' The coefficient takes the inverse of the DOF's quantity. Every rebuild resets it to 1.0,
         ' discarding any entered value.
