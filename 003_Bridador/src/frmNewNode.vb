@@ -15,6 +15,7 @@ Partial Friend Class frmNewNode
         ' node is created.
         Dim l As VectorDouble = CurrentCoordinateSystem.ToCartesian(New VectorDouble(XControl.NativeValueConstant, YControl.NativeValueConstant, ZControl.NativeValueConstant))
 
+        CommonCode.Project.SaveForUndo()
         CreateNode(l)
 
         CommonCode.DefaultUnitSystem.SuggestUnits(New LoadComponentEditorSimple() {XControl, YControl, ZControl})
