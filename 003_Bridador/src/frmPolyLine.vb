@@ -79,7 +79,9 @@ Friend Class frmPolyLine
 		' With no open shape, nothing is saved for undo and no line is added.
 		If Project.MDLModel.FirstPolyNode <> 0 Then
             Project.SaveForUndo()
-            AddLineElement(Project.MDLModel, Project.MDLModel.PrevPolyNode, Project.MDLModel.FirstPolyNode)
+            If Project.MDLModel.PrevPolyNode <> Project.MDLModel.FirstPolyNode Then
+                AddLineElement(Project.MDLModel, Project.MDLModel.PrevPolyNode, Project.MDLModel.FirstPolyNode)
+            End If
             ' Only the start marker is cleared; PrevPolyNode keeps the last node, so a following
             ' relative add still offsets from it, but no line joins it to the new shape.
             Project.MDLModel.FirstPolyNode = 0
