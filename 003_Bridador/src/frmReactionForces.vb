@@ -17,6 +17,8 @@ Class frmReactionForces
         ' controls.
         Me.Controls.Remove(Me.ForceUnitControl)
         Me.Controls.Remove(Me.MomentUnitControl)
+        If Me.ForceUnitControl IsNot Nothing Then Me.ForceUnitControl.Dispose()
+        If Me.MomentUnitControl IsNot Nothing Then Me.MomentUnitControl.Dispose()
 
         Me.ForceXValues = forceX
         Me.ForceYValues = forceY
