@@ -427,7 +427,8 @@ Partial Friend Class frmSolver
             txtMonitor.ScrollToCaret()
 
             graphConvergence.AxisChange()
-            If graphConvergence.GraphPane.GraphObjList.Count > 0 Then
+            If graphConvergence.GraphPane.GraphObjList.Count > 0 AndAlso _
+                    graphConvergence.GraphPane.GraphObjList("tolerance").IsVisible Then
                 ' The Y minimum is kept at or below a tenth of the tolerance, so the dashed line
                 ' stays inside the plot. For example, a tolerance of 1e-6 gives a minimum no
                 ' higher than 1e-7. GraphObjList is empty until the first data message, so the
