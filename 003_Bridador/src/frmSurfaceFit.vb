@@ -78,6 +78,7 @@ Friend Class frmSurfaceFit
         ElseIf optCone.Checked Then
             grpCenterVertex.Text = "Vertex"
             lblRadiusAngle.Text = "Angle"
+            optAxisZ.Checked = True
             optMoveZ.Enabled = True
             optMoveZ.Checked = True
             AngleControl.Visible = True
