@@ -46,6 +46,7 @@ Partial Class frmTable
         For Each iMode As Integer In options.GetModes
             AvailableModesList(iMode) = 0
         Next
+        lstModes.Items.Clear()
         For Each iMode As Integer In AvailableModesList.Keys
             lstModes.Items.Add(CStr(iMode))
         Next iMode
