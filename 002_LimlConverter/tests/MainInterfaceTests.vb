@@ -61,6 +61,20 @@ Public Class MainInterfaceTests
     End Sub
 
     <Fact>
+    Public Sub RadiationKeepsItsEmissivityWithoutPhysicsConstants()
+        ' An old thermal model with radiation on one face and no physics element (no stefan value).
+        Dim oldFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".liml")
+        File.WriteAllText(oldFile, OldModel.Replace("S31", "T30").Replace("<forcez nid=""7"" value=""-50"" />",
+                          "<radiation eid=""1"" faceid=""1"" ambienttemp=""20"" emissivity=""0.8"" />"))
+        Dim newFile As String = Path.ChangeExtension(oldFile, ".new.liml")
+        MainInterface.OpenFile(oldFile, True)
+        MainInterface.SaveBridador(newFile)
+
+        Dim radiation As XElement = XDocument.Load(newFile).Root.Element("radiationbc")
+        Assert.Equal("0.8", CStr(radiation.Element("emissivity")))
+    End Sub
+
+    <Fact>
     Public Sub MissingFileLeavesTheOpenModel()
         MainInterface.OpenFile(WriteOldModel(), True)
         ' In silent mode the error is not shown, and the model opened before stays open.

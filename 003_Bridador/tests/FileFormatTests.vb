@@ -202,4 +202,87 @@ Public Class FileFormatTests
         Assert.Contains(nodes(2, 1, 1) & ",1,0.002", lines)
     End Sub
 
+    ''' <summary>
+    ''' One 1 m × 0.1 m quad8 steel shell, 2 mm thick, in a new project for code_aster (nonlinear
+    ''' 3D); returns its .comm text after the properties are added by addProperties.
+    ''' </summary>
+    Private Shared Function CodeAsterShellComm(name As String, addProperties As Action(Of ModelData, Integer())) As String
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.AnalysisType = AnalysisTypeType.Nonlinear3D
+        Dim mw As New Api.Application(True)
+        Dim n As Integer() = {model.AddNode(0, 0, 0), model.AddNode(0.5, 0, 0), model.AddNode(1, 0, 0), model.AddNode(1, 0.05, 0),
+                              model.AddNode(1, 0.1, 0), model.AddNode(0.5, 0.1, 0), model.AddNode(0, 0.1, 0), model.AddNode(0, 0.05, 0)}
+        mw.new_element("quad8", n)
+        Dim steel As String = mw.new_material("steel")
+        mw.set_material_type(steel, "mechanical", "isotropic")
+        mw.set_material_property(steel, "youngsmodulus", YoungsModulus)
+        mw.set_material_property(steel, "poissonratio", 0.3)
+        mw.set_material_type(steel, "geometric", "plate")
+        mw.set_material_property(steel, "thickness", 0.002)
+        mw.set_material(mw.components()(0), steel)
+        addProperties(model, n)
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), name)
+        CodeAsterStudyFiles.Write(model, Global.Bridador.CommonCode.Project.SolutionObjects, fileName)
+        Return File.ReadAllText(fileName)
+    End Function
+
+    ''' <summary>
+    ''' With thermal stress and 100 degrees on a node, every temperature the code_aster study
+    ''' refers to is a field made by CREA_CHAMP, and one holds 100 on that node's group.
+    ''' </summary>
+    <Fact>
+    Public Sub CodeAsterTemperaturesAreFields()
+        Dim text As String = CodeAsterShellComm("bridador_temperature.comm",
+            Sub(model, n)
+                Dim hot = model.NamedSelections.AddNodeSelection("hot")
+                model.NamedSelections.AddNode(model, hot, n(2))
+                model.SelectionProperties.Add(New spThermalStress(model.Configurations))
+                model.SelectionProperties.Add(New spTemperature(hot, 100, model.Configurations))
+            End Sub)
+
+        Dim references = System.Text.RegularExpressions.Regex.Matches(text, "CHAM_GD=(.*?), INST=")
+        Assert.NotEmpty(references)
+        For Each reference As System.Text.RegularExpressions.Match In references
+            Assert.Contains(vbLf & reference.Groups(1).Value & " = CREA_CHAMP(", text)
+        Next
+        Assert.Contains("_F(GROUP_NO='temp_1', NOM_CMP=('TEMP', 'TEMP_MIL', 'TEMP_INF', 'TEMP_SUP'), VALE=(100, 100, 100, 100)),", text)
+    End Sub
+
+    ''' <summary>
+    ''' A 1 s time period with outputs every 0.5 s from 0 gives code_aster the step times 0, 0.5
+    ''' and 1, each once.
+    ''' </summary>
+    <Fact>
+    Public Sub CodeAsterStepTimesStartWithOneZero()
+        Dim text As String = CodeAsterShellComm("bridador_times.comm",
+            Sub(model, n)
+                With model.TimeStepSettings
+                    .TimePeriodWithUnit.NativeValue = 1
+                    .AutomaticIncrementation = True
+                    .OutputTimes = TimeStepSettingsClass.OutputTimesType.Regular
+                    .RegularTimePointsIncrement.NativeValue = 0.5
+                End With
+            End Sub)
+
+        Assert.Contains("times = DEFI_LIST_REEL(" & vbLf & "    VALE=(" & vbLf & "        0, 0.5, 1," & vbLf, text.Replace(vbCr, ""))
+    End Sub
+
+    ''' <summary>
+    ''' A picture opened without dialogs, as a script's open() does, stays in the project and is
+    ''' saved with it.
+    ''' </summary>
+    <Fact>
+    Public Sub PictureOpenedSilentlyIsKept()
+        Dim picture As String = Path.Combine(Path.GetTempPath(), "bridador_picture.png")
+        Using bitmap As New Bitmap(4, 2)
+            bitmap.Save(picture, Imaging.ImageFormat.Png)
+        End Using
+        Dim project As New ProjectClass(picture, True, Meters())
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_picture.liml")
+        project.SaveLimlFile(fileName, False, New SlowThreadBgw())
+
+        Assert.Single(Xml.Linq.XDocument.Load(fileName).Root.Descendants("image"))
+    End Sub
+
 End Class
