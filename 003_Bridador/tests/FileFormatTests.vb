@@ -285,4 +285,104 @@ Public Class FileFormatTests
         Assert.Single(Xml.Linq.XDocument.Load(fileName).Root.Descendants("image"))
     End Sub
 
+    Private Shared Function TempFile(name As String, ParamArray lines() As String) As String
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), name)
+        File.WriteAllLines(fileName, lines)
+        Return fileName
+    End Function
+
+    Private Shared ReadOnly Tri6Msh As String() = {
+        "$MeshFormat", "2.2 0 8", "$EndMeshFormat",
+        "$Nodes", "6", "1 0 0 0", "2 1 0 0", "3 0 1 0", "4 0.5 0 0", "5 0.5 0.5 0", "6 0 0.5 0", "$EndNodes",
+        "$Elements", "1", "1 9 2 1 1 1 2 3 4 5 6", "$EndElements"}
+
+    ''' <summary>
+    ''' Gmsh element-node values of a 6-node triangle, each equal to its node's number, land on
+    ''' those nodes although Gmsh lists the corners before the midsides.
+    ''' </summary>
+    <Fact>
+    Public Sub GmshElementNodeValuesLandOnTheirNodes()
+        Dim fileName = TempFile("bridador_tri6.msh", Tri6Msh.Concat({
+            "$ElementNodeData", "1", """T""", "1", "0.0", "3", "0", "1", "1", "1 6 1 2 3 4 5 6", "$EndElementNodeData"}).ToArray())
+
+        Dim solution As ModelData = New ProjectClass(fileName, True, Meters()).ActiveSolutionModel
+
+        Dim t = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable("T")
+        For j = 1 To 6
+            Assert.Equal(CDbl(solution.Element(1).Node(j)), solution.TimeSteps.ElementValue(0, t, 1, j))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Gmsh node data with a fourth integer tag (the partition, as Gmsh writes it for partitioned
+    ''' meshes) opens with every value on its node.
+    ''' </summary>
+    <Fact>
+    Public Sub GmshNodeDataWithFourIntegerTagsOpens()
+        Dim fileName = TempFile("bridador_tags.msh", Tri6Msh.Concat({
+            "$NodeData", "1", """U""", "1", "0.0", "4", "0", "1", "6", "0", "1 10", "2 20", "3 30", "4 40", "5 50", "6 60", "$EndNodeData"}).ToArray())
+
+        Dim solution As ModelData = New ProjectClass(fileName, True, Meters()).ActiveSolutionModel
+
+        Dim u = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable("U")
+        For n = 1 To 6
+            Assert.Equal(10.0 * n, solution.TimeSteps(0, u, n))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' A pressure on face 1, the square base, of a C3D5 pyramid named by its element set is put on
+    ''' the base.
+    ''' </summary>
+    <Fact>
+    Public Sub InpPyramidPressureIsOnItsBase()
+        Dim fileName = TempFile("bridador_pyramid.inp",
+            "*NODE", "1,0,0,0", "2,1,0,0", "3,1,1,0", "4,0,1,0", "5,0.5,0.5,1",
+            "*ELEMENT,TYPE=C3D5,ELSET=E", "1,1,2,3,4,5",
+            "*MATERIAL,NAME=M", "*ELASTIC", "2e11,0.3", "*SOLID SECTION,ELSET=E,MATERIAL=M",
+            "*STEP", "*STATIC", "*DLOAD", "E,P1,1000", "*END STEP")
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Dim pressure = model.SelectionProperties.AllItems(Of spPressure).Single()
+        Assert.Equal({New AFace(1, 5)}, pressure.GetNamedSelection.Faces())
+    End Sub
+
+    ''' <summary>
+    ''' An orthotropic shell in the YZ plane facing -X, with no orientation given, gets its first
+    ''' material direction in its plane.
+    ''' </summary>
+    <Fact>
+    Public Sub InpOrthotropicShellFacingMinusXGetsInPlaneDirection()
+        Dim fileName = TempFile("bridador_shell.inp",
+            "*NODE", "1,0,0,0", "2,0,0,1", "3,0,1,1", "4,0,1,0",
+            "*ELEMENT,TYPE=S4,ELSET=E", "1,1,2,3,4",
+            "*MATERIAL,NAME=M", "*ELASTIC,TYPE=ENGINEERING CONSTANTS", "1e11,1e10,1e10,0.3,0.3,0.3,5e9,5e9", "5e9",
+            "*SHELL SECTION,ELSET=E,MATERIAL=M", "0.01")
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Dim normal = model.Element(1).Face(5).NormalApprox(Nothing)
+        Assert.Equal(-1.0, normal.X, 6)
+        Assert.Equal(0.0, model.Element(1).PerElementOrientation.VectorU.Dot(normal), 6)
+    End Sub
+
+    ''' <summary>
+    ''' A cylindrical orientation, which the reader does not take, leaves the solid's orientation
+    ''' at its default instead of setting zero directions.
+    ''' </summary>
+    <Fact>
+    Public Sub InpCylindricalOrientationLeavesSolidDefault()
+        Dim fileName = TempFile("bridador_cylindrical.inp",
+            "*NODE", "1,0,0,0", "2,1,0,0", "3,0,1,0", "4,0,0,1",
+            "*ELEMENT,TYPE=C3D4,ELSET=E", "1,1,2,3,4",
+            "*MATERIAL,NAME=M", "*ELASTIC", "2e11,0.3",
+            "*ORIENTATION,NAME=OR,SYSTEM=CYLINDRICAL", "0,0,0,0,0,1",
+            "*SOLID SECTION,ELSET=E,MATERIAL=M,ORIENTATION=OR")
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Assert.Equal(OrientationType.DefaultWay, model.Element(1).PerElementOrientation.OrientationWay)
+    End Sub
+
 End Class
