@@ -140,6 +140,25 @@ Public Class FileFormatTests
     End Sub
 
     ''' <summary>
+    ''' The same cube with the displacement's "ALL" entity, which is not in the data lines, listed
+    ''' before D1 to D3: the three values still go to displacements X, Y and Z.
+    ''' </summary>
+    <Fact>
+    Public Sub FrdComponentsAfterAnAbsentOneKeepTheirVariables()
+        Dim lines As List(Of String) = File.ReadAllLines(DataFile("cube.frd")).ToList()
+        Dim all As Integer = lines.FindIndex(Function(line) line.StartsWith(" -5  ALL"))
+        Dim allLine As String = lines(all)
+        lines.RemoveAt(all)
+        lines.Insert(lines.FindIndex(Function(line) line.StartsWith(" -5  D1")), allLine)
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "BridadorCube" & Guid.NewGuid().ToString("N") & ".frd")
+        File.WriteAllLines(fileName, lines)
+
+        Dim results As SolutionVariableCollection = New ProjectClass(fileName, True, Meters()).ActiveSolutionModel.FieldVariableGroup.ActiveFieldVariables
+
+        Assert.Equal(0.1, results.NodeValue(FieldVariableType.DisplacementZ, 7), 6)
+    End Sub
+
+    ''' <summary>
     ''' CalculiX solves the cantilever as the program writes it, and the .frd results read back give
     ''' the beam-theory tip deflection P·L³/(3·E·I) = 0.2 mm within 5 %.
     ''' </summary>

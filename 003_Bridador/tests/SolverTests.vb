@@ -187,6 +187,48 @@ Public Class SolverTests
     End Sub
 
     ''' <summary>
+    ''' The cantilever as five beam elements of a 0.1 m square bar: among its first five modes the
+    ''' torsion mode (≈ 720 Hz, after two pairs of bending modes) shows a twist angle at the tip.
+    ''' </summary>
+    <Fact>
+    Public Sub BeamModesShowTheirTwistAngle()
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Dim project = Global.Bridador.CommonCode.Project
+        project.ModelerModel.AnalysisType = AnalysisTypeType.Eigen3D
+        project.ModelerModel.NumberOfModes = 5
+        Dim mw As New Api.Application(True)
+        Dim n(5) As Integer
+        For i = 0 To 5
+            n(i) = project.ModelerModel.AddNode(i * Length / 5, 0, 0)
+        Next
+        Dim tip As Integer
+        For i = 0 To 4
+            tip = mw.new_element("line2", {n(i), n(i + 1)})
+        Next
+        Dim steel As String = mw.new_material("steel")
+        mw.set_material_type(steel, "mechanical", "isotropic")
+        mw.set_material_property(steel, "youngsmodulus", YoungsModulus)
+        mw.set_material_property(steel, "poissonratio", 0.3)
+        mw.set_material_type(steel, "density", "simple")
+        mw.set_material_property(steel, "density", Density)
+        mw.set_material_type(steel, "geometric", "rectbar")
+        mw.set_material_property(steel, "recta", Side)
+        mw.set_material_property(steel, "rectb", Side)
+        mw.set_material(mw.components()(0), steel)
+        Dim root As String = mw.new_node_selection("root")
+        mw.add_to_named_selection(root, n(0))
+        AddProperty(New spFixedSupport(project.ModelerModel.NamedSelections.GetByName(root), Configurations()))
+        Dim twist = project.SolutionObjects.AddMacro(FieldVariableType.TwistAngle, False)
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+        Assert.True(solved, String.Join(vbLf, messages))
+        solution.GenerateFieldVariables(twist)
+
+        Assert.Contains(solution.Modes.ModesNumbers, Function(mode) Math.Abs(If(solution.Modes.FieldVariables(mode).ElementValueNullable(FieldVariableType.TwistAngle, tip, 2), 0.0)) > 0.001)
+    End Sub
+
+    ''' <summary>
     ''' 0 °C at one end and 100 °C at the other of a bar with no other heat flow: the temperature
     ''' rises linearly along it at every node.
     ''' </summary>
