@@ -114,6 +114,20 @@ Public Class FileFormatTests
     End Sub
 
     ''' <summary>
+    ''' The same Universal file ending with an empty line, as editors often save it, opens the same.
+    ''' </summary>
+    <Fact>
+    Public Sub UnvFileEndingWithAnEmptyLineOpens()
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_cube_blank_end.unv")
+        File.WriteAllText(fileName, File.ReadAllText(DataFile("cube.unv")) & vbLf)
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Assert.Equal(8, model.NumNodes)
+        Assert.Equal(ShapeType.HEX8, Assert.Single(model.AllRealElementIds().Select(Function(id) model.Element(id).Shape)))
+    End Sub
+
+    ''' <summary>
     ''' An ASCII STL of a tetrahedron's four faces opens as four triangles sharing four corners.
     ''' </summary>
     <Fact>

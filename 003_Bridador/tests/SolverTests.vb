@@ -512,4 +512,56 @@ Public Class SolverTests
 
         Assert.Equal(New Size(25, 20 * project.DisplayInfo.NumberOfColors - 1 + 16), main.ColorKeyRangeAdjuster.Size)
     End Sub
+
+    ''' <summary>
+    ''' A quarter of a ring (4 segments about Z, held at its base) solved for 2 modes per nodal
+    ''' diameter: each of the 3 diameters keeps its own frequencies, stored after those of the
+    ''' diameters before it, as its mode shapes are.
+    ''' </summary>
+    <Fact>
+    Public Sub CyclicSymmetryKeepsTheFrequenciesOfEveryNodalDiameter()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Eigen3D, 1, nodes)
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.NumberOfModes = 2
+        ' The block bent into a quarter ring: i runs out from radius 1, j round 90° and k up.
+        For i = 0 To 1
+            For j = 0 To 2
+                For k = 0 To 2
+                    Dim angle As Double = j * Math.PI / 4
+                    model.Mesh.X(nodes(i, j, k)) = (1 + 0.1 * i) * Math.Cos(angle)
+                    model.Mesh.Y(nodes(i, j, k)) = (1 + 0.1 * i) * Math.Sin(angle)
+                    model.Mesh.Z(nodes(i, j, k)) = 0.05 * k
+                Next
+            Next
+        Next
+        Dim master As String = mw.new_node_selection("master"), slave As String = mw.new_node_selection("slave")
+        For i = 0 To 1
+            For k = 0 To 2
+                mw.add_to_named_selection(master, nodes(i, 0, k))
+                mw.add_to_named_selection(slave, nodes(i, 2, k))
+            Next
+        Next
+        ' The elements at the base (k = 0) are 1 and 2; hex8 face 1 (nodes 1, 4, 3, 2) is their bottom.
+        Dim base As String = mw.new_face_selection("base")
+        mw.add_to_named_selection(base, New Api.FaceId(1, 1))
+        mw.add_to_named_selection(base, New Api.FaceId(2, 1))
+        AddProperty(New spFixedSupport(model.NamedSelections.GetByName(base), Configurations()))
+        ' The cyclic symmetry as a saved model holds it: about Z (3), 4 segments.
+        Dim cyclic As New Xml.XPath.XPathDocument(New StringReader($"<cyclicsymmetry axis=""3"" segments=""4"" selectionmaster=""{master}"" selectionslave=""{slave}""/>"))
+        Dim iterator = cyclic.CreateNavigator().Select("cyclicsymmetry")
+        iterator.MoveNext()
+        AddProperty(New spCyclicSymmetry(iterator, model.NamedSelections, Configurations()))
+        ' The master-slave pairs are made here, as the CalculiX export makes them: the internal
+        ' solve does not make them itself.
+        model.CyclicSymmetryInitialiseForSolver()
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim frequencies = Enumerable.Range(1, 6).Select(Function(mode) solution.Modes.NativeFrequency(mode)).ToList()
+        Assert.All(frequencies, Sub(f) Assert.True(f.HasValue AndAlso f.Value > 0))
+        Assert.NotEqual(frequencies(0), frequencies(4))
+    End Sub
 End Class
