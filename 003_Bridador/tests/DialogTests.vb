@@ -154,6 +154,60 @@ Public Class DialogTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub NewNodeAddIsUndoneByUndo()
+        Dim project = TetProject()
+        Using newNode As New frmNewNode
+            newNode.Show()
+            newNode.cmdAdd.PerformClick()
+        End Using
+        Assert.Equal(5, project.ModelerModel.NumNodes)
+
+        project.Undo()
+        Assert.Equal(4, project.ModelerModel.NumNodes)
+    End Sub
+
+    <Fact>
+    Public Sub ConeFitAfterAnXAxisCylinderMovesTheNodes()
+        Dim model = TetProject().ModelerModel
+        Using fit As New frmSurfaceFit
+            fit.Show()
+            fit.optAxisX.Checked = True
+            fit.optCone.Checked = True
+            fit.AngleControl.NativeValue = Math.PI / 4
+            fit.cmdOK.PerformClick()
+        End Using
+        ' Node 2 at (1, 0, 0) goes onto the 45° cone about Z with its vertex at the origin.
+        Assert.Equal(1.0, model.Mesh.Coordinates(2).Z, 9)
+    End Sub
+
+    <Fact>
+    Public Sub MaterialWithEAndDMatrixValuesOpensItsDialog()
+        Dim model = TetProject().ModelerModel
+        Dim piezo = model.Materials.Add("Piezo")
+        ' e values stay stored after the material is switched to a d matrix.
+        piezo.PiezoElectricType = MaterialTypeType.DMatrix
+        piezo.Prop(MaterialProp.EMatrix333) = 15.1
+        piezo.Prop(MaterialProp.DMatrix333) = 0.00000000039
+        Using dialog As New frmMaterial(piezo, False)
+            dialog.Show()
+            Assert.Equal(CStr(piezo.Item(MaterialProp.DMatrix333).UserValue), dialog.txtd333.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CompositeCopyWithNoPlySelectedLeavesTheClipboard()
+        Dim model = TetProject().ModelerModel
+        Clipboard.SetText("kept")
+        Using dialog As New frmMaterial(model.Materials.Add("Laminate"), False)
+            dialog.Show()
+            dialog.DgvComposite.ClearSelection()
+            ' Ctrl+C in the ply table, as the key reaches it.
+            GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dialog.DgvComposite, {New KeyEventArgs(Keys.Control Or Keys.C)})
+        End Using
+        Assert.Equal("kept", Clipboard.GetText())
+    End Sub
+
     ''' <summary>
     ''' Installs the Renvonix stand-in (stubs/Renvonix, built with the solution) as its setup step does, but
     ''' in a registry of this test run's own, not the machine's, and puts its cmd.exe on PATH. Returns
