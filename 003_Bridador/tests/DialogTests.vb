@@ -404,4 +404,28 @@ Public Class DialogTests
         Assert.NotEmpty(surfaceFaces)
         Assert.True(New HashSet(Of AFace)(surfaceFaces).SetEquals(forceFaces.Faces()))
     End Sub
+
+    ''' <summary>
+    ''' Elements of steel, aluminium and steel again put in a new component: the selection is
+    ''' mixed, so the component gets no copied material.
+    ''' </summary>
+    <Fact>
+    Public Sub NewComponentOfMixedMaterialsGetsNoMaterial()
+        Dim model = TetProject().ModelerModel
+        model.Mesh.AddElement(ShapeType.TET4, {1, 2, 3, 4})
+        model.Mesh.AddElement(ShapeType.TET4, {1, 2, 3, 4})
+        model.Components.Material(0) = model.Materials.Add("Steel")
+        Dim aluminium As Integer = model.Components.Add("")
+        model.Components.Material(aluminium) = model.Materials.Add("Aluminium")
+        model.SetElementComponent(2, aluminium)
+        model.NamedSelections.CurrentType(model) = SelectionType.Elements
+        For e = 1 To 3
+            model.NamedSelections.CurrentSelectionHasElement(e) = True
+        Next
+
+        model.AddSelectedElementsToNewComponent_Click(Nothing, Nothing)
+
+        Assert.Null(model.Element(1).MaterialCanBeNone)
+        Assert.Equal(2, model.Materials.GetItems.Count)
+    End Sub
 End Class

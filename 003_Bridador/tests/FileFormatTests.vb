@@ -418,4 +418,65 @@ Public Class FileFormatTests
         Assert.Equal(OrientationType.DefaultWay, model.Element(1).PerElementOrientation.OrientationWay)
     End Sub
 
+    ''' A 13-node pyramid, its base fixed and 1 kN down on its apex, is written as the degenerate
+    ''' 20-node hex CalculiX takes (apex on the top corners and top edges, the apex-edge mid-side
+    ''' nodes on the vertical edges), and CalculiX solves it.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculixSolvesA13NodePyramid()
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.AnalysisType = AnalysisTypeType.Static3D
+        Dim corners = {New VectorDouble(0, 0, 0), New VectorDouble(Side, 0, 0), New VectorDouble(Side, Side, 0), New VectorDouble(0, Side, 0), New VectorDouble(Side / 2, Side / 2, Side)}
+        Dim links As New List(Of Integer)
+        For Each c In corners
+            links.Add(model.AddNode(c.X, c.Y, c.Z))
+        Next
+        ' Mid-side nodes of the base edges, then of the edges to the apex.
+        Dim edges = {{0, 1}, {1, 2}, {2, 3}, {3, 0}, {0, 4}, {1, 4}, {2, 4}, {3, 4}}
+        For e = 0 To 7
+            links.Add(model.AddNode((corners(edges(e, 0)).X + corners(edges(e, 1)).X) / 2, (corners(edges(e, 0)).Y + corners(edges(e, 1)).Y) / 2, (corners(edges(e, 0)).Z + corners(edges(e, 1)).Z) / 2))
+        Next
+        Dim id As Integer = model.AddElement(ShapeType.PYR13, links.ToArray())
+        Dim steel As MaterialProperties = model.Materials.Add("steel")
+        steel.MechanicalType = MaterialTypeType.Isotropic
+        steel.Prop(MaterialProp.YoungsModulus) = YoungsModulus
+        steel.Prop(MaterialProp.PoissonRatio) = 0.3
+        model.Components.Material(0) = steel
+        Dim base As FaceSelection = model.NamedSelections.AddFaceSelection("base")
+        model.NamedSelections.AddFace(base, New AFace(id, 5))
+        Dim apex = model.NamedSelections.AddNodeSelection("apex")
+        model.NamedSelections.AddNode(model, apex, links(4))
+        model.SelectionProperties.Add(New spFixedSupport(base, model.Configurations))
+        model.SelectionProperties.Add(New spForce(apex, New VectorDouble(0, 0, -1000), model.Configurations))
+        Dim directory As String = Path.Combine(Path.GetTempPath(), "bridador_ccx")
+        IO.Directory.CreateDirectory(directory)
+        WriteInp(Path.Combine(directory, "pyramid.inp"))
+
+        Using ccx As New Process
+            ccx.StartInfo.FileName = CStr(Global.Bridador.My.Settings.Properties("CCXSolverPath").DefaultValue)
+            ccx.StartInfo.Arguments = "pyramid"
+            ccx.StartInfo.WorkingDirectory = directory
+            ccx.StartInfo.UseShellExecute = False
+            ccx.StartInfo.RedirectStandardOutput = True
+            ccx.Start()
+            Dim output As String = ccx.StandardOutput.ReadToEnd()
+            ccx.WaitForExit()
+            Assert.True(ccx.ExitCode = 0, output)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' An old file whose analysis keeps one decimated time step (decimationnumber 1) opens.
+    ''' </summary>
+    <Fact>
+    Public Sub OldFileWithOneDecimatedTimeStepOpens()
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_decimation.liml")
+        File.WriteAllText(fileName, File.ReadAllText(DataFile("cantilever.liml")).Replace("<analysis type=""S30"" />", "<analysis type=""S30"" decimationnumber=""1"" />"))
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Assert.Equal(4, model.NumElements)
+    End Sub
+
 End Class

@@ -100,4 +100,32 @@ Public Class ModelCoreTests
         Assert.Equal(PointLoad.PointLoadType.Undefined, PointLoad.DOFType("nonsense"))
     End Sub
 
+    <Fact>
+    Public Sub FormulaReadsPointDecimalsInACommaCulture()
+        ' The solver's worker threads keep the user's culture; a formula still reads 1.5 as 1.5.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Assert.Equal(3.0, New MathExpression("2*1.5", "t").Evaluate(0), 12)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub PointMassesOnOneNodeAddUp()
+        Dim model = TetProject().ModelerModel
+        Dim point = model.NamedSelections.AddNodeSelection("point")
+        model.NamedSelections.AddNode(model, point, 1)
+        For Each kg In {1.0, 2.0}
+            Dim mass As New spMass(point, model.Configurations)
+            mass.ComponentsByName.Item("value") = New LoadComponentFormula(mass.ComponentsByName.Item("value"), kg)
+            model.SelectionProperties.Add(mass)
+        Next
+        ' The node masses as a centrifugal load gathers them.
+        Dim masses As New LoadableVector(New GeneralDofKnower(model.NumNodes, PointLoad.PointLoadType.DisplX), False, True)
+        model.SelectionProperties.ApplyMatrices(model, Nothing, masses, Nothing, model.ElementPoses())
+        Assert.Equal(3.0, masses.Vector(1, PointLoad.PointLoadType.DisplX), 12)
+    End Sub
+
 End Class

@@ -564,4 +564,49 @@ Public Class SolverTests
         Assert.All(frequencies, Sub(f) Assert.True(f.HasValue AndAlso f.Value > 0))
         Assert.NotEqual(frequencies(0), frequencies(4))
     End Sub
+
+    ''' A unit square of one plane-stress quad4, its bottom edge fixed and 1 N along X on its top
+    ''' edge, shears alike when orthotropic (Eu = Ev = 1000, νuv = 0, Guv = 500) and when isotropic
+    ''' (E = 1000, ν = 0, so G = 500).
+    ''' </summary>
+    <Fact>
+    Public Sub OrthotropicPlaneStressShearsAsItsIsotropicTwin()
+        Dim ux(1) As Double
+        For Each orthotropic In {False, True}
+            Global.Bridador.CommonCode.Project = New ProjectClass
+            Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+            model.AnalysisType = AnalysisTypeType.Static2D
+            Dim mw As New Api.Application(True)
+            Dim tip As Integer = model.AddNode(1, 1, 0)
+            Dim id As Integer = mw.new_element("quad4", {model.AddNode(0, 0, 0), model.AddNode(1, 0, 0), tip, model.AddNode(0, 1, 0)})
+            Dim plate As String = mw.new_material("plate")
+            If orthotropic Then
+                mw.set_material_type(plate, "mechanical", "orthotropic")
+                mw.set_material_property(plate, "youngsmodulusu", 1000.0)
+                mw.set_material_property(plate, "youngsmodulusv", 1000.0)
+                mw.set_material_property(plate, "poissonratiouv", 0.0)
+                mw.set_material_property(plate, "shearmodulusuv", 500.0)
+            Else
+                mw.set_material_type(plate, "mechanical", "isotropic")
+                mw.set_material_property(plate, "youngsmodulus", 1000.0)
+                mw.set_material_property(plate, "poissonratio", 0.0)
+            End If
+            mw.set_material_type(plate, "geometric", "plate")
+            mw.set_material_property(plate, "thickness", 0.1)
+            mw.set_material(mw.components()(0), plate)
+            Dim root As String = mw.new_face_selection("root"), top As String = mw.new_face_selection("top")
+            mw.add_to_named_selection(root, New Api.FaceId(id, 1))
+            mw.add_to_named_selection(top, New Api.FaceId(id, 3))
+            AddProperty(New spFixedSupport(model.NamedSelections.GetByName(root), Configurations()))
+            AddProperty(New spForce(model.NamedSelections.GetByName(top), New VectorDouble(1, 0, 0), Configurations()))
+
+            Dim messages As New List(Of String), solved As Boolean
+            Dim solution = Solve(messages, solved)
+
+            Assert.True(solved, String.Join(vbLf, messages))
+            ux(If(orthotropic, 1, 0)) = solution.FieldVariables.NodeValue(FieldVariableType.DisplacementX, tip)
+        Next
+        Assert.True(ux(0) > 0, ux(0).ToString)
+        Assert.Equal(1.0, ux(1) / ux(0), 9)
+    End Sub
 End Class
