@@ -140,6 +140,35 @@ Public Class FileFormatTests
     End Sub
 
     ''' <summary>
+    ''' A binary PLY whose header lines end in CR LF, as Windows programs write it: one triangle on
+    ''' three vertices.
+    ''' </summary>
+    <Fact>
+    Public Sub BinaryPlyWithCrLfHeaderOpensAsATriangle()
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_crlf.ply")
+        Using writer As New BinaryWriter(File.Create(fileName))
+            writer.Write(Text.Encoding.ASCII.GetBytes("ply" & vbCrLf & "format binary_little_endian 1.0" & vbCrLf & "element vertex 3" & vbCrLf &
+                "property float x" & vbCrLf & "property float y" & vbCrLf & "property float z" & vbCrLf & "element face 1" & vbCrLf &
+                "property list uchar int vertex_indices" & vbCrLf & "end_header" & vbCrLf))
+            For Each v In {0.0F, 0.0F, 0.0F, 1.0F, 0.0F, 0.0F, 0.0F, 1.0F, 0.0F}
+                writer.Write(v)
+            Next
+            writer.Write(CByte(3))
+            For Each i In {0, 1, 2}
+                writer.Write(i)
+            Next
+        End Using
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Assert.Equal(3, model.NumNodes)
+        Assert.Equal(1, model.NumElements)
+        Assert.Equal(ShapeType.TRI3, model.Element(1).Shape)
+        Assert.Equal(1.0, model.Mesh.X(2))
+        Assert.Equal(1.0, model.Mesh.Y(3))
+    End Sub
+
+    ''' <summary>
     ''' A CalculiX results file of a unit cube stretched by 0.1 along Z (E = 1000, ν = 0) opens as
     ''' the project's solution.
     ''' </summary>

@@ -64,6 +64,26 @@ Public Class ModelCoreTests
     End Sub
 
     <Fact>
+    Public Sub ImportedNodeTemperaturesMoveWithTheirNodes()
+        ' A tetrahedron with 10, 20, 30, 40 on its nodes imported behind two nodes: nodes 3 to 6.
+        Dim incoming = TetProject()
+        Dim temperatures As New spNodeTemperature(incoming.ModelerModel.Configurations)
+        For n = 1 To 4
+            temperatures(n) = 10 * n
+        Next
+        incoming.ModelerModel.SelectionProperties.Add(temperatures)
+        Dim project As New ProjectClass
+        Global.Bridador.CommonCode.Project = project
+        project.ModelerModel.AddNode(0, 0, 2)
+        project.ModelerModel.AddNode(0, 0, 3)
+        project.MergeFrom(incoming)
+        Dim merged = project.ModelerModel.SelectionProperties.UnsuppressedItems(Of spNodeTemperature)()(0)
+        For n = 1 To 4
+            Assert.Equal(10.0 * n, merged(n + 2))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ConstraintsOnConstrainedDofsAreSubstituted()
         ' A tie u7 = u3 added before the support u3 = 2 still gives u7 = 2.
         Dim combiner As New MpcCombiner

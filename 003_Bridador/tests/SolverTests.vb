@@ -249,6 +249,35 @@ Public Class SolverTests
     End Sub
 
     ''' <summary>
+    ''' The steel bar (ρ·c·V = 39 250 J/K) heated throughout by a heat flow rising from 0 to 1 kW over
+    ''' 1 s, in four steps: it takes up ∫Q dt = 500 J, so it warms evenly by 500 / 39 250 K.
+    ''' </summary>
+    <Fact>
+    Public Sub TransientBarTakesUpTheHeatOfARisingHeatFlow()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.ThermalTransient3D, 1, nodes)
+        mw.set_material_property("steel", "specificheat", 500.0)
+        Dim settings = Global.Bridador.CommonCode.Project.ModelerModel.TimeStepSettings
+        settings.TimePeriodWithUnit.NativeValue = 1
+        settings.RequestedTimeStepSize.NativeValue = 0.25
+        Dim bar As String = mw.new_element_selection("bar")
+        For id = 1 To Global.Bridador.CommonCode.Project.ModelerModel.NumElements
+            mw.add_to_named_selection(bar, id)
+        Next
+        Dim heat As New spHeatFlow(Global.Bridador.CommonCode.Project.ModelerModel.NamedSelections.GetByName(bar), 0, Configurations())
+        heat.ComponentsByName.Item("value") = New LoadComponentTimeList(heat.ComponentsByName.Item("value"), {New List(Of Double)({0, 0}), New List(Of Double)({1, 1000})})
+        AddProperty(heat)
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Dim expected As Double = 500 / (Density * 500 * Length * Side * Side)
+        Assert.Equal(expected, solution.TimeSteps(4, FieldVariableType.Temperature, nodes(0, 0, 0)), 9)
+        Assert.Equal(expected, solution.TimeSteps(4, FieldVariableType.Temperature, nodes(1, 1, 1)), 9)
+    End Sub
+
+    ''' <summary>
     ''' A loaded model with no supports can move freely: the solve fails with the solver's
     ''' "underconstrained" error and the log ends with "Failed".
     ''' </summary>
@@ -353,6 +382,27 @@ Public Class SolverTests
         Dim uy As Double = solution.FieldVariables.NodeValue(FieldVariableType.DisplacementY, nodes(2, 1, 1))
         Assert.True(uy < -0.0000001, uy.ToString)
         Assert.Equal(0, 0.6 * ux + 0.8 * uy, 12)
+    End Sub
+
+    ''' <summary>
+    ''' 0.6 mm along (0.6, 0.8, 0) and 0 along Y on the same tip nodes: together they move the tip
+    ''' 1 mm along X and hold it in Y.
+    ''' </summary>
+    <Fact>
+    Public Sub SlantedAndAxialDisplacementsOnOneNodeBothHold()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 2, nodes)
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+        Dim tip = EndSelection(mw, nodes, 2, "tip")
+        AddProperty(New spDisplacement(tip, New VectorDouble(0.6, 0.8, 0), 0.0006, Configurations()))
+        AddProperty(New spDisplacement(tip, New VectorDouble(0, 1, 0), 0, Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Dim solution = Solve(messages, solved)
+
+        Assert.True(solved, String.Join(vbLf, messages))
+        Assert.Equal(0.001, solution.FieldVariables.NodeValue(FieldVariableType.DisplacementX, nodes(2, 1, 1)), 12)
+        Assert.Equal(0, solution.FieldVariables.NodeValue(FieldVariableType.DisplacementY, nodes(2, 1, 1)), 12)
     End Sub
 
     ''' <summary>F·L/(E·π·(r₂²−r₁²)): 1 kN stretching the steel tube of AxisymmetricTube, 1.45e-8 m.</summary>
