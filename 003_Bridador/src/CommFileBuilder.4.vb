@@ -132,37 +132,33 @@ Partial Friend Class CommFileBuilder
                                  Sb.AppendLine()
                              End Sub
 
-        Dim groups = shellGroups
-        Dim shellGroupNames = NameTuple(groups.Select(Function(group) group.GroupName))
         Dim valueIndex = 0
 
         Dim formatTemp = Function(temp As Double) As String
                              ' For shells the same value is written to all four components,
-                             ' e.g. 20 gives "20, 20, 20, 20", so the temperature is uniform
+                             ' e.g. 20 gives "(20, 20, 20, 20)", so the temperature is uniform
                              ' through the thickness.
-                             If isShell Then Return AsterNumber(temp) & ", " & AsterNumber(temp) & ", " & AsterNumber(temp) & ", " & AsterNumber(temp)
+                             If isShell Then Return "(" & AsterNumber(temp) & ", " & AsterNumber(temp) & ", " & AsterNumber(temp) & ", " & AsterNumber(temp) & ")"
                              Return AsterNumber(temp)
                          End Function
 
         Dim formateTempVal = Function(val As Double?) As String
                                  valueIndex += 1
                                  Dim fieldName = "tfld_" & valueIndex
-                                 If val Is Nothing Then
-                                     WriteTempField(fieldName, "NOEU_TEMP_R", formatTemp(refTemp))
-                                     Return fieldName
-                                 End If
-
                                  Sb.AppendLine(fieldName & " = CREA_CHAMP(")
                                  Sb.AppendLine("    TYPE_CHAM='NOEU_TEMP_R',")
                                  Sb.AppendLine("    OPERATION='AFFE',")
                                  Sb.AppendLine("    MAILLAGE=mesh,")
                                  Sb.AppendLine("    AFFE=(")
-                                 Sb.AppendLine("        _F(TOUT='OUI', " & operands & "VALE=" & If(isShell, "(" & formatTemp(refTemp) & ")", formatTemp(refTemp)) & "),")
-                                 For g = 0 To nodeGroupNames.Count - 1
-                                     Dim groupSource = temperatureSources(g)
-                                     Dim groupTemp As Double = If(groupSource.TimeFunction Is Nothing, groupSource.Constant, groupSource.TimeFunction.NativeValue(val.Value, Nothing))
-                                     Sb.AppendLine("        _F(GROUP_NO='" & nodeGroupNames(g) & "', " & operands & "VALE=" & If(isShell, "(" & formatTemp(groupTemp) & ")", formatTemp(groupTemp)) & "),")
-                                 Next
+                                 Sb.AppendLine("        _F(TOUT='OUI', " & operands & "VALE=" & formatTemp(refTemp) & "),")
+                                 ' Without a time the field holds the reference temperature alone.
+                                 If val IsNot Nothing Then
+                                     For g = 0 To nodeGroupNames.Count - 1
+                                         Dim groupSource = temperatureSources(g)
+                                         Dim groupTemp As Double = If(groupSource.TimeFunction Is Nothing, groupSource.Constant, groupSource.TimeFunction.NativeValue(val.Value, Nothing))
+                                         Sb.AppendLine("        _F(GROUP_NO='" & nodeGroupNames(g) & "', " & operands & "VALE=" & formatTemp(groupTemp) & "),")
+                                     Next
+                                 End If
                                  Sb.AppendLine("    ),")
                                  Sb.AppendLine(")")
                                  Sb.AppendLine()
