@@ -193,8 +193,7 @@ Public Class FileFormatTests
         Dim allLine As String = lines(all)
         lines.RemoveAt(all)
         lines.Insert(lines.FindIndex(Function(line) line.StartsWith(" -5  D1")), allLine)
-        Dim fileName As String = Path.Combine(Path.GetTempPath(), "BridadorCube" & Guid.NewGuid().ToString("N") & ".frd")
-        File.WriteAllLines(fileName, lines)
+        Dim fileName As String = TempFile("bridador_absent_entity.frd", lines.ToArray())
 
         Dim results As SolutionVariableCollection = New ProjectClass(fileName, True, Meters()).ActiveSolutionModel.FieldVariableGroup.ActiveFieldVariables
 
@@ -213,10 +212,22 @@ Public Class FileFormatTests
         Dim inp = WriteInp(Path.Combine(directory, "cantilever.inp"))
         File.Delete(Path.Combine(directory, "cantilever.frd"))
 
+        RunCcx(directory, "cantilever")
+
+        Dim solution As ModelData = FrdFile.Read(Path.Combine(directory, "cantilever.frd"), inp.Reinterpretations)
+        Dim results As SolutionVariableCollection = solution.FieldVariables
+        If solution.TimeSteps.Count > 0 Then results = solution.TimeSteps.FieldVariables(solution.TimeSteps.TimeStepIds().Last())
+        Dim secondMoment As Double = Side ^ 4 / 12
+        Dim expected As Double = -1000 * Length ^ 3 / (3 * YoungsModulus * secondMoment)
+        Assert.InRange(results.NodeValue(FieldVariableType.DisplacementZ, nodes(10, 1, 1)) / expected, 0.95, 1.05)
+    End Sub
+
+    ''' <summary>Runs CalculiX on job.inp in the folder; it must end without error.</summary>
+    Private Shared Sub RunCcx(directory As String, job As String)
         Using ccx As New Process
             ' The solver path as the program ships it: other tests change the user's setting.
             ccx.StartInfo.FileName = CStr(Global.Bridador.My.Settings.Properties("CCXSolverPath").DefaultValue)
-            ccx.StartInfo.Arguments = "cantilever"
+            ccx.StartInfo.Arguments = job
             ccx.StartInfo.WorkingDirectory = directory
             ccx.StartInfo.UseShellExecute = False
             ccx.StartInfo.RedirectStandardOutput = True
@@ -225,13 +236,6 @@ Public Class FileFormatTests
             ccx.WaitForExit()
             Assert.True(ccx.ExitCode = 0, output)
         End Using
-
-        Dim solution As ModelData = FrdFile.Read(Path.Combine(directory, "cantilever.frd"), inp.Reinterpretations)
-        Dim results As SolutionVariableCollection = solution.FieldVariables
-        If solution.TimeSteps.Count > 0 Then results = solution.TimeSteps.FieldVariables(solution.TimeSteps.TimeStepIds().Last())
-        Dim secondMoment As Double = Side ^ 4 / 12
-        Dim expected As Double = -1000 * Length ^ 3 / (3 * YoungsModulus * secondMoment)
-        Assert.InRange(results.NodeValue(FieldVariableType.DisplacementZ, nodes(10, 1, 1)) / expected, 0.95, 1.05)
     End Sub
 
     <Fact>
@@ -482,17 +486,7 @@ Public Class FileFormatTests
         IO.Directory.CreateDirectory(directory)
         WriteInp(Path.Combine(directory, "pyramid.inp"))
 
-        Using ccx As New Process
-            ccx.StartInfo.FileName = CStr(Global.Bridador.My.Settings.Properties("CCXSolverPath").DefaultValue)
-            ccx.StartInfo.Arguments = "pyramid"
-            ccx.StartInfo.WorkingDirectory = directory
-            ccx.StartInfo.UseShellExecute = False
-            ccx.StartInfo.RedirectStandardOutput = True
-            ccx.Start()
-            Dim output As String = ccx.StandardOutput.ReadToEnd()
-            ccx.WaitForExit()
-            Assert.True(ccx.ExitCode = 0, output)
-        End Using
+        RunCcx(directory, "pyramid")
     End Sub
 
     ''' <summary>
