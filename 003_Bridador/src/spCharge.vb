@@ -5,7 +5,7 @@ Imports Bridador.CommonCode.Utilities
 Friend Class spCharge
     Inherits SelectionPropertyBaseWithNamedSelection
     Private ScalarValue As LoadScalar
-    Private Const CanAllowTimeDependence As Boolean = True
+    Private Const CanAllowTimeDependence As Boolean = False
     ''' <summary>
     ''' Position dependence is refused because the charge is read once, without time or position,
     ''' when loads are applied.
