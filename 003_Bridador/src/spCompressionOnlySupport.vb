@@ -299,6 +299,11 @@ DoneChecking:
                 RangeMin = Math.Min(RangeMin, Pnt.Y)
             Next
 
+            If Points.Count = 0 Then
+                RangeMax = stressUnit.ConvertToUser(1000000000)
+                RangeMin = 0#
+            End If
+
             ' The top of the Y axis is capped at 1e9 in the stress unit's native scale. The bottom
             ' is pushed down to at least a fifth of the top, so a maximum of 5e6 gives a minimum
             ' of at most -1e6.
