@@ -98,10 +98,10 @@ Friend Class spContact2 : Inherits SelectionPropertyBase0
         ' Used as a set of node ids whose rotations must be coupled; the stored value is never
         ' read.
         Dim faceDone As New Dictionary(Of Integer, Integer)
-        ' Rotational coupling is only set up for these four types. Eigen3D and MaxCode get
-        ' displacement equations below but no rotation equations.
+        ' Rotational coupling is set up for every type that gets displacement equations below.
         If model.AnalysisType = AnalysisTypeType.Static3D OrElse model.AnalysisType = AnalysisTypeType.Nonlinear3D OrElse
-            model.AnalysisType = AnalysisTypeType.DynResp3D OrElse model.AnalysisType = AnalysisTypeType.Buckling3D Then
+            model.AnalysisType = AnalysisTypeType.DynResp3D OrElse model.AnalysisType = AnalysisTypeType.Buckling3D OrElse
+            model.AnalysisType = AnalysisTypeType.Eigen3D OrElse model.AnalysisType = AnalysisTypeType.MaxCode Then
             For Each slaveFace As AFace In _SlaveNamedSelection.FacesOrdered
                 Dim element As ElementWrapper = model.Element(slaveFace.ElemID)
                 ' Only nodes of flat-element faces 1 to 4 and beam faces above 1 are flagged.
