@@ -660,6 +660,7 @@ Friend Class spCyclicSymmetry
         If model.AnalysisType = AnalysisTypeType.Eigen3D Then
             'If this pair is set to follow a slave nodeID then assign the index number for this element pair
             'Note: only the axis nodes will be assigned for an eigen analysis
+            AxisNodes.Clear()
             For CtA = 1 To NumPairs()
                 ' Axis pairs are only recorded in AxisNodes, using Item so a repeated node
                 ' overwrites instead of throwing. ApplyRotatedConstraint constrains them later.
