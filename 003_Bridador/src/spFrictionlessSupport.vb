@@ -403,6 +403,7 @@ Inherits SelectionPropertyBaseWithNamedSelection
          Display.ScaleSymbolToScreen(ConstrainedZeroRot(Count).position, 2.0F)
       Next
 
+      Dim translationVertices As Integer = numVertices
       For Each idto In nodeConstraintDirections.Keys
          'Don't draw symbols at 2D ndoes
          If Not model.NodeVisible(idto) Then Continue For
@@ -414,6 +415,7 @@ Inherits SelectionPropertyBaseWithNamedSelection
          If CNX.HasRotationAxis(5) Then numVertices += NumberOfPoints
       Next
       ReDim Preserve VertexArray(numVertices - 1)
+      numVertices = translationVertices
       For Each NodeId In nodeConstraintDirections.Keys
          'Don't draw symbols at 2D nodes
          If Not model.NodeVisible(NodeId) Then Continue For
