@@ -63,7 +63,7 @@ Class spNodeSurfaceCoupling
     Public Function Valid(ByVal model As ModelData) As Boolean
         ' CCX Helmholtz acoustics is accepted here even though ValidityAnalysisType rejects
         ' it. Kinematic and Distributing pass only for CCX.
-        If ValidityAnalysisType(model.AnalysisType, model.Solver) Or
+        If (ValidityAnalysisType(model.AnalysisType, model.Solver) AndAlso (model.Solver = SolverType.CCX Or SubType = CouplingType.RBE2 Or SubType = CouplingType.RBE3)) Or
            (model.AnalysisType = AnalysisTypeType.HelmholtzAcoustic3D AndAlso model.Solver = SolverType.CCX AndAlso (SubType = CouplingType.RBE2 Or SubType = CouplingType.Kinematic Or SubType = CouplingType.Distributing)) Or
            (model.Solver = SolverType.Internal AndAlso (SubType = CouplingType.RBE2 Or SubType = CouplingType.RBE3)) Or
            (model.Solver = SolverType.Radioss AndAlso (SubType = CouplingType.RBE2 Or SubType = CouplingType.RBE3)) Or
@@ -92,7 +92,7 @@ Class spNodeSurfaceCoupling
     End Sub
     Public Function GenerateMpcs(ByVal model As ModelData, ByVal poses As List(Of ElementPose)) As IEnumerable(Of MpcLowLevel)
         ' An invalid setup yields an empty list rather than an error, so nothing is added to
-        ' the combiner. Kinematic or Distributing reaching this point throws.
+        ' the combiner. Kinematic or Distributing with a solver other than CCX is an error.
         If Valid(model) Then
             Select Case SubType
                 Case CouplingType.RBE2
@@ -102,6 +102,8 @@ Class spNodeSurfaceCoupling
                 Case Else
                     Throw New System.Exception("E027125")
             End Select
+        ElseIf ValidityAnalysisType(model.AnalysisType, model.Solver) AndAlso (SubType = CouplingType.Kinematic Or SubType = CouplingType.Distributing) Then
+            Throw New SolverException(Capitalize(SubTypeName) & " can only be used with the CCX solver.")
         Else
             Return New List(Of MpcLowLevel)
         End If
