@@ -659,4 +659,34 @@ Public Class SolverTests
         Assert.True(ux(0) > 0, ux(0).ToString)
         Assert.Equal(1.0, ux(1) / ux(0), 9)
     End Sub
+
+    ''' <summary>
+    ''' A *DISTRIBUTING node-surface coupling (kept from a saved model) on the tip of a cantilever
+    ''' stops the internal static solve with an error naming it, instead of solving without it.
+    ''' </summary>
+    <Fact>
+    Public Sub DistributingCouplingStopsTheInternalSolveWithAnError()
+        Dim nodes As Integer(,,) = Nothing
+        Dim mw = NewModel(AnalysisTypeType.Static3D, 1, nodes)
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        AddProperty(New spFixedSupport(RootFaceSelection(mw), Configurations()))
+        ' Hex8 face 4 (nodes 2, 3, 7, 6) is the i = 1 end of the one-element-long block.
+        Dim tip As String = mw.new_face_selection("tip"), reference As String = mw.new_node_selection("reference")
+        For Each id In RootElements
+            mw.add_to_named_selection(tip, New Api.FaceId(id, 4))
+        Next
+        mw.add_to_named_selection(reference, model.AddNode(1.5, 0.05, 0.05))
+        Dim saved As New Xml.XPath.XPathDocument(New StringReader($"<nodesurfacecoupling selectionsurface=""{tip}"" selectionnode=""{reference}"" type=""rigidbody""/>"))
+        Dim iterator = saved.CreateNavigator().Select("nodesurfacecoupling")
+        iterator.MoveNext()
+        ' Set after loading, as loading "distributing" shows a deprecation message box.
+        AddProperty(New spNodeSurfaceCoupling(iterator, model.NamedSelections, Configurations()) With {.SubType = spNodeSurfaceCoupling.CouplingType.Distributing})
+        AddProperty(New spForce(model.NamedSelections.GetByName(reference), New VectorDouble(0, 0, -1000), Configurations()))
+
+        Dim messages As New List(Of String), solved As Boolean
+        Solve(messages, solved)
+
+        Assert.False(solved)
+        Assert.Contains("Error: *DISTRIBUTING can only be used with the CCX solver.", messages)
+    End Sub
 End Class
