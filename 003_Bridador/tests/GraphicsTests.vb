@@ -128,6 +128,33 @@ Public Class GraphicsTests
     End Sub
 
     ''' <summary>
+    ''' A symmetry on the x = 0 edges of a shell folded up at y = 1 holds, at each of the three
+    ''' edge nodes, the translation across the plane and a rotation, so the view draws an arrow and
+    ''' a rotation symbol at each.
+    ''' </summary>
+    <Fact>
+    Public Sub SymmetryOnShellEdgesDrawsItsRotationSymbols()
+        Global.Bridador.CommonCode.SlimDXDevice = New Device(New Direct3D(), 0, DeviceType.Hardware, IntPtr.Zero, CreateFlags.None, New PresentParameters With {.BackBufferWidth = 800, .BackBufferHeight = 600})
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Global.Bridador.CommonCode.SetGraphicsSize(800, 600, Global.Bridador.CommonCode.Project)
+        Dim display = Global.Bridador.CommonCode.Project.DisplayInfo
+        display.ZoomSet(0.01F)
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        Dim mw As New Api.Application(True)
+        Dim fold0 = model.AddNode(0, 1, 0), fold1 = model.AddNode(1, 1, 0)
+        Dim flat As Integer = mw.new_element("quad4", {model.AddNode(0, 0, 0), model.AddNode(1, 0, 0), fold1, fold0})
+        Dim up As Integer = mw.new_element("quad4", {fold0, fold1, model.AddNode(1, 1, 1), model.AddNode(0, 1, 1)})
+        Dim edges As String = mw.new_face_selection("edges")
+        mw.add_to_named_selection(edges, New Api.FaceId(flat, 4))
+        mw.add_to_named_selection(edges, New Api.FaceId(up, 4))
+        model.SelectionProperties.Add(New spSymmetry(model.NamedSelections.GetByName(edges), model.Configurations))
+
+        Dim buffers = model.DisplayCache.RotatableLoadsVertexBuffers(display, Global.Bridador.CommonCode.SlimDXDevice, True)
+
+        Assert.Equal(3 * (SlimDXCommon.MakeArrowHead(False).Length + SlimDXCommon.MakeRotationConstraintSymbol.Length), buffers.Single().NumberOfVertices)
+    End Sub
+
+    ''' <summary>
     ''' Find max/min's labels stack in rows of 32 pixels below the edge-angle slider; with two
     ''' labels their Clear button takes the third row (at 96 DPI).
     ''' </summary>
