@@ -15,7 +15,7 @@ Inherits SelectionPropertyBaseWithNamedSelection
    Const AllowPositionDependence As Boolean = False
    Public Sub New(ByVal namedSelection As INamedSelection, configurations As IConfigurationCollection)
         MyBase.New(configurations)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
     End Sub
 
 
