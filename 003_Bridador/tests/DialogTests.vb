@@ -74,6 +74,19 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub FrictionlessSupportFromANamedFaceKeepsIt()
+        Dim model = TetProject().ModelerModel
+        Dim top = model.NamedSelections.AddFaceSelection("Top")
+        top.Add(New AFace(1, model.Element(1).FaceIDs()(0)))
+        Dim loads = DirectCast(MenuItem(New NamedSelectionOperations(model, model.NamedSelections, top).GetMenu().Items, "Loads && constraints"), ToolStripMenuItem)
+        Dim timer = Answer(Of frmSelectionPropertyEditor)(Sub(editor) editor.cmdOK.PerformClick())
+        MenuItem(loads.DropDownItems, spFrictionlessSupport.DefaultNameShared).PerformClick()
+        timer.Stop()
+
+        Assert.Contains(CType(top, INamedSelection), Assert.Single(model.SelectionProperties.AllItems(Of spFrictionlessSupport)()).NamedSelections())
+    End Sub
+
+    <Fact>
     Public Sub RotateCopiesSelectedElementsByTheAngle()
         Dim model = TetProject().ModelerModel
         model.NamedSelections.CurrentType(model) = SelectionType.Elements
