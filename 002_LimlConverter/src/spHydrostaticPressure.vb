@@ -14,7 +14,7 @@ Friend Class spHydrostaticPressure
         MyBase.New()
         FluidDensity = New LoadScalar(QuantityType.Density)
         FreeSurfacePoint = New LoadVector(QuantityType.First, 0, 0, 0, False)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
     End Sub
 
     Public Sub New(ByVal xpiter As System.Xml.XPath.XPathNodeIterator, ByVal namedSelections As NamedSelectionCollection)

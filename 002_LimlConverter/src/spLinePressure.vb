@@ -12,7 +12,7 @@ Friend Class spLinePressure
     Public Sub New(ByVal namedSelection As INamedSelection)
         MyBase.New()
         LinePressure = New LinePressureXYZ()
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
     End Sub
 
     Public Sub New(ByVal xpiter As System.Xml.XPath.XPathNodeIterator, ByVal namedSelections As NamedSelectionCollection)
@@ -32,7 +32,7 @@ Friend Class spLinePressure
     End Sub
 
     Public Sub New(ByVal timeStepListX As Dictionary(Of Integer, Double), ByVal timeStepListY As Dictionary(Of Integer, Double), ByVal timeStepListZ As Dictionary(Of Integer, Double), ByVal timeStepSize As Double, ByVal namedSelection As INamedSelection)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
         LinePressure = New LinePressureXYZ(timeStepListX, timeStepListY, timeStepListZ, timeStepSize)
     End Sub
 
@@ -40,7 +40,7 @@ Friend Class spLinePressure
     ''' When uvw is True, the three values are read as u, v and w instead of x, y and z.
     ''' </summary>
     Public Sub New(ByVal linePressureX As Double, ByVal linePressureY As Double, ByVal linePressureZ As Double, ByVal namedSelection As INamedSelection, Optional ByVal uvw As Boolean = False)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
         If uvw Then
             LinePressure = New LinePressureUVW(linePressureX, linePressureY, linePressureZ)
         Else

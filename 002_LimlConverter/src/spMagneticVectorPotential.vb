@@ -11,7 +11,7 @@ Friend Class spMagneticVectorPotential
     Public Sub New(ByVal namedSelection As INamedSelection)
         MyBase.New()
         ScalarValue = New LoadScalar(QuantityType.MagneticPotential)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
     End Sub
 
     Public Sub New(ByVal xpiter As System.Xml.XPath.XPathNodeIterator, ByVal namedSelections As NamedSelectionCollection)
@@ -24,7 +24,7 @@ Friend Class spMagneticVectorPotential
     End Sub
 
     Public Sub New(ByVal value As Double, ByVal namedSelection As INamedSelection)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
         ScalarValue = New LoadScalar(QuantityType.MagneticPotential, value)
     End Sub
 

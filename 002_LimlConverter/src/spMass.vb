@@ -10,7 +10,7 @@ Friend Class spMass
     Public Sub New(ByVal namedSelection As INamedSelection)
         MyBase.New()
         ScalarValue = New LoadScalar(QuantityType.Mass)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
     End Sub
 
     Public Sub New(ByVal xpiter As System.Xml.XPath.XPathNodeIterator, ByVal namedSelections As NamedSelectionCollection)
@@ -21,7 +21,7 @@ Friend Class spMass
     End Sub
 
     Public Sub New(ByVal value As Double, ByVal namedSelection As INamedSelection)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
         ScalarValue = New LoadScalar(QuantityType.Mass, value)
     End Sub
 

@@ -10,11 +10,11 @@ Friend Class spMoment
     Public Sub New(ByVal namedSelection As INamedSelection)
         MyBase.New()
         Moment = New LoadVector(QuantityType.Moment, False)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
     End Sub
 
     Public Sub New(ByVal momentX As Double, ByVal momentY As Double, ByVal momentZ As Double, ByVal namedSelection As INamedSelection)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
         Moment = New LoadVector(QuantityType.Moment, momentX, momentY, momentZ, False)
     End Sub
 
@@ -27,7 +27,7 @@ Friend Class spMoment
     End Sub
 
     Public Sub New(ByVal timeStepListX As Dictionary(Of Integer, Double), ByVal timeStepListY As Dictionary(Of Integer, Double), ByVal timeStepListZ As Dictionary(Of Integer, Double), ByVal timeStepSize As Double, ByVal namedSelection As INamedSelection)
-        NamedSelection = namedSelection
+        Me.NamedSelection = namedSelection
         Moment = New LoadVector(QuantityType.Moment, timeStepListX, timeStepListY, timeStepListZ, timeStepSize, False, False)
     End Sub
 
