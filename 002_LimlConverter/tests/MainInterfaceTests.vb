@@ -75,6 +75,23 @@ Public Class MainInterfaceTests
     End Sub
 
     <Fact>
+    Public Sub OldMassAndMomentKeepTheirNodes()
+        Dim oldFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".liml")
+        File.WriteAllText(oldFile, OldModel.Replace("<forcez nid=""7"" value=""-50"" />",
+                          "<mass nid=""6"" value=""2"" /><momz nid=""7"" value=""30"" />"))
+        Dim newFile As String = Path.ChangeExtension(oldFile, ".new.liml")
+        MainInterface.OpenFile(oldFile, True)
+        MainInterface.SaveBridador(newFile)
+
+        ' Each load names the node selection that holds its node.
+        Dim root As XElement = XDocument.Load(newFile).Root
+        Dim nodeOf = Function(load As String) CStr(root.Elements("nodeselection").Single(
+            Function(s) CStr(s.Attribute("name")) = CStr(root.Element(load).Attribute("selection"))).Element("node").Attribute("nid"))
+        Assert.Equal("6", nodeOf("mass2"))
+        Assert.Equal("7", nodeOf("moment"))
+    End Sub
+
+    <Fact>
     Public Sub MissingFileLeavesTheOpenModel()
         MainInterface.OpenFile(WriteOldModel(), True)
         ' In silent mode the error is not shown, and the model opened before stays open.
