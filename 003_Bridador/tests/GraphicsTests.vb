@@ -8,16 +8,21 @@ Imports SlimDX.Direct3D9
 <Collection("Program")>
 Public Class GraphicsTests
 
+    ''' <summary>A new project on an 800 x 600 view; returns the view's settings.</summary>
+    Private Shared Function NewView() As ViewSettings
+        Global.Bridador.CommonCode.SlimDXDevice = New Device(New Direct3D(), 0, DeviceType.Hardware, IntPtr.Zero, CreateFlags.None, New PresentParameters With {.BackBufferWidth = 800, .BackBufferHeight = 600})
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Global.Bridador.CommonCode.SetGraphicsSize(800, 600, Global.Bridador.CommonCode.Project)
+        Return Global.Bridador.CommonCode.Project.DisplayInfo
+    End Function
+
     ''' <summary>
     ''' Looking down -Z at 0.01 model units per pixel on an 800 x 600 view centred on the origin,
     ''' node (1, 0.5, 0) is at pixel (500, 250) and the origin node at (400, 300).
     ''' </summary>
     <Fact>
     Public Sub PickingReturnsTheNodeUnderTheScreenPoint()
-        Global.Bridador.CommonCode.SlimDXDevice = New Device(New Direct3D(), 0, DeviceType.Hardware, IntPtr.Zero, CreateFlags.None, New PresentParameters With {.BackBufferWidth = 800, .BackBufferHeight = 600})
-        Global.Bridador.CommonCode.Project = New ProjectClass
-        Global.Bridador.CommonCode.SetGraphicsSize(800, 600, Global.Bridador.CommonCode.Project)
-        Dim display = Global.Bridador.CommonCode.Project.DisplayInfo
+        Dim display = NewView()
         display.RotatePreset(ViewSettings.PresetRotations.XY)
         display.ZoomSet(0.01F)
         display.PanToPoint(0, 0)
@@ -108,10 +113,7 @@ Public Class GraphicsTests
     ''' </summary>
     <Fact>
     Public Sub FixedSupportInAThermalModelDrawsNoSymbol()
-        Global.Bridador.CommonCode.SlimDXDevice = New Device(New Direct3D(), 0, DeviceType.Hardware, IntPtr.Zero, CreateFlags.None, New PresentParameters With {.BackBufferWidth = 800, .BackBufferHeight = 600})
-        Global.Bridador.CommonCode.Project = New ProjectClass
-        Global.Bridador.CommonCode.SetGraphicsSize(800, 600, Global.Bridador.CommonCode.Project)
-        Dim display = Global.Bridador.CommonCode.Project.DisplayInfo
+        Dim display = NewView()
         display.ZoomSet(0.01F)
         Dim model = Global.Bridador.CommonCode.Project.ModelerModel
         model.AnalysisType = AnalysisTypeType.ThermalSteady3D
@@ -134,10 +136,7 @@ Public Class GraphicsTests
     ''' </summary>
     <Fact>
     Public Sub SymmetryOnShellEdgesDrawsItsRotationSymbols()
-        Global.Bridador.CommonCode.SlimDXDevice = New Device(New Direct3D(), 0, DeviceType.Hardware, IntPtr.Zero, CreateFlags.None, New PresentParameters With {.BackBufferWidth = 800, .BackBufferHeight = 600})
-        Global.Bridador.CommonCode.Project = New ProjectClass
-        Global.Bridador.CommonCode.SetGraphicsSize(800, 600, Global.Bridador.CommonCode.Project)
-        Dim display = Global.Bridador.CommonCode.Project.DisplayInfo
+        Dim display = NewView()
         display.ZoomSet(0.01F)
         Dim model = Global.Bridador.CommonCode.Project.ModelerModel
         Dim mw As New Api.Application(True)
