@@ -104,16 +104,16 @@ Friend Class ElementMatrices
         Dim theta As Double    'Radians
 
         'First U x orientation vector
-        Dim UCROsSW(3) As Double
-        UCROsSW(1) = U(2) * thisElement.Orientation.VectorVZ - U(3) * thisElement.Orientation.VectorVY
-        UCROsSW(2) = U(3) * thisElement.Orientation.VectorVX - U(1) * thisElement.Orientation.VectorVZ
-        UCROsSW(3) = U(1) * thisElement.Orientation.VectorVY - U(2) * thisElement.Orientation.VectorVX
+        Dim UCrossRef(3) As Double
+        UCrossRef(1) = U(2) * thisElement.Orientation.VectorVZ - U(3) * thisElement.Orientation.VectorVY
+        UCrossRef(2) = U(3) * thisElement.Orientation.VectorVX - U(1) * thisElement.Orientation.VectorVZ
+        UCrossRef(3) = U(1) * thisElement.Orientation.VectorVY - U(2) * thisElement.Orientation.VectorVX
         ' V = (U x ref) x U, the part of the orientation vector perpendicular to U. If the
         ' orientation vector is parallel to the line, V is zero and the division by MAG_V below
         ' gives NaN.
-        V(1) = UCROsSW(2) * U(3) - UCROsSW(3) * U(2)
-        V(2) = UCROsSW(3) * U(1) - UCROsSW(1) * U(3)
-        V(3) = UCROsSW(1) * U(2) - UCROsSW(2) * U(1)
+        V(1) = UCrossRef(2) * U(3) - UCrossRef(3) * U(2)
+        V(2) = UCrossRef(3) * U(1) - UCrossRef(1) * U(3)
+        V(3) = UCrossRef(1) * U(2) - UCrossRef(2) * U(1)
         MAG_V = VectorMagnitude(V)
         VX = V(1) / MAG_V
         VY = V(2) / MAG_V
@@ -150,11 +150,11 @@ Friend Class ElementMatrices
         ' Builds the shell's local frame. Local z is the unit normal from the cross product of two
         ' in-plane vectors, local x comes from the orientation rule, and local y = z x x.
         ' Coordinates are copied into x(3, 9), so at most nine nodes are read.
-        Dim UCROsSW(3) As Double
+        Dim NormalCrossU(3) As Double
         Dim SX2(3) As Double
         Dim VX1(3) As Double
         Dim VY2(3) As Double
-        Dim S_O1(3) As Double
+        Dim ShellNormal(3) As Double
         Dim VX0(3) As Double
         Dim VY0(3) As Double
         Dim x(3, 9) As Double
@@ -162,7 +162,7 @@ Friend Class ElementMatrices
         Dim SX1(3) As Double
         Dim SY1(3) As Double
         Dim K As Integer
-        Dim SY1Xa, SZ2Xa, SY2Xa, SUMMAG As Double
+        Dim VX1Length, VY2Length, NormalLength, SUMMAG As Double
 #End Region
 
         'Transform matrix is returned in B(3,3)
@@ -216,19 +216,19 @@ Friend Class ElementMatrices
             VY2(K) = SY1(K) - SY2(K)
         Next K
 
-        SY1Xa = VectorMagnitude(VX1)
+        VX1Length = VectorMagnitude(VX1)
 
-        SZ2Xa = VectorMagnitude(VY2)
+        VY2Length = VectorMagnitude(VY2)
         'Normal to the shell
-        S_O1(1) = VX1(2) * VY2(3) - VX1(3) * VY2(2)
-        S_O1(2) = VX1(3) * VY2(1) - VX1(1) * VY2(3)
-        S_O1(3) = VX1(1) * VY2(2) - VX1(2) * VY2(1)
-        SY2Xa = VectorMagnitude(S_O1)
+        ShellNormal(1) = VX1(2) * VY2(3) - VX1(3) * VY2(2)
+        ShellNormal(2) = VX1(3) * VY2(1) - VX1(1) * VY2(3)
+        ShellNormal(3) = VX1(1) * VY2(2) - VX1(2) * VY2(1)
+        NormalLength = VectorMagnitude(ShellNormal)
 
-        ' A degenerate face with collinear corners gives SY2Xa = 0 and NaN components.
-        S_O1(1) = S_O1(1) / SY2Xa
-        S_O1(2) = S_O1(2) / SY2Xa
-        S_O1(3) = S_O1(3) / SY2Xa
+        ' A degenerate face with collinear corners gives NormalLength = 0 and NaN components.
+        ShellNormal(1) = ShellNormal(1) / NormalLength
+        ShellNormal(2) = ShellNormal(2) / NormalLength
+        ShellNormal(3) = ShellNormal(3) / NormalLength
 
         Select Case ThisElement.Orientation.Way
             Case OrientationType.DefaultWay
@@ -247,25 +247,25 @@ Friend Class ElementMatrices
                 Dim UnitNormal As New LittleMatrix(3, 3)
                 ' This is I - n n^T. Multiplying by it removes the normal component of VX0, which
                 ' matters when the next corner is out of the plane of the averaged normal.
-                UnitNormal(1, 1) = 1 - S_O1(1) ^ 2
-                UnitNormal(1, 2) = -S_O1(1) * S_O1(2)
-                UnitNormal(1, 3) = -S_O1(1) * S_O1(3)
-                UnitNormal(2, 1) = -S_O1(2) * S_O1(1)
-                UnitNormal(2, 2) = 1 - S_O1(2) ^ 2
-                UnitNormal(2, 3) = -S_O1(2) * S_O1(3)
-                UnitNormal(3, 1) = -S_O1(3) * S_O1(1)
-                UnitNormal(3, 2) = -S_O1(3) * S_O1(2)
-                UnitNormal(3, 3) = 1 - S_O1(3) ^ 2
+                UnitNormal(1, 1) = 1 - ShellNormal(1) ^ 2
+                UnitNormal(1, 2) = -ShellNormal(1) * ShellNormal(2)
+                UnitNormal(1, 3) = -ShellNormal(1) * ShellNormal(3)
+                UnitNormal(2, 1) = -ShellNormal(2) * ShellNormal(1)
+                UnitNormal(2, 2) = 1 - ShellNormal(2) ^ 2
+                UnitNormal(2, 3) = -ShellNormal(2) * ShellNormal(3)
+                UnitNormal(3, 1) = -ShellNormal(3) * ShellNormal(1)
+                UnitNormal(3, 2) = -ShellNormal(3) * ShellNormal(2)
+                UnitNormal(3, 3) = 1 - ShellNormal(3) ^ 2
                 UnitNormal.MatrixVectorMultiply(VX0(1), VX0(2), VX0(3))
             Case OrientationType.VectorU
                 ' VX0 = (n x u) x n = u - (u.n) n, which is the orientation vector projected onto
                 ' the shell plane. A u parallel to the normal gives zero.
-                UCROsSW(1) = S_O1(2) * ThisElement.Orientation.VectorUZ - S_O1(3) * ThisElement.Orientation.VectorUY
-                UCROsSW(2) = S_O1(3) * ThisElement.Orientation.VectorUX - S_O1(1) * ThisElement.Orientation.VectorUZ
-                UCROsSW(3) = S_O1(1) * ThisElement.Orientation.VectorUY - S_O1(2) * ThisElement.Orientation.VectorUX
-                VX0(1) = UCROsSW(2) * S_O1(3) - UCROsSW(3) * S_O1(2)
-                VX0(2) = UCROsSW(3) * S_O1(1) - UCROsSW(1) * S_O1(3)
-                VX0(3) = UCROsSW(1) * S_O1(2) - UCROsSW(2) * S_O1(1)
+                NormalCrossU(1) = ShellNormal(2) * ThisElement.Orientation.VectorUZ - ShellNormal(3) * ThisElement.Orientation.VectorUY
+                NormalCrossU(2) = ShellNormal(3) * ThisElement.Orientation.VectorUX - ShellNormal(1) * ThisElement.Orientation.VectorUZ
+                NormalCrossU(3) = ShellNormal(1) * ThisElement.Orientation.VectorUY - ShellNormal(2) * ThisElement.Orientation.VectorUX
+                VX0(1) = NormalCrossU(2) * ShellNormal(3) - NormalCrossU(3) * ShellNormal(2)
+                VX0(2) = NormalCrossU(3) * ShellNormal(1) - NormalCrossU(1) * ShellNormal(3)
+                VX0(3) = NormalCrossU(1) * ShellNormal(2) - NormalCrossU(2) * ShellNormal(1)
         End Select
         ' Only DefaultWay and VectorU set VX0; for any other way it stays zero and SUMMAG is zero.
         SUMMAG = VectorMagnitude(VX0)
@@ -274,24 +274,24 @@ Friend Class ElementMatrices
         VX0(3) = VX0(3) / SUMMAG
 
         ' Cross product to find Y vector
-        VY0(1) = S_O1(2) * VX0(3) - S_O1(3) * VX0(2)
+        VY0(1) = ShellNormal(2) * VX0(3) - ShellNormal(3) * VX0(2)
         ' y = z x x. With unit, orthogonal z and x the triad is right-handed and needs no further
         ' normalisation.
-        VY0(2) = S_O1(3) * VX0(1) - S_O1(1) * VX0(3)
-        VY0(3) = S_O1(1) * VX0(2) - S_O1(2) * VX0(1)
+        VY0(2) = ShellNormal(3) * VX0(1) - ShellNormal(1) * VX0(3)
+        VY0(3) = ShellNormal(1) * VX0(2) - ShellNormal(2) * VX0(1)
 
         'Transformation matrix.
         B(1, 1) = VX0(1)        'X-local components
         ' The columns of B are the local axes, not the rows as in the line matrices, so local
         ' coordinates are B-transpose times global.
         B(1, 2) = VY0(1)        'Y-local components
-        B(1, 3) = S_O1(1)       'Z-local components
+        B(1, 3) = ShellNormal(1)       'Z-local components
         B(2, 1) = VX0(2)
         B(2, 2) = VY0(2)
-        B(2, 3) = S_O1(2)
+        B(2, 3) = ShellNormal(2)
         B(3, 1) = VX0(3)
         B(3, 2) = VY0(3)
-        B(3, 3) = S_O1(3)
+        B(3, 3) = ShellNormal(3)
 
     End Sub
 
@@ -323,8 +323,8 @@ Friend Class ElementMatrices
         Dim RotatedU(3) As Double
         Dim x(3, 9) As Double
         Dim K As Integer
-        Dim SY1Xa As Double
-        Dim SZ2Xa As Double
+        Dim VX1Length As Double
+        Dim VY2Length As Double
         Dim TEM As Double
         Dim S_R As Double
         Dim SUMMAG As Double
@@ -357,13 +357,13 @@ Friend Class ElementMatrices
             VX1(K) = SX1(K) - SX2(K)
             VY2(K) = SY1(K) - SY2(K)
         Next K
-        SY1Xa = VectorMagnitude(VX1)
-        SZ2Xa = VectorMagnitude(VY2)
+        VX1Length = VectorMagnitude(VX1)
+        VY2Length = VectorMagnitude(VY2)
 
         'Angle between the two midside vectors
         SUMQUAD = VX1(1) * VY2(1) + VX1(2) * VY2(2) + VX1(3) * VY2(3)
         ' SUMQUAD becomes the cosine of the angle between the two midside vectors.
-        SUMQUAD /= SY1Xa * SZ2Xa
+        SUMQUAD /= VX1Length * VY2Length
         ' Atan(-c / Sqrt(1 - c*c)) + 2*Atan(1) is the arccosine of c, so TEM is the angle between
         ' the two midside vectors. A c of exactly +1 or -1 (parallel vectors) divides by zero.
         TEM = Atan(-SUMQUAD / Sqrt(-SUMQUAD * SUMQUAD + 1.0)) + 2.0 * Atan(1.0)
@@ -769,17 +769,17 @@ Friend Class ElementMatrices
         Dim P2(Thiselement.EType, Thiselement.EType) As Double
         Dim P3(Thiselement.EType) As Double
         Dim P4(Thiselement.EType, Thiselement.EType) As Double
-        Dim SSX2(9) As Double
-        Dim SSX1(9) As Double
-        Dim SX1(9) As Double
-        Dim EDGT As Double
+        Dim nodeX(9) As Double
+        Dim nodeY(9) As Double
+        Dim nodeZ(9) As Double
+        Dim dXdXi As Double
         Dim GP1 As Double
         Dim DL As Double
-        Dim WE As Double
+        Dim dZdXi As Double
         Dim N As Integer
         Dim ET As ShapeType
         Dim M As Integer
-        Dim P2Q As Double
+        Dim dYdXi As Double
         Dim I As Integer
         Dim IG As Integer
         Dim I1 As Integer
@@ -791,18 +791,18 @@ Friend Class ElementMatrices
             kOut(I) = Thiselement.FaceAnyNode(I, FaceID)
             If deformedX Is Nothing Then
                 kOut(I) = Thiselement.FaceAnyNode(I, FaceID)
-                SSX2(I) = Thiselement.GetX(kOut(I))
-                SSX1(I) = Thiselement.GetY(kOut(I))
+                nodeX(I) = Thiselement.GetX(kOut(I))
+                nodeY(I) = Thiselement.GetY(kOut(I))
                 If Not is2D Then
-                    SX1(I) = Thiselement.GetZ(kOut(I))
+                    nodeZ(I) = Thiselement.GetZ(kOut(I))
                 Else
-                    SX1(I) = 0.0
+                    nodeZ(I) = 0.0
                 End If
             Else
                 ' Deformed coordinates are used as given, including Z in 2D.
-                SSX2(I) = deformedX(Thiselement.FaceAnyNode(I, FaceID))
-                SSX1(I) = deformedY(Thiselement.FaceAnyNode(I, FaceID))
-                SX1(I) = deformedZ(Thiselement.FaceAnyNode(I, FaceID))
+                nodeX(I) = deformedX(Thiselement.FaceAnyNode(I, FaceID))
+                nodeY(I) = deformedY(Thiselement.FaceAnyNode(I, FaceID))
+                nodeZ(I) = deformedZ(Thiselement.FaceAnyNode(I, FaceID))
             End If
         Next I
         ' For line elements the perimeter replaces the thickness, so AreaOutput becomes length
@@ -842,18 +842,18 @@ Friend Class ElementMatrices
             Call Thiselement.ShapeFunctions(GP1, 0, 0, F, ET)
             Call Thiselement.ShapeFunctionDerivatives(GP1, 0, 0, D1, Nothing, Nothing, ET)
 
-            EDGT = 0
-            P2Q = 0
-            WE = 0
+            dXdXi = 0
+            dYdXi = 0
+            dZdXi = 0
             For I1 = 1 To N
-                EDGT = EDGT + SSX2(I1) * D1(I1)
-                P2Q = P2Q + SSX1(I1) * D1(I1)
-                WE = WE + SX1(I1) * D1(I1)
+                dXdXi = dXdXi + nodeX(I1) * D1(I1)
+                dYdXi = dYdXi + nodeY(I1) * D1(I1)
+                dZdXi = dZdXi + nodeZ(I1) * D1(I1)
             Next I1
             ' DL = weight * |dx/dxi|, the edge length element. Example: a straight two-node edge
             ' of length 2 has |dx/dxi| = 2, so each point gives DL = 1 and AreaOutput = 2 *
             ' Thickness.
-            DL = RR(IG) * Sqrt(EDGT ^ 2 + P2Q ^ 2 + WE ^ 2)
+            DL = RR(IG) * Sqrt(dXdXi ^ 2 + dYdXi ^ 2 + dZdXi ^ 2)
             AreaOutput = AreaOutput + DL * Thickness
             For K1 = 1 To N
                 P3(K1) = P3(K1) + DL * F(K1) * -c1 * Thickness
