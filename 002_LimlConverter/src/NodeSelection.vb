@@ -182,7 +182,7 @@ Friend Class NodeSelection
         'Determine if any elements are lines
         Dim MyLineNodes As New Dictionary(Of Int32, Int32)
         Dim AFace As AFace
-        Dim mothershipid As Int32
+        Dim firstFaceNode As Int32
 
         ' Face 1 of a line element stands for the whole line; record the nodes of every such line.
         For Each AFace In ToFaceSel
@@ -199,8 +199,8 @@ Friend Class NodeSelection
             Dim mel As ElementWrapper = model.Element(AFace.ElemID)
             ' Drop other faces of a line whose first node lies on an already selected whole line.
             If mel.IsLine And AFace.FaceID > 1 Then
-                mothershipid = mel.FaceAnyNode(1, AFace.FaceID)
-                If MyLineNodes.ContainsKey(mel.Node(mothershipid)) Then
+                firstFaceNode = mel.FaceAnyNode(1, AFace.FaceID)
+                If MyLineNodes.ContainsKey(mel.Node(firstFaceNode)) Then
                     ToFacesToRemove.Add(AFace)
                 End If
             End If

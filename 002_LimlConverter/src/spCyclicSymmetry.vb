@@ -278,7 +278,7 @@ Friend Class spCyclicSymmetry
     ByVal model As ModelData _
     )
         Dim Node As Integer
-        Dim sin As Double
+        Dim radius As Double
         Dim TotalNodes As New List(Of Integer)
         TotalNodes.AddRange(Masters)
         TotalNodes.AddRange(Slaves)
@@ -286,32 +286,32 @@ Friend Class spCyclicSymmetry
         For Each Node In TotalNodes
             Select Case Axis
                 Case 1
-                    sin = (model.ZGlobal(Node) ^ 2 + model.YGlobal(Node) ^ 2) ^ 0.5
+                    radius = (model.ZGlobal(Node) ^ 2 + model.YGlobal(Node) ^ 2) ^ 0.5
                     ' A node on the axis has zero distance, so the division is skipped and its
                     ' incoming angle about the axis is kept.
-                    If CommonUtilities.NonZero(sin) Then
+                    If CommonUtilities.NonZero(radius) Then
                         If model.ZGlobal(Node) < 0 Then
-                            angles(Node).X = 2.0! * Math.PI - Math.Acos(model.YGlobal(Node) / sin)
+                            angles(Node).X = 2.0! * Math.PI - Math.Acos(model.YGlobal(Node) / radius)
                         Else
-                            angles(Node).X = Math.Acos(model.YGlobal(Node) / sin)
+                            angles(Node).X = Math.Acos(model.YGlobal(Node) / radius)
                         End If
                     End If
                 Case 2
-                    sin = (model.XGlobal(Node) ^ 2 + model.ZGlobal(Node) ^ 2) ^ 0.5
-                    If CommonUtilities.NonZero(sin) Then
+                    radius = (model.XGlobal(Node) ^ 2 + model.ZGlobal(Node) ^ 2) ^ 0.5
+                    If CommonUtilities.NonZero(radius) Then
                         If model.XGlobal(Node) < 0 Then
-                            angles(Node).Y = 2.0! * Math.PI - Math.Acos(model.ZGlobal(Node) / sin)
+                            angles(Node).Y = 2.0! * Math.PI - Math.Acos(model.ZGlobal(Node) / radius)
                         Else
-                            angles(Node).Y = Math.Acos(model.ZGlobal(Node) / sin)
+                            angles(Node).Y = Math.Acos(model.ZGlobal(Node) / radius)
                         End If
                     End If
                 Case 3
-                    sin = (model.YGlobal(Node) ^ 2 + model.XGlobal(Node) ^ 2) ^ 0.5
-                    If CommonUtilities.NonZero(sin) Then
+                    radius = (model.YGlobal(Node) ^ 2 + model.XGlobal(Node) ^ 2) ^ 0.5
+                    If CommonUtilities.NonZero(radius) Then
                         If model.YGlobal(Node) < 0 Then
-                            angles(Node).Z = 2.0! * Math.PI - Math.Acos(model.XGlobal(Node) / sin)
+                            angles(Node).Z = 2.0! * Math.PI - Math.Acos(model.XGlobal(Node) / radius)
                         Else
-                            angles(Node).Z = Math.Acos(model.XGlobal(Node) / sin)
+                            angles(Node).Z = Math.Acos(model.XGlobal(Node) / radius)
                         End If
                     End If
             End Select
