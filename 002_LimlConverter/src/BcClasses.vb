@@ -319,7 +319,7 @@ Class ElementFieldValue
             For local = 1 To 20
                 ' 1.0633823966279327E+37 marks a cell that has no value. Value, its setter and
                 ' ChangeUnits all test for this exact number.
-                Values(local, elem) = 1.0633823966279327E+37
+                Values(local, elem) = NoValue
             Next
         Next
 
@@ -330,7 +330,7 @@ Class ElementFieldValue
             If elemID > MaxElemID Then
                 ' Ids above the highest id ever set return the no-value marker without touching
                 ' the array.
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
             Return Values(localNode, elemID)
         End Get
@@ -345,7 +345,7 @@ Class ElementFieldValue
 
                 For elem = oldMax + 1 To UBound(Values, 2)
                     For local = 1 To 20
-                        Values(local, elem) = 1.0633823966279327E+37
+                        Values(local, elem) = NoValue
                     Next
                 Next
             End If
@@ -385,7 +385,7 @@ Class ElementFieldValue
         For I As Integer = 1 To MaxElemID
             For J As Integer = 1 To 20
                 ' Marker cells are left unconverted so they stay recognisable as empty.
-                If Values(J, I) <> 1.0633823966279327E+37 Then
+                If Values(J, I) <> NoValue Then
                     Values(J, I) = unit.ConvertToNative(Values(J, I))
                 End If
             Next

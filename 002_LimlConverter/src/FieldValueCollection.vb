@@ -39,7 +39,7 @@ Friend Class FieldValueCollection
             If Items.ContainsKey(fieldValue) Then
                 Return Items(fieldValue)(NodeID)
             Else
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(ByVal Value As Double)
@@ -63,7 +63,7 @@ Friend Class FieldValueCollection
             If Items.ContainsKey(fieldValue) Then
                 Return Items(fieldValue).ElementValue(elemID, localNode)
             Else
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(ByVal Value As Double)
@@ -82,7 +82,7 @@ Friend Class FieldValueCollection
         ' Local nodes are copied from 1 up to the highest index written, so index 0 is never
         ' transferred.
         For n As Integer = 1 To thisElementValues.NumberOfLocalNodes
-            If thisElementValues(fieldValue, n) <> 1.0633823966279327E+37 Then
+            If thisElementValues(fieldValue, n) <> NoValue Then
                 ElementValue(fieldValue, elemId, n) = thisElementValues(fieldValue, n)
             End If
         Next
@@ -125,7 +125,7 @@ Friend Class FieldValueCollection
                 Writer.WriteStartElement("node")
                 Writer.WriteAttributeString("nid", nodeId)
                 For Each itemtype As FieldValueType In Me.Items.Keys
-                    If Items(itemtype)(nodeId) <> 1.0633823966279327E+37 Then
+                    If Items(itemtype)(nodeId) <> NoValue Then
                         ' The file holds Celsius while memory holds Kelvin. For example, 300
                         ' becomes 26.85. This must stay the inverse of the +273.15 in
                         ' ReadLimlFile. Element values are never converted on either side.
@@ -147,7 +147,7 @@ Friend Class FieldValueCollection
                     Writer.WriteStartElement("localnode")
                     Writer.WriteAttributeString("id", localNodeId)
                     For Each itemtype As FieldValueType In Me.Items.Keys
-                        If Items(itemtype).ElementValue(elemId, localNodeId) <> 1.0633823966279327E+37 Then
+                        If Items(itemtype).ElementValue(elemId, localNodeId) <> NoValue Then
                             Writer.WriteAttributeString(FieldValueShortName(itemtype), Items(itemtype).ElementValue(elemId, localNodeId))
                         End If
                     Next
@@ -398,7 +398,7 @@ Friend Class FieldValuesOneElement
             If localNodeOrPoint >= 0 AndAlso localNodeOrPoint <= MaxLocalNode AndAlso values.TryGetValue(fieldVal, acc) Then
                 Return acc(localNodeOrPoint)
             Else
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(ByVal Value As Double)
@@ -409,7 +409,7 @@ Friend Class FieldValuesOneElement
             If Not values.ContainsKey(fieldVal) Then
                 Dim acc As Double() = New Double(MaxLocalNode) {}
                 For i As Integer = 0 To MaxLocalNode
-                    acc(i) = 1.0633823966279327E+37
+                    acc(i) = NoValue
                 Next
                 values(fieldVal) = acc
             End If

@@ -122,14 +122,14 @@ Friend Class LoadCaseCollection
         If Items.ContainsKey(ActiveLCname) Then 'some times ActiveLCname does note exist in items
             Return Items(ActiveLCname).NodeFieldValue(fieldValue, nodeId)
         Else
-            Return 1.0633823966279327E+37
+            Return NoValue
         End If
     End Function
     Public Function ActiveElementValue(ByVal fieldValue As FieldValueType, ByVal elemId As Integer, ByVal localNode As Integer) As Double Implements IFieldValueGroup.ActiveElementValue
         If Items.ContainsKey(ActiveLCname) Then
             Return Items(ActiveLCname).ElementFieldValue(fieldValue, elemId, localNode)
         Else
-            Return 1.0633823966279327E+37
+            Return NoValue
         End If
     End Function
 

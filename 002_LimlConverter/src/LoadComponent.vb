@@ -247,7 +247,7 @@ Friend Class LoadComponent
         If (DataType = SpDataType.Constant) Then
             Return Unit.ConvertToNative(UserConstantValue)
         ElseIf DataType = SpDataType.TimeList Then
-            If nativeTime = 1.0633823966279327E+37 Then
+            If nativeTime = NoValue Then
                 Return 0 ' no effect.
             End If
             Return Unit.ConvertToNative(UserTimeData.InterpolateLinear(TimeUnit.ConvertToUser(nativeTime)))

@@ -393,7 +393,7 @@ Friend Class FieldValueClass
                 Return NodeValues(NodeID)
             End If
             ' This value is returned for every node while no node value has been set.
-            Return 1.0633823966279327E+37
+            Return NoValue
         End Get
         Set(ByVal value As Double)
             ' The store is created on the first write, so reads before any write return the
@@ -409,7 +409,7 @@ Friend Class FieldValueClass
                 Return ElementValues(elemID, localNode)
             Else
                 ' This value is returned while no element value has been set.
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(ByVal value As Double)

@@ -44,7 +44,7 @@ Class MaxAndMinClass
     ' The view is flagged even when the value is rejected.
     ViewChanges = True
     ' NaN and the sentinel that result lookups return for "no value" are kept out of the range.
-    If Not Double.IsNaN(value) And value <> 1.0633823966279327E+37 Then
+    If Not Double.IsNaN(value) And value <> NoValue Then
       _AutoMax = Math.Max(_AutoMax, value)
       _AutoMin = Math.Min(_AutoMin, value)
     End If

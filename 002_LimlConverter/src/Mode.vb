@@ -51,7 +51,7 @@ Class Mode
       If IsBuckling Then
         ' Frequency values do not apply to buckling modes, so the shared "no value" sentinel is
         ' returned.
-        Return 1.0633823966279327E+37
+        Return NoValue
       Else
         ' Native frequency times 2π, so 10 gives about 62.83.
         Return FrequencyWithUnit.NativeValue * 2 * Math.PI
@@ -62,7 +62,7 @@ Class Mode
   Public ReadOnly Property NativeFrequency() As Double
     Get
       If IsBuckling Then
-        Return 1.0633823966279327E+37
+        Return NoValue
       Else
         Return FrequencyWithUnit.NativeValue
       End If
@@ -77,7 +77,7 @@ Class Mode
       If IsBuckling Then
         Return _BucklingFactor
       Else
-        Return 1.0633823966279327E+37
+        Return NoValue
       End If
     End Get
     Set(ByVal value As Double)

@@ -72,7 +72,7 @@ Class ModeCollection
     If Items.ContainsKey(_ActiveModeNo) Then
       Return Items.Item(_ActiveModeNo).NodeFieldValue(fieldValue, nodeId)
     Else
-      Return 1.0633823966279327E+37
+      Return NoValue
     End If
   End Function
 
@@ -81,7 +81,7 @@ Class ModeCollection
     If Items.ContainsKey(_ActiveModeNo) Then
       Return Items.Item(_ActiveModeNo).ElementFieldValue(fieldValue, elemId, localNode)
     Else
-      Return 1.0633823966279327E+37
+      Return NoValue
     End If
   End Function
 

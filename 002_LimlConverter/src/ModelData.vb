@@ -1541,13 +1541,13 @@ Friend Class ModelData
         Dx = ActiveFieldValueGroup.ActiveNodeValue(FieldValueType.DisplacementX, nodeId)
         ' A stored displacement equal to this value is treated as zero, so the node stays at its
         ' undeformed coordinate in that direction.
-        If Dx = 1.0633823966279327E+37 Then Dx = 0.0
+        If Dx = NoValue Then Dx = 0.0
         X.X = Me(nodeId, False) + Dx
         Dx = ActiveFieldValueGroup.ActiveNodeValue(FieldValueType.DisplacementY, nodeId)
-        If Dx = 1.0633823966279327E+37 Then Dx = 0.0
+        If Dx = NoValue Then Dx = 0.0
         X.Y = YGlobal(nodeId, False) + Dx
         Dx = ActiveFieldValueGroup.ActiveNodeValue(FieldValueType.DisplacementZ, nodeId)
-        If Dx = 1.0633823966279327E+37 Then Dx = 0.0
+        If Dx = NoValue Then Dx = 0.0
         X.Z = ZGlobal(nodeId, False) + Dx
 
         Return X

@@ -136,7 +136,7 @@ Friend MustInherit Class ModelDataBase
     Private Function Deform(ByVal nodeId As Integer, ByVal fieldValue As FieldValueType, ByVal ordinate As Double, ByVal factor As Double) As Double
         Dim disp As Double
         disp = ActiveFieldValueGroup.ActiveNodeValue(fieldValue, nodeId)
-        If disp = 1.0633823966279327E+37 Then disp = 0
+        If disp = NoValue Then disp = 0
         Return (ordinate + disp * factor)
     End Function
 #End Region

@@ -16,7 +16,7 @@ Friend Class NodeFieldValue
     Public Sub New()
         _MaxAndMin = New MaxAndMinClass
         For ii As Integer = 1 To UBound(Values)
-            Values(ii) = 1.0633823966279327E+37
+            Values(ii) = NoValue
         Next
 
     End Sub
@@ -26,7 +26,7 @@ Friend Class NodeFieldValue
             If nodeID <= MaxNodeID Then
                 Return Values(nodeID)
             End If
-            Return 1.0633823966279327E+37
+            Return NoValue
         End Get
         Set(ByVal Value As Double)
             If nodeID > UBound(Values) Then
@@ -36,7 +36,7 @@ Friend Class NodeFieldValue
                 ' 320, and the new slots get the unset marker.
                 ReDim Preserve Values((nodeID + 10) * 2)
                 For ii As Integer = oldBound + 1 To UBound(Values)
-                    Values(ii) = 1.0633823966279327E+37
+                    Values(ii) = NoValue
                 Next
             End If
             Values(nodeID) = Value
@@ -62,7 +62,7 @@ Friend Class NodeFieldValue
         Dim conv = newSystem(quantityId)
         For ii As Integer = 1 To Count()
             ' Unset slots are skipped so they keep the exact marker value.
-            If Values(ii) <> 1.0633823966279327E+37 Then Values(ii) = conv.ConvertToNative(Values(ii))
+            If Values(ii) <> NoValue Then Values(ii) = conv.ConvertToNative(Values(ii))
         Next
         _MaxAndMin.ChangeUnits(newSystem, convertValues, quantityId)
     End Sub

@@ -63,7 +63,7 @@ Friend Class TableOptions
         If Me.EndTime <> 0 Then
             ' This exact value is written as an empty "timeto", and an empty "timeto" is read back
             ' as this value, so it survives a round trip.
-            If Me.EndTime = 1.0633823966279327E+37 Then
+            If Me.EndTime = NoValue Then
                 Writer.WriteElementString("timeto", "")
             Else
                 Writer.WriteElementString("timeto", CStr(Me.EndTime))
@@ -114,7 +114,7 @@ Friend Class TableOptions
                     Me.StartTime = CommonUtilities.ValDbl(xpiter.Current.Value)
                 ElseIf nodeName = "timeto" Then
                     If xpiter.Current.Value = "" Then
-                        Me.EndTime = 1.0633823966279327E+37
+                        Me.EndTime = NoValue
                     Else
                         Me.EndTime = CommonUtilities.ValDbl(xpiter.Current.Value)
                     End If

@@ -279,14 +279,14 @@ Friend Class TimeStepCollection
             Return Items(ActiveTimeStep())(fieldValue, nodeId)
         Else
             ' Fixed value returned when no stored time step matches the active one.
-            Return 1.0633823966279327E+37
+            Return NoValue
         End If
     End Function
     Public Function ActiveElementValue(ByVal fieldValue As FieldValueType, ByVal elemId As Integer, ByVal localNode As Integer) As Double Implements IFieldValueGroup.ActiveElementValue
         If Items.ContainsKey(ActiveTimeStep()) Then
             Return Items(ActiveTimeStep()).ElementFieldValue(fieldValue, elemId, localNode)
         Else
-            Return 1.0633823966279327E+37
+            Return NoValue
         End If
     End Function
     Public Function DoesItNeedToRebuildMesh(ByVal isDeformed As Boolean) As Boolean Implements IFieldValueGroup.DoesItNeedToRebuildMesh
