@@ -926,12 +926,12 @@ Friend Class ModelData
             ' Each factor is the file's constant divided by the standard value used here. For
             ' example, a file storing stefan = 5.670373E-08 gives a factor of 1. A constant that is
             ' missing or 0 counts as the standard one, so its values are left unchanged.
-            If stefan = 0 Then stefan = 5.670373E-08
-            If mu0 = 0 Then mu0 = 1.2566370614359173E-06
-            If eps0 = 0 Then eps0 = 8.854187817620389E-12
-            SelectionProperties.AdjustEmissivities(stefan / 5.670373E-08)
-            Materials.AdjustPermeabilities(mu0 / 1.2566370614359173E-06)
-            Materials.AdjustPermittivities(eps0 / 8.854187817620389E-12)
+            If stefan = 0 Then stefan = StefanBoltzmannSI
+            If mu0 = 0 Then mu0 = PermeabilityOfFreeSpaceSI
+            If eps0 = 0 Then eps0 = PermittivityOfFreeSpaceSI
+            SelectionProperties.AdjustEmissivities(stefan / StefanBoltzmannSI)
+            Materials.AdjustPermeabilities(mu0 / PermeabilityOfFreeSpaceSI)
+            Materials.AdjustPermittivities(eps0 / PermittivityOfFreeSpaceSI)
         End If
 
     End Sub
@@ -1086,9 +1086,9 @@ Friend Class ModelData
             Writer.WriteStartElement("physics")
             ' The standard constants are written so that reading this file back gives scaling
             ' factors of exactly 1.
-            Writer.WriteAttributeString("u0", CStr(1.2566370614359173E-06))
-            Writer.WriteAttributeString("e0", CStr(8.854187817620389E-12))
-            Writer.WriteAttributeString("stefan", CStr(5.670373E-08))
+            Writer.WriteAttributeString("u0", CStr(PermeabilityOfFreeSpaceSI))
+            Writer.WriteAttributeString("e0", CStr(PermittivityOfFreeSpaceSI))
+            Writer.WriteAttributeString("stefan", CStr(StefanBoltzmannSI))
             ' TensionPerLength returns 0 when the model has no such property, so the attribute is
             ' then omitted.
             If (TensionPerLength() <> 0.0) Then Writer.WriteAttributeString("tensionperlength", CStr(TensionPerLength()))

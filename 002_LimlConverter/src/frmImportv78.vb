@@ -73,32 +73,32 @@ Public Class frmImportv78
         'change the values to the new normalization
         If NonZero(s.UserValue) Then
             Project.MDLModel.SelectionProperties.AdjustEmissivities( _
-                5.670373E-08 _
+                StefanBoltzmannSI _
                 / s.UserValue)
         Else
             Project.MDLModel.SelectionProperties.AdjustEmissivities(1)
         End If
         If NonZero(oldK.UserValue) Then
             Project.MDLModel.Materials.AdjustPermeabilities( _
-                1.2566370614359173E-06 _
+                PermeabilityOfFreeSpaceSI _
                 / oldK.UserValue)
         Else
             Project.MDLModel.Materials.AdjustPermeabilities(1)
         End If
         If NonZero(oldE0.UserValue) Then
             Project.MDLModel.Materials.AdjustPermittivities( _
-                8.854187817620389E-12 _
+                PermittivityOfFreeSpaceSI _
                 / oldE0.UserValue)
         Else
             Project.MDLModel.Materials.AdjustPermittivities(1)
         End If
         'change the values to the new constants
         If NonZero(s.UserValue) Then Project.MDLModel.SelectionProperties.AdjustEmissivities( _
-            s.NativeValue / 5.670373E-08)
+            s.NativeValue / StefanBoltzmannSI)
         If NonZero(oldK.UserValue) Then Project.MDLModel.Materials.AdjustPermeabilities( _
-            oldK.NativeValue / 1.2566370614359173E-06)
+            oldK.NativeValue / PermeabilityOfFreeSpaceSI)
         If NonZero(oldE0.UserValue) Then Project.MDLModel.Materials.AdjustPermittivities( _
-            oldE0.NativeValue / 8.854187817620389E-12)
+            oldE0.NativeValue / PermittivityOfFreeSpaceSI)
     End Sub
 
     ''' <summary>
