@@ -339,7 +339,7 @@ Friend Class FaceSelection
     Public ReadOnly Property AnonymousName() As String Implements INamedSelection.AnonymousName
         Get
             ' For example, 1 face gives "1 face" and 0 or 3 faces give "0 faces" or "3 faces".
-            Return CType(ElementFaces.Count.ToString & " " & CType(Me, INamedSelection).TypeWordPlural(ElementFaces.Count), String)
+            Return ElementFaces.Count.ToString & " " & CType(Me, INamedSelection).TypeWordPlural(ElementFaces.Count)
         End Get
     End Property
 

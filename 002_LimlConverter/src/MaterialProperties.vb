@@ -1188,7 +1188,7 @@ Friend Class MaterialProperties
             ' fluid type is set.
             Writer.WriteStartElement("fluid")
             Writer.WriteAttributeString("type", "", "Isotropic")
-            Writer.WriteAttributeString("darcy", "", CInt(1))
+            Writer.WriteAttributeString("darcy", "", 1)
             Writer.WriteEndElement()
 
         End If

@@ -221,7 +221,7 @@ Friend Class NodeSelection
             If FinFaceSel.FaceID < 5 And model.Element(FinFaceSel.ElemID).IsFlat() Then
                 For Each adjaceneFace As AFace In model.AdjacentFaces(FinFaceSel)
                     If ToFaceSel.ContainsFace(adjaceneFace) Then
-                        If ((CBool(adjaceneFace.FaceID = 5) Or CBool(adjaceneFace.FaceID = 6)) And model.Element(adjaceneFace.ElemID).IsFlat()) _
+                        If ((adjaceneFace.FaceID = 5 Or adjaceneFace.FaceID = 6) And model.Element(adjaceneFace.ElemID).IsFlat()) _
                             Or model.Element(adjaceneFace.ElemID).IsVolume() Then
 
                             ToFacesToRemove.Add(FinFaceSel)
