@@ -33,7 +33,7 @@ Friend Class ConfigurationClass
         _SolutionModel = linkExistingSolution
     End Sub
 
-    ''Requirement 868899070 dictates one and only one instance of ModelData must
+    ''One and only one instance of ModelData must
     ''exist for a ConfigurationForSolution instance, but here we don't meet
     ''that requirement. For this reason 
     '' 1. only certain functions should be called on the ConfigurationClass
@@ -122,7 +122,7 @@ Friend Class ConfigurationClass
 
     Public Function MergeTo(existingConfiguration As ConfigurationClass,
                             project As ProjectClass) As ProjectClass.MergeExcluded
-        ''Any code change to fix ML-1188 should be consistent with
+        ''Changes here should be consistent with
         ''ProjectClass.MergeConfigurations. 
         NewCopy = existingConfiguration
         Dim result As ProjectClass.MergeExcluded
