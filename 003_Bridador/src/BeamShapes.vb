@@ -26,8 +26,7 @@ Module BeamShapes
         ' Y and Z must already be on principal centroidal axes, such as those from
         ' CornerToPrincipalCentroidal. Only principal moments reach the stress formula, with no
         ' product term.
-        Dim s As Double = NormalStressNonPreDef(Y, Z, area2, Iyy, Izz, MBy, MBz, TensileForce)
-        Return s
+        Return NormalStressNonPreDef(Y, Z, area2, Iyy, Izz, MBy, MBz, TensileForce)
     End Function
 
     Public Function NormalStressNonPreDef(ByRef Y As Double, '                                                    Y coordinate relative to principal axes

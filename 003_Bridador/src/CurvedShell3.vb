@@ -83,8 +83,7 @@ Class CurvedShell3
 
 #Region "Order of fields adjustment"
     Protected Overrides Function ReduceTemperatureOrder(ByVal elementTemperatureDiffs() As Double) As Double()
-        Dim result = ReducedTemperaturesLinear(elementTemperatureDiffs)
-        Return result
+        Return ReducedTemperaturesLinear(elementTemperatureDiffs)
     End Function
 #End Region
 

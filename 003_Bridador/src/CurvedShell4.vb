@@ -57,8 +57,7 @@ Class CurvedShell4
 
 #Region "Order of fields adjustment"
     Protected Overrides Function ReduceTemperatureOrder(ByVal elementTemperatureDiffs() As Double) As Double()
-        Dim result = ReducedTemperaturesLinear(elementTemperatureDiffs)
-        Return result
+        Return ReducedTemperaturesLinear(elementTemperatureDiffs)
     End Function
 #End Region
 
