@@ -1922,7 +1922,7 @@ Friend Class ElementMatrices
     Private Shared Function GroupsCoupled(unreleasedStiffness As LittleMatrix, dofs1 As Integer(), dofs2 As Integer()) As Boolean
         For Each dof1 In dofs1
             For Each dof2 In dofs2
-                If CDbl(unreleasedStiffness(dof1, dof2)) <> 0.0 Then Return True
+                If unreleasedStiffness(dof1, dof2) <> 0.0 Then Return True
             Next
         Next
         Return False

@@ -237,7 +237,7 @@ Partial Friend Class FieldValueCollection
             ' ReDim gives a fresh zeroed EType by EType array for each element.
             ' GenerateStressStiffness only adds into it, so reusing the previous element's array
             ' would carry that element's terms over.
-            ReDim mat_stress_array(CInt(thisElement.EType), CInt(thisElement.EType))
+            ReDim mat_stress_array(thisElement.EType, thisElement.EType)
 
             If thisElement.IsVolume() Or thisElement.Shape = ShapeType.LINE2 Or thisElement.Shape = ShapeType.QUAD8 Or
                 thisElement.Shape = ShapeType.TRI6 Then
@@ -274,11 +274,11 @@ Partial Friend Class FieldValueCollection
             Dim JacobianInverse(NumberOfDimensions, NumberOfDimensions) As Double
             Dim JacobianDeterminant As Double
 
-            Dim n_dof_nodes(NumberOfDimensions, CInt(thisElement.EType)) As Double 'n_dof_nodes will be known as N
+            Dim n_dof_nodes(NumberOfDimensions, thisElement.EType) As Double 'n_dof_nodes will be known as N
 
-            Dim ShapeFunctionDerivativesGlobal(CInt(thisElement.EType), NumberOfDimensions) As Double 'table of Shape Function by non local Shape Differencial
+            Dim ShapeFunctionDerivativesGlobal(thisElement.EType, NumberOfDimensions) As Double 'table of Shape Function by non local Shape Differencial
 
-            Dim BxN_Derivative(CInt(thisElement.EType), NumberOfDimensions) As Double
+            Dim BxN_Derivative(thisElement.EType, NumberOfDimensions) As Double
             Dim x_comp_stress As Double
             Dim ShapeFunctionDerivative_R(thisElement.EType) As Double
             Dim ShapeFunctionDerivative_S(thisElement.EType) As Double
@@ -393,7 +393,7 @@ Partial Friend Class FieldValueCollection
 
             Dim InverseJacobianMatrix(NumberOfDimensions, NumberOfDimensions) As Double
 
-            Dim ShapeFunctionDerivativesGlobal(CInt(thisElement.EType), NumberOfDimensions) As Double 'table of Shape Function by non local Shape Differential
+            Dim ShapeFunctionDerivativesGlobal(thisElement.EType, NumberOfDimensions) As Double 'table of Shape Function by non local Shape Differential
 
             Dim Determinant As Double
 
@@ -420,7 +420,7 @@ Partial Friend Class FieldValueCollection
 
             Dim X_Temp1 As Double
 
-            Dim ThicknessCalcMatrix(CInt(thisElement.EType), NumberOfDimensions) As Double
+            Dim ThicknessCalcMatrix(thisElement.EType, NumberOfDimensions) As Double
 
             'find it's Jacobian
             Dim OrientationTransform(3, 3) As Double
@@ -462,7 +462,7 @@ Partial Friend Class FieldValueCollection
 
                 'Do BxN derivative
                 Dim thickness As Double = thisElement.Material.CalcThickNess
-                ReDim ThicknessCalcMatrix(CInt(thisElement.EType), NumberOfDimensions)
+                ReDim ThicknessCalcMatrix(thisElement.EType, NumberOfDimensions)
                 'do bxD
                 For row = 1 To thisElement.EType 'rows are horizontal lines are what we are interested in
                     X_Temp1 = 0

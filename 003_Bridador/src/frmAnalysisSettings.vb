@@ -264,7 +264,7 @@ Friend Class frmAnalysisSettings
 		
         md.Femaster = Me.RdoFemaster.Checked
  
-        md.NumberOfModes = CInt(CommonUtilities.ValInt(txtModes.Text))
+        md.NumberOfModes = CommonUtilities.ValInt(txtModes.Text)
 
         md.TimeStepSettings.TimePeriodWithUnit.UpdateFromControl(TimePeriodControl, True)
         md.TimeStepSettings.RequestedTimeStepSize.UpdateFromControl(TimeStepSizeControl, True)
@@ -291,7 +291,7 @@ Friend Class frmAnalysisSettings
         End If
 
         ' This stores at least 1, so empty, zero or negative text keeps every step.
-        md.TimeStepSettings.KeepEveryNthTimeStep = Math.Max(CInt(CommonUtilities.ValInt(txtFrequency.Text)), 1)  'max(val_int, 1)
+        md.TimeStepSettings.KeepEveryNthTimeStep = Math.Max(CommonUtilities.ValInt(txtFrequency.Text), 1)  'max(val_int, 1)
 
         md.TimeStepSettings.RegularTimePointsStart.UpdateFromControl(RegularStartControl, True)
         md.TimeStepSettings.RegularTimePointsIncrement.UpdateFromControl(RegularIncrementControl, True)
@@ -449,7 +449,7 @@ Friend Class frmAnalysisSettings
         If cs IsNot Nothing AndAlso spCyclicSymmetry.ValidityAnalysisType(TentativeAnalysisType, TentativeSolver) Then
             ' Each requested mode yields NumSegments \ 2 + 1 cyclic modes, with integer division.
             ' For example, 10 modes and 7 segments give 10 * (3 + 1) = 40.
-            Dim k As Integer = CInt(CommonUtilities.ValInt(txtModes.Text)) * (cs.NumSegments \ 2 + 1)
+            Dim k As Integer = CommonUtilities.ValInt(txtModes.Text) * (cs.NumSegments \ 2 + 1)
             txtNumModesCyclic.Text = CStr(k)
             txtNumModesCyclic.Visible = True
         Else

@@ -36,7 +36,7 @@ Public Class frmAnimate
                 End If
                 WindowView.RefreshAll()
                 Application.DoEvents()
-                BadTime = CBool(DateTime.Now.Subtract(StartTime).Ticks >= PeriodMs)
+                BadTime = DateTime.Now.Subtract(StartTime).Ticks >= PeriodMs
             Loop Until BadTime Or Not KeepGoing
         Loop Until Not Continuous Or Not KeepGoing
     End Sub

@@ -274,7 +274,7 @@ Friend Class frmElementProperties
             If Not (cboComponent.Text = "") Then
                 For i As Integer = 0 To Project.ModelerModel.Components.Count - 1
                     If cboComponent.Text = Project.ModelerModel.Components.Name(i) Then
-                        Project.ModelerModel.Element(elem).ComponentId = CInt(i)
+                        Project.ModelerModel.Element(elem).ComponentId = i
                     End If
                 Next
             End If
