@@ -361,10 +361,10 @@ Module CommonUtilities
     Function CompValues(knownval As Double, testval As Double, maxAbsVal As Double, noValueIsZero As Boolean) As Double
         'Make no value equal zero
         If noValueIsZero Then
-            ' 1.0633823966279327E+37 is the value ResultToText shows as "NoValue". With
+            ' NoValue is the value ResultToText shows as "NoValue". With
             ' noValueIsZero it compares as 0.
-            If knownval = 1.0633823966279327E+37 Then knownval = 0
-            If testval = 1.0633823966279327E+37 Then testval = 0
+            If knownval = NoValue Then knownval = 0
+            If testval = NoValue Then testval = 0
         End If
 
         'Common cases to check first
@@ -408,8 +408,8 @@ Module CommonUtilities
     Function CompValuesDifference(knownval As Double, testval As Double, maxAbsVal As Double, noValueIsZero As Boolean) As Double
         'Make no value equal zero
         If noValueIsZero Then
-            If knownval = 1.0633823966279327E+37 Then knownval = 0
-            If testval = 1.0633823966279327E+37 Then testval = 0
+            If knownval = NoValue Then knownval = 0
+            If testval = NoValue Then testval = 0
         End If
 
         If Double.IsNaN(testval) And Double.IsNaN(knownval) Then
@@ -436,7 +436,7 @@ Module CommonUtilities
     End Function
 
     Function ResultToText(Value As Double) As String
-        If Value = 1.0633823966279327E+37 Then
+        If Value = NoValue Then
             Return "NoValue"
         Else
             Return Value
@@ -519,7 +519,7 @@ Module CommonUtilities
     Function NormalizeFieldValue(value As Double, maxValue As Double, minValue As Double) As Double
         ' The no-value marker has no place on the scale, so it throws rather than giving a
         ' proportion.
-        If value = 1.0633823966279327E+37 Then
+        If value = NoValue Then
             Throw New Exception("E283453")
         End If
 
@@ -588,7 +588,7 @@ Module CommonUtilities
 #Region "End User Syntax Checking"
 
     Function NoValueTo0(value As Double) As Double
-        If value = 1.0633823966279327E+37 Then
+        If value = NoValue Then
             Return 0
         End If
         Return value

@@ -153,14 +153,14 @@ Class DisplayData
   ''' Buffers are built once per invalidation. Later calls return them unchanged even if Display,
   ''' loadsActive or time differ.
   ''' </summary>
-  Public Function RotatableLoadsVertexBuffers(ByRef Display As ViewSettings, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal loadsActive As Boolean, Optional ByVal time As Double = 1.0633823966279327E+37) As List(Of VertexBufferWrapper)
+  Public Function RotatableLoadsVertexBuffers(ByRef Display As ViewSettings, ByVal slimDXDevice As SlimDX.Direct3D9.Device, ByVal loadsActive As Boolean, Optional ByVal time As Double = NoValue) As List(Of VertexBufferWrapper)
     If Not RotatableLoadsValid Then
       ' Old buffers are released before the list is replaced.
       DisposeRotatableLoads()
       RotatableLoadsValid = True
       If DataModel.InitialConditionsActive Then
         ' With initial conditions active, loadsActive and time are ignored.
-        _RotatableLoadsVertexBuffers = DataModel.InitialConditions.SelectionProperties.RotatableVertexBuffers(Display, DataModel, slimDXDevice, True, 1.0633823966279327E+37) ' InitialConditions are always active
+        _RotatableLoadsVertexBuffers = DataModel.InitialConditions.SelectionProperties.RotatableVertexBuffers(Display, DataModel, slimDXDevice, True, NoValue) ' InitialConditions are always active
       Else
         _RotatableLoadsVertexBuffers = DataModel.SelectionProperties.RotatableVertexBuffers(Display, DataModel, slimDXDevice, loadsActive, time)
       End If

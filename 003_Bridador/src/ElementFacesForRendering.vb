@@ -1022,10 +1022,10 @@ Friend Class ElementFacesForRendering
         Dim lineThickness As Double = 0
         ' If either end holds this exact value, all three values take it, so the whole symbol gets
         ' the single colour valueToColor returns for it.
-        If value1 = 1.0633823966279327E+37 Or value2 = 1.0633823966279327E+37 Then
-            value1 = 1.0633823966279327E+37
-            value2 = 1.0633823966279327E+37
-            valueMid = 1.0633823966279327E+37
+        If value1 = NoValue Or value2 = NoValue Then
+            value1 = NoValue
+            value2 = NoValue
+            valueMid = NoValue
         End If
         Dim ElColor1 As Integer = valueToColor.Invoke(value1)
         Dim ElColor2 As Integer = valueToColor.Invoke(value2)

@@ -80,7 +80,7 @@ Friend Class ElementFieldVariable
             Else
                 ' This is the same fill value GrowArray puts in unwritten slots, so a read past
                 ' the end matches a read of a slot never set.
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(ByVal value As Double)
@@ -153,7 +153,7 @@ Friend Class ElementFieldVariable
                 ' ReDim Preserve keeps old entries. Only the new ones get the fill value, so
                 ' unwritten slots never read as 0.
                 For i As Integer = sub2 To UBound(Values1DDouble)
-                    Values1DDouble(i) = 1.0633823966279327E+37
+                    Values1DDouble(i) = NoValue
                 Next
             End If
         Else
@@ -162,8 +162,7 @@ Friend Class ElementFieldVariable
                 ReDim Preserve Values1DSingle((fitElemId + 10) * 2 * MaxElementNodes - 1)
                 Dim sub2 As Integer = sub1 + 1
                 For i As Integer = sub2 To UBound(Values1DSingle)
-                    ' Single form of the Double fill value above.
-                    Values1DSingle(i) = 1.0633824E+37F
+                    Values1DSingle(i) = NoValue
                 Next
             End If
         End If

@@ -180,7 +180,7 @@ Friend Class ExtremaFinder
                 v(i) = fieldVariable(model.Mesh, theFace.Element.ElemId, theFace.LocalNode(i))
                 ' A node equal to this marker still counts toward the face's range, but it stops
                 ' the face from being searched for interior and edge extrema.
-                If v(i) = 1.0633823966279327E+37 Then allValid = False
+                If v(i) = NoValue Then allValid = False
                 fMaxInFace = Math.Max(fMaxInFace, v(i))
                 fMinInFace = Math.Min(fMinInFace, v(i))
             Next i

@@ -506,8 +506,8 @@ Partial Class FieldMacroCommon
                 If element.HasMechanics() Then
                     ' Both ends start at the missing-value marker. An element that no branch below
                     ' can evaluate keeps it, and then nothing is written for that element.
-                    Dim force1 As Double = 1.0633823966279327E+37
-                    Dim force2 As Double = 1.0633823966279327E+37
+                    Dim force1 As Double = NoValue
+                    Dim force2 As Double = NoValue
                     If element.IsBeam() AndAlso model.Is3D() Then
                         Dim forces As Double() = fieldVariables.BeamForcesInElementCoordinates3D(element, New Double() {0.0, globalTemperatureDiffs(element(1)), globalTemperatureDiffs(element(2))}, poses(element.ElemId), True, beamLoadCorrections)
                         If forces IsNot Nothing Then
@@ -542,7 +542,7 @@ Partial Class FieldMacroCommon
                         End If
                         ' If any velocity component holds the missing-value marker, the damper
                         ' force is skipped and whatever force was found earlier is kept.
-                        If Not velocity1.X = 1.0633823966279327E+37 And Not velocity1.Y = 1.0633823966279327E+37 And Not velocity1.Z = 1.0633823966279327E+37 And Not velocity2.X = 1.0633823966279327E+37 And Not velocity2.Y = 1.0633823966279327E+37 And Not velocity2.Z = 1.0633823966279327E+37 Then
+                        If Not velocity1.X = NoValue And Not velocity1.Y = NoValue And Not velocity1.Z = NoValue And Not velocity2.X = NoValue And Not velocity2.Y = NoValue And Not velocity2.Z = NoValue Then
                             Dim relativeVelocity As Double = velocity2.Dot(direction) - velocity1.Dot(direction)
                             force1 = element.MaterialNeverNone().Prop(MaterialProp.DampingCoefficient) * relativeVelocity
                             force2 = force1
@@ -550,7 +550,7 @@ Partial Class FieldMacroCommon
                     End If
 
                     ' Only force1 is tested, because every branch sets force1 and force2 together.
-                    If force1 <> 1.0633823966279327E+37 Then
+                    If force1 <> NoValue Then
                         fieldVariables.ElementValue(FieldVariableType.SectionForceU, element.ElemId, 1) = force1
                         fieldVariables.ElementValue(FieldVariableType.SectionForceU, element.ElemId, 2) = force2
                     End If
@@ -725,7 +725,7 @@ Partial Class FieldMacroCommon
                                     ' positions at each node. The missing-value marker never
                                     ' competes. Because the comparison is strict, a tie keeps the
                                     ' first ply and position that reached it.
-                                    If Not safetyFactor = 1.0633823966279327E+37 And safetyFactor < minFactors(node) Then
+                                    If Not safetyFactor = NoValue And safetyFactor < minFactors(node) Then
                                         minFactors(node) = safetyFactor
                                         failingPly(node) = ply
                                         failingPosition(node) = position
@@ -794,15 +794,15 @@ Partial Class FieldMacroCommon
                 ' below turns into the missing-value marker.
                 factor = (-linear + Math.Sqrt(linear ^ 2.0 + 4.0 * quadratic)) / (2.0 * quadratic)
             Case MaterialTypeType.NoFailureType
-                factor = 1.0633823966279327E+37
+                factor = NoValue
             Case Else
                 Throw New Exception("E987345")
         End Select
-        ' Any NaN or infinity becomes 1.0633823966279327E+37, the value this class uses throughout
+        ' Any NaN or infinity becomes NoValue, the value this class uses throughout
         ' to mean "no result". For example, zero stress under von Mises gives FirstFailure / 0 =
         ' infinity. Callers must test for this marker and not treat it as a real factor.
         If CommonUtilities.IsNaNOrInfinity(factor) Then
-            factor = 1.0633823966279327E+37
+            factor = NoValue
         End If
         Return factor
     End Function
@@ -873,7 +873,7 @@ Partial Class FieldMacroCommon
                         For Each component As FieldVariableType In components
                             ' A node where any of the six Zienkiewicz-Zhu components holds the
                             ' missing-value marker gets no principal or von Mises value.
-                            If fieldVariables.NodeValue(component, node) = 1.0633823966279327E+37 Then
+                            If fieldVariables.NodeValue(component, node) = NoValue Then
                                 allDefined = False
                                 Exit For
                             End If

@@ -644,7 +644,7 @@ Friend Class FieldMacroFormula
             ' Without a time value, t gets the same missing-value marker used below. A formula
             ' that uses t is already refused through allIncluded, so this value never reaches
             ' evaluation.
-            tval = 1.0633823966279327E+37
+            tval = NoValue
         End If
         Dim vars = VariableList()
         Dim relevant As New List(Of Integer)
@@ -745,7 +745,7 @@ Friend Class FieldMacroFormula
                                     ' gets the missing-value marker so that the node is skipped
                                     ' below.
                                     If num = 0 Then
-                                        inputs(ivar - 1) = 1.0633823966279327E+37
+                                        inputs(ivar - 1) = NoValue
                                     Else
                                         inputs(ivar - 1) = sum / num
                                     End If
@@ -757,7 +757,7 @@ Friend Class FieldMacroFormula
                         ' already the marker.
                         Dim allFound As Boolean = True
                         For Each ivar In relevant
-                            If inputs(ivar - 1) = 1.0633823966279327E+37 Then
+                            If inputs(ivar - 1) = NoValue Then
                                 allFound = False
                             End If
                         Next
@@ -773,7 +773,7 @@ Friend Class FieldMacroFormula
                             Dim value = UserFormula.EvaluateSomeVars(relevant, inputs)
                             fieldVariables.NodeValue(ScalarFieldVariableId, imesh) = ResultUnit.ConvertToNative(value)
                         Else
-                            fieldVariables.NodeValue(ScalarFieldVariableId, imesh) = 1.0633823966279327E+37
+                            fieldVariables.NodeValue(ScalarFieldVariableId, imesh) = NoValue
                         End If
                     Next
                 Case FieldType.VectorField

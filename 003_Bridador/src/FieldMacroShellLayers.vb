@@ -576,7 +576,7 @@ Partial Friend Class FieldMacroShellLayers
             ' A component counts as absent only when its value equals this exact constant. Any
             ' other value counts as present, including zero and NaN. An empty id list returns
             ' True.
-            If fieldVariables.NodeValue(fv, nodeId) = 1.0633823966279327E+37 Then Return False
+            If fieldVariables.NodeValue(fv, nodeId) = NoValue Then Return False
         Next
         Return True
     End Function
@@ -584,7 +584,7 @@ Partial Friend Class FieldMacroShellLayers
         For Each fv As FieldVariableType In fieldVariableIds
             ' Each component is tested only at point 1 of the element. The callers then read every
             ' point from 1 to el.Etype.
-            If fieldVariables.ElementValue(fv, elemId, 1) = 1.0633823966279327E+37 Then Return False
+            If fieldVariables.ElementValue(fv, elemId, 1) = NoValue Then Return False
         Next
         Return True
     End Function

@@ -45,14 +45,14 @@ Partial Friend Class FieldValueCollection
             For node = 1 To Model.NNGESGlobal
                 ' A node takes part when it is visible and at least one component differs from the
                 ' unset marker. Any other component is then read as zero below.
-                If Model.NodeVisible(node) AndAlso (Me(Component1ID, node) <> 1.0633823966279327E+37 Or Me(Component2ID, node) <> 1.0633823966279327E+37 Or Me(Component3ID, node) <> 1.0633823966279327E+37) Then
+                If Model.NodeVisible(node) AndAlso (Me(Component1ID, node) <> NoValue Or Me(Component2ID, node) <> NoValue Or Me(Component3ID, node) <> NoValue) Then
                     Component1Val = Me(Component1ID, node)
                     component2Val = Me(Component2ID, node)
                     component3Val = Me(Component3ID, node)
                     'make it so that an unset value looks like 0
-                    If Component1Val = 1.0633823966279327E+37 Then Component1Val = 0
-                    If component2Val = 1.0633823966279327E+37 Then component2Val = 0
-                    If component3Val = 1.0633823966279327E+37 Then component3Val = 0
+                    If Component1Val = NoValue Then Component1Val = 0
+                    If component2Val = NoValue Then component2Val = 0
+                    If component3Val = NoValue Then component3Val = 0
                     ' Normalised by maxVectorMag, so the largest vector gets length 1 and one of
                     ' half that magnitude gets 0.5. Lengths come from the components, while colour
                     ' and the range cut-off use the separate VectorMagID values.

@@ -53,8 +53,8 @@ Partial Friend Class FieldValueCollection
                                 ' second point does the same for corners 2 and 3 in V.
                                 Case 0
                                     ' what should be the value for node stress here?
-                                    LineStressPointA1 = 1.0633823966279327E+37
-                                    LineStressPointB1 = 1.0633823966279327E+37
+                                    LineStressPointA1 = NoValue
+                                    LineStressPointB1 = NoValue
                                 Case 1
                                     LineStressPointA1 = Items(FieldValueType.StressLongitudinalPoint1).Value(Model, Elem, 2)
                                     LineStressPointB1 = Items(FieldValueType.StressLongitudinalPoint1).Value(Model, Elem, 1)
@@ -71,8 +71,8 @@ Partial Friend Class FieldValueCollection
                             Select Case FacePointTypes(k - 1 + 1)
                                 Case 0
                                     ' what should be the value for node stress here?
-                                    LineStressPointA2 = 1.0633823966279327E+37
-                                    LineStressPointB2 = 1.0633823966279327E+37
+                                    LineStressPointA2 = NoValue
+                                    LineStressPointB2 = NoValue
                                 Case 1
                                     LineStressPointA2 = Items(FieldValueType.StressLongitudinalPoint1).Value(Model, Elem, 2)
                                     LineStressPointB2 = Items(FieldValueType.StressLongitudinalPoint1).Value(Model, Elem, 1)
@@ -112,8 +112,8 @@ Partial Friend Class FieldValueCollection
                     If beamPoints Then
                         ' With beam points, every corner of faces 2 and 3 is the marker, so every
                         ' texel of those facets gets the out-of-range colour.
-                        LineStressPointK = 1.0633823966279327E+37
-                        LineStressPointM = 1.0633823966279327E+37
+                        LineStressPointK = NoValue
+                        LineStressPointM = NoValue
                     Else
                         LineStressPointK = fvNode1
                         LineStressPointM = fvNode2
@@ -223,7 +223,7 @@ Partial Friend Class FieldValueCollection
         FullConstantOpposingVertices = 0
         ' Corners 1 and 4 both being the marker means there is no value along that edge. They copy
         ' corners 2 and 3, and flag 1 later keeps only the first quarter of U rows.
-        If (ShapeVal(1) = 1.0633823966279327E+37 And ShapeVal(4) = 1.0633823966279327E+37) Then
+        If (ShapeVal(1) = NoValue And ShapeVal(4) = NoValue) Then
             ' constant U direction
             ShapeVal(1) = ShapeVal(2)
             ShapeVal(4) = ShapeVal(3)
@@ -231,7 +231,7 @@ Partial Friend Class FieldValueCollection
         End If
         ' This test runs after the first one, so a facet with all four corners as markers ends
         ' with flag 2 and its corners still as markers.
-        If (ShapeVal(2) = 1.0633823966279327E+37 And ShapeVal(3) = 1.0633823966279327E+37) Then
+        If (ShapeVal(2) = NoValue And ShapeVal(3) = NoValue) Then
             ' constant V direction
             ShapeVal(2) = ShapeVal(1)
             ShapeVal(3) = ShapeVal(4)
@@ -250,7 +250,7 @@ Partial Friend Class FieldValueCollection
         For i = 1 To FaceShape                ' go trough the shape nodes
             ' Markers become -100, and all other values are normalised to 0..1. A zero range
             ' colours every corner with the middle value 0.5.
-            If ShapeVal(i) = 1.0633823966279327E+37 Then
+            If ShapeVal(i) = NoValue Then
                 ShapeVal(i) = -100
             ElseIf NonZero(temporary) Then
                 ShapeVal(i) = CSng((ShapeVal(i) - minValue) / temporary)
@@ -672,7 +672,7 @@ Partial Friend Class FieldValueCollection
                 For i = 1 To table.Options.NumberOfAnyNodes
                     ' Field values with no data are filled with the no-value marker for every node
                     ' row.
-                    table.ValueAt(i + firstRow - 1, columnNumber) = 1.0633823966279327E+37
+                    table.ValueAt(i + firstRow - 1, columnNumber) = NoValue
                 Next i
             End If
         Next fvid

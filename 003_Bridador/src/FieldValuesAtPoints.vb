@@ -27,7 +27,7 @@ Public Class FieldValuesAtPoints
                 Return allFieldVals(pointNumber)
             Else
                 ' Same not-set marker that NodeFieldValue uses.
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(newValue As Double)

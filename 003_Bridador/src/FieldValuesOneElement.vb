@@ -13,7 +13,7 @@ Public Class FieldValuesOneElement
             Else
                 ' A field type that has never been set returns this fixed value instead of
                 ' throwing.
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(ByVal value As Double)

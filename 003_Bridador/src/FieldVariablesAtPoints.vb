@@ -21,7 +21,7 @@ Friend Class FieldVariablesAtPoints
                 Return array(pointNumber)
             Else
                 ' Returned for a type that has no stored array.
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(newValue As Double)

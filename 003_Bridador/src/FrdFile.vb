@@ -672,7 +672,7 @@ Friend Class FrdFile
                                                     shellconnected = True
                                                 End If
                                             Next
-                                            If (Not lineconnected) Or shellconnected Then Val1 = 1.0633823966279327E+37
+                                            If (Not lineconnected) Or shellconnected Then Val1 = NoValue
                                         End If
 
                                         ' Listed stresses and strains are scaled by (connected

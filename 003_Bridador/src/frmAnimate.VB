@@ -12,7 +12,7 @@ Public Class frmAnimate
         Dim Harmonic As Boolean = False
         'Look to see if animating a modal frequency or not
         For Each ModeNumber As Integer In Project.GPHModel.Modes.ModesNumbers
-            Harmonic = CBool(Project.GPHModel.Modes.NativeFrequency(ModeNumber) <> 1.0633823966279327E+37)
+            Harmonic = CBool(Project.GPHModel.Modes.NativeFrequency(ModeNumber) <> NoValue)
             Exit For
         Next
         Project.GPHModel.DeformXFieldVal = XFieldValue
