@@ -22,9 +22,9 @@ Class BackgroundPictureCollection
 
   Public Function DeepCopy() As BackgroundPictureCollection
     ' A copy built through MergeFrom starts with its Manager flag set.
-    Dim deepgerman As New BackgroundPictureCollection()
-    deepgerman.MergeFrom(Me)
-    Return deepgerman
+    Dim copy As New BackgroundPictureCollection()
+    copy.MergeFrom(Me)
+    Return copy
   End Function
 
   ''' <summary>

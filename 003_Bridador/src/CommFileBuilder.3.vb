@@ -95,13 +95,13 @@ Partial Class CommFileBuilder
             Dim name As String = "mat_" & uniqueMaterials.Count + 1
             uniqueMaterials.Add(mat, name)
             Sb.AppendLine("# " & CommentText(mat.Name))
-            Dim cmabt As String = ""
+            Dim cableText As String = ""
             ' This applies to any material used on at least one truss group, even when the same
             ' material is also on beams or shells.
             If cableMaterials.Contains(mat) Then
-                cmabt = ", CABLE=_F(EC_SUR_E=" + AsterNumber(tensileModulusRatio) + ")"
+                cableText = ", CABLE=_F(EC_SUR_E=" + AsterNumber(tensileModulusRatio) + ")"
             End If
-            Sb.AppendLine(name & " = DEFI_MATERIAU(ELAS=_F(" + ctext + ")" & PlasticMaterial(assignment, youngsModulus) & cmabt + ")")
+            Sb.AppendLine(name & " = DEFI_MATERIAU(ELAS=_F(" + ctext + ")" & PlasticMaterial(assignment, youngsModulus) & cableText + ")")
             Sb.AppendLine()
         Next
 
