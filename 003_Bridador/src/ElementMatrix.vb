@@ -23,7 +23,7 @@ Friend Class ElementMatrix
 	'A typical value would be {Dx; Dy; Dz}.
 	Private _Dofs As New List(Of PointLoad.PointLoadType)
 	'DofReverse(dofType) is the local dof number for a given _Dof.
-	Private DofReverse(30) As Integer
+	Private DofReverse(PointLoad.PointLoadType.MaxTypes) As Integer
 
 	''' <summary>
 	''' Creates a New element matrix, initially with all zero values

@@ -7,7 +7,7 @@ Friend Class frmCoupledDOFEdit
         chkAllPairs.Checked = True
 
         ' Both lists get the same types, only those the model rates USEFUL.
-        For t As PointLoad.PointLoadType = PointLoad.PointLoadType.ForceX To CType(30, PointLoad.PointLoadType)
+        For t As PointLoad.PointLoadType = PointLoad.PointLoadType.ForceX To PointLoad.PointLoadType.MaxTypes
             If model.ValidityCoupledDOF(t) = VALID.USEFUL Then
                 cboDOFM.Items.Add(PointLoad.TypeToTypeName(t))
                 cboDOFS.Items.Add(PointLoad.TypeToTypeName(t))
