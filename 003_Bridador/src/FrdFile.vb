@@ -610,7 +610,7 @@ Friend Class FrdFile
                                 Dim fv As FieldVariableType = fieldVariableTypes(Index1)
 
                                 'If it is a rotation:
-                                If ictype = 12 And Index1 >= 4 Then Val1 *= 0.017453292519943295
+                                If ictype = 12 And Index1 >= 4 Then Val1 *= Math.PI / 180
                                 ' Shear strains are doubled, turning tensor shear strain into
                                 ' engineering shear strain. Example: 0.001 becomes 0.002.
                                 If fv = FieldVariableType.StrainXY Or fv = FieldVariableType.StrainYZ Or
