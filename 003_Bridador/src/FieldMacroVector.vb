@@ -191,7 +191,7 @@ Partial Friend Class FieldMacroVector
         Dim s As String = "Σ " & Me.CombinedName(_SetActiveFieldVariableId, _ActiveComponent, Nothing) & " " & sum.ToString(CommonCode.MediumNumberFormat)
 
         ' The vertex array has a fixed size of 240 (indices 0 to 239), filled from index 0.
-        Dim screenTextVertexArray1() As SlimDXCommon.VertexPositionNormalColorTexture2 = New SlimDXCommon.VertexPositionNormalColorTexture2(239) {}
+        Dim screenTextVertexArray1() As SlimDXCommon.VertexPositionNormalColorTexture2 = New SlimDXCommon.VertexPositionNormalColorTexture2(SlimDXCommon.TextSlotVertices - 1) {}
         ' Screen coordinates are centred on the view, so the text is placed 50 and 40 units in
         ' from the corner at (-width/2, -height/2).
         SlimDXCommon.MakeScreenText(s, -CommonCode.GraphicsWidth / 2 + 50, -CommonCode.GraphicsHeight / 2 + 40, screenTextVertexArray1, 0)

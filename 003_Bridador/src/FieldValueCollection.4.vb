@@ -517,15 +517,15 @@ Partial Friend Class FieldValueCollection
 
         Dim indexInBigArrayOfAllRows As Integer                                'is used to show which row of letters this is (in the large array of all lines of text) (counted from bottom = 0)
         indexInBigArrayOfAllRows = 0
-        Dim verts(240 * 2 - 1) As VertexPositionNormalColorTexture2
+        Dim verts(TextSlotVertices * 2 - 1) As VertexPositionNormalColorTexture2
         If bottomText1 <> "" Then
             VLetter = MakeUntransformedText(bottomText1)
             For increaseJ = 0 To UBound(VLetter) - 1
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).position.x = CSng(VLetter(increaseJ).position.x - GraphicsWidth / 2 + 50)
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).position.y = CSng(-VLetter(increaseJ).position.y + GraphicsHeight / 2 - 50 - 20 * (Display.NumberOfColors + 1))
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).position.z = CSng(-0.1)
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).tu = VLetter(increaseJ).tu
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).tv = VLetter(increaseJ).tv
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).position.x = CSng(VLetter(increaseJ).position.x - GraphicsWidth / 2 + 50)
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).position.y = CSng(-VLetter(increaseJ).position.y + GraphicsHeight / 2 - 50 - 20 * (Display.NumberOfColors + 1))
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).position.z = CSng(-0.1)
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).tu = VLetter(increaseJ).tu
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).tv = VLetter(increaseJ).tv
             Next increaseJ
 
         End If
@@ -533,11 +533,11 @@ Partial Friend Class FieldValueCollection
         If bottomText2 <> "" Then
             VLetter = MakeUntransformedText(bottomText2)
             For increaseJ = 0 To UBound(VLetter) - 1
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).position.x = CSng(VLetter(increaseJ).position.x - GraphicsWidth / 2 + 50)
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).position.y = CSng(-VLetter(increaseJ).position.y + GraphicsHeight / 2 - 50 - 20 * (Display.NumberOfColors + 2))
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).position.z = CSng(-0.1)
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).tu = VLetter(increaseJ).tu
-                verts(indexInBigArrayOfAllRows * 240 + increaseJ).tv = VLetter(increaseJ).tv
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).position.x = CSng(VLetter(increaseJ).position.x - GraphicsWidth / 2 + 50)
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).position.y = CSng(-VLetter(increaseJ).position.y + GraphicsHeight / 2 - 50 - 20 * (Display.NumberOfColors + 2))
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).position.z = CSng(-0.1)
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).tu = VLetter(increaseJ).tu
+                verts(indexInBigArrayOfAllRows * TextSlotVertices + increaseJ).tv = VLetter(increaseJ).tv
             Next increaseJ
 
         End If
@@ -581,17 +581,17 @@ Partial Friend Class FieldValueCollection
                 Dim VLetter() As VertexPositionNormalColorTexture2
                 ' Note that maximum number of letters is 240...
 
-                Dim VNumericText(240 * 3 - 1) As VertexPositionNormalColorTexture2
+                Dim VNumericText(TextSlotVertices * 3 - 1) As VertexPositionNormalColorTexture2
                 For indexInSmallArrayOfAllRows = 0 To 2
                     VLetter = MakeUntransformedText(SumOfString(indexInSmallArrayOfAllRows + 1))             ' creates vertex buffer from string
                     For increaseJ = 0 To UBound(VLetter) - 1
-                        VNumericText(indexInSmallArrayOfAllRows * 240 + increaseJ).position.x = CSng(VLetter(increaseJ).position.x - GraphicsWidth / 2 + 50)
+                        VNumericText(indexInSmallArrayOfAllRows * TextSlotVertices + increaseJ).position.x = CSng(VLetter(increaseJ).position.x - GraphicsWidth / 2 + 50)
                         ' The rows sit at the bottom of the screen: X at y = -H/2 + 60, Y at -H/2
                         ' + 40 and Z at -H/2 + 20.
-                        VNumericText(indexInSmallArrayOfAllRows * 240 + increaseJ).position.y = CSng(-VLetter(increaseJ).position.y - GraphicsHeight / 2 + 20 * (3 - indexInSmallArrayOfAllRows))
-                        VNumericText(indexInSmallArrayOfAllRows * 240 + increaseJ).position.z = CSng(-0.1)
-                        VNumericText(indexInSmallArrayOfAllRows * 240 + increaseJ).tu = VLetter(increaseJ).tu
-                        VNumericText(indexInSmallArrayOfAllRows * 240 + increaseJ).tv = VLetter(increaseJ).tv
+                        VNumericText(indexInSmallArrayOfAllRows * TextSlotVertices + increaseJ).position.y = CSng(-VLetter(increaseJ).position.y - GraphicsHeight / 2 + 20 * (3 - indexInSmallArrayOfAllRows))
+                        VNumericText(indexInSmallArrayOfAllRows * TextSlotVertices + increaseJ).position.z = CSng(-0.1)
+                        VNumericText(indexInSmallArrayOfAllRows * TextSlotVertices + increaseJ).tu = VLetter(increaseJ).tu
+                        VNumericText(indexInSmallArrayOfAllRows * TextSlotVertices + increaseJ).tv = VLetter(increaseJ).tv
                     Next increaseJ
                 Next indexInSmallArrayOfAllRows
 
