@@ -988,7 +988,7 @@ Module CommonCode
         ' The new control replaces the old one and copies the locator's position and tab order.
         If control IsNot Nothing Then container.Remove(control)
         Dim Input As New ValueWithUnit(unit) : Input.NativeValue = initialNativeValue
-        control = CType(Input.GetEditControl(doublePrecision), ValueEditor)
+        control = Input.GetEditControl(doublePrecision)
         container.Add(control)
         control.Location = locator.Location
         control.TabIndex = locator.TabIndex
