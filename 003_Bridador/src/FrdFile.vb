@@ -499,7 +499,7 @@ Friend Class FrdFile
                                 ' Any name not matched above becomes a user-defined variable named
                                 ' dataset_component, for example "DISP_D7". AddOrFind returns the
                                 ' same variable when the name appears again.
-                                If fieldVar = 0 Then fieldVar = FieldVariableNames.GetInstance.
+                                If fieldVar = FieldVariableType.None Then fieldVar = FieldVariableNames.GetInstance.
                                     AddOrFindUserDefinedVariable(aname & "_" & ty)
                                 fieldVariableTypes(numEntities) = fieldVar
                             Else
