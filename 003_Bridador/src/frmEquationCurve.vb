@@ -370,10 +370,10 @@ Friend Class frmEquationCurve
                                                                                                                     "H", 0, QuantityType.First})
 
                 If InputBoxResults IsNot Nothing Then
-                    Dim R1 As Double = CDbl(InputBoxResults(0))
-                    Dim R2 As Double = CDbl(InputBoxResults(1))
-                    Dim R3 As Double = CDbl(InputBoxResults(2))
-                    Dim H As Double = CDbl(InputBoxResults(3))
+                    Dim R1 As Double = InputBoxResults(0)
+                    Dim R2 As Double = InputBoxResults(1)
+                    Dim R3 As Double = InputBoxResults(2)
+                    Dim H As Double = InputBoxResults(3)
 
                     'y-r1=a(x-p)^2 Canocical Equation
                     'y-r1=ax^2-2pax+ap^2

@@ -67,8 +67,7 @@ Partial Class frmMaterial
     ''' recompute it for their own fields.
     ''' </summary>
     Private Sub AddControl(container As Control, propertyId As MaterialProp, locatorControl As TextBox)
-        ' CType throws InvalidCastException if the returned control is not a ValueEditor.
-        Dim NewControl = CType(Material.EditControlOneProperty(propertyId), ValueEditor)
+        Dim NewControl = Material.EditControlOneProperty(propertyId)
         container.Controls.Add(NewControl)
         NewControl.Location = locatorControl.Location
 

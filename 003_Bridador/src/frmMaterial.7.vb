@@ -527,9 +527,9 @@ Partial Friend Class frmMaterial
                 sb.Append(mt)
                 sb.Append(vbTab)
 
-                sb.Append(CType(row.Cells(2).Value, Object))
+                sb.Append(row.Cells(2).Value)
                 sb.Append(vbTab)
-                sb.Append(CType(row.Cells(3).Value, Object))
+                sb.Append(row.Cells(3).Value)
                 sb.Append(vbCrLf)
             End If
         Next

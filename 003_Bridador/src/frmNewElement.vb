@@ -126,8 +126,8 @@ Friend Class frmNewElement
         Dim NewLen As Integer
         Dim TestChar As String
 
-        BeforeNewNodeTxt = Mid(CStr(txtNodeList.Text), 1, StartOfNewNode)
-        AfterNewNodeTxt = Mid(CStr(txtNodeList.Text), StartOfNewNode + 1, Len(txtNodeList.Text))
+        BeforeNewNodeTxt = Mid(txtNodeList.Text, 1, StartOfNewNode)
+        AfterNewNodeTxt = Mid(txtNodeList.Text, StartOfNewNode + 1, Len(txtNodeList.Text))
 
         NewNodeTxt = BeforeNewNodeTxt
         If Len(BeforeNewNodeTxt) > 0 Then
