@@ -174,8 +174,7 @@ Friend Class GeometryCad
 
     Public Shared Function FactoryDefaultParameters() As MesherParameters
         'init meshingparameters
-        Dim result = New MesherParameters(DefaultUnitSystem) With {.ElementsPerCurve = 1.0, .ElementsPerEdge = 2.0, .Grading = 0.3, .QuadDominated = True, .SecondOrder = True, .StraightEdges = False, .StraightenBadElements = True, .VolumeMesh = True}
-        Return result
+        Return New MesherParameters(DefaultUnitSystem) With {.ElementsPerCurve = 1.0, .ElementsPerEdge = 2.0, .Grading = 0.3, .QuadDominated = True, .SecondOrder = True, .StraightEdges = False, .StraightenBadElements = True, .VolumeMesh = True}
     End Function
 
     Public Shared Property UserDefaultParameters As MesherParameters

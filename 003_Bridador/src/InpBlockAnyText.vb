@@ -19,8 +19,7 @@ Friend Class InpBlockAnyText
     End Sub
 
     Public Function ErrorMessages() As IEnumerable(Of String) Implements IInpBlock.ErrorMessages
-        Dim errors As List(Of String) = New List(Of String)
-        Return errors
+        Return New List(Of String)
     End Function
 
     Public Overloads Sub FillRawBlock(ByVal rawBlock As InpRawBlock) Implements IInpBlock.FillRawBlock

@@ -563,8 +563,7 @@ Partial Friend Class frmMain
 
     Public Function MakeContextMenu() As ContextMenuStrip
         ' Icons are 16 pixels scaled by the display factor, e.g. a factor of 1.5 gives 24 x 24.
-        Dim c As New ContextMenuStrip With {.ImageScalingSize = New Size(CInt(16 * ManualDisplayScaleFactor), CInt(16 * ManualDisplayScaleFactor))}
-        Return c
+        Return New ContextMenuStrip With {.ImageScalingSize = New Size(CInt(16 * ManualDisplayScaleFactor), CInt(16 * ManualDisplayScaleFactor))}
     End Function
 
 End Class
