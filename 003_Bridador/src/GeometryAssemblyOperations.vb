@@ -129,7 +129,7 @@ Friend Class GeometryAssemblyOperations
                 fd.FileName = Nothing
             End If
         Catch ex As ArgumentException
-            'This can happen e.g. if the root geometry name is null: #8507.
+            'This can happen e.g. if the root geometry name is null.
             fd.InitialDirectory = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
             fd.FileName = System.IO.Path.GetFileName(Assembly.AbsolutePath)
         End Try
