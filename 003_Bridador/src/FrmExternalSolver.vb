@@ -267,16 +267,16 @@ Friend Class FrmExternalSolver
                     End If
 
                 Case SolverType.CodeAster
-                    Dim trimanim As String = aLine.Trim
+                    Dim trimmedLine As String = aLine.Trim
                     ' code_aster message boxes use "!" or "║" on content lines and "!---", "╔" or
                     ' "╚" on border lines. A top border is skipped because only a content line can
                     ' open a message.
-                    Dim failureStartLine = trimanim.StartsWith("!") OrElse trimanim.StartsWith("║")
-                    Dim failureStartOrEndLine = trimanim.StartsWith("!---") OrElse trimanim.StartsWith("╚") OrElse trimanim.StartsWith("╔")
+                    Dim failureStartLine = trimmedLine.StartsWith("!") OrElse trimmedLine.StartsWith("║")
+                    Dim failureStartOrEndLine = trimmedLine.StartsWith("!---") OrElse trimmedLine.StartsWith("╚") OrElse trimmedLine.StartsWith("╔")
                     ' Only a content line starting with <F>, <E>, <S>, <EXCEPTION> or <A> opens a
                     ' message; other boxed text is ignored.
                     If ErrorLine = 0 AndAlso failureStartLine AndAlso Not failureStartOrEndLine Then 'New error starts
-                        Dim content = trimanim.Trim("!"c, "║"c).Trim
+                        Dim content = trimmedLine.Trim("!"c, "║"c).Trim
                         If content.StartsWith("<F>") Or content.StartsWith("<E>") Or content.StartsWith("<S>") Or content.StartsWith("<EXCEPTION>") Then
                             ErrorLine = 1
                             CodeAsterMessageIsAlarm = False
@@ -300,7 +300,7 @@ Friend Class FrmExternalSolver
                             End If
                             ErrorLine = 0
                         Else
-                            Dim content = trimanim.Trim("!"c, "║"c).Trim
+                            Dim content = trimmedLine.Trim("!"c, "║"c).Trim
                             If content <> "" Then
                                 ErrorMessage += content & " "
                             End If

@@ -189,10 +189,10 @@ Friend Class GeneralDofKnower
             Using sr As New IO.StreamWriter(DOFRenumberFileName, False, New Text.UTF8Encoding(False))
                 For nodeid = 1 To NumberOfNodes
                     For Each dof In DofsOnNode(nodeid)
-                        Dim maxdof_writestheLM_globaldof = If(GetGlobalDof(nodeid, dof) > MaxGlobalDof, 0, GetGlobalDof(nodeid, dof))
+                        Dim globalDofToWrite = If(GetGlobalDof(nodeid, dof) > MaxGlobalDof, 0, GetGlobalDof(nodeid, dof))
                         sr.Write(nodeid.ToString(culture) & culture.TextInfo.ListSeparator)
                         sr.Write(PointLoad.TypeToShortTypeName(dof) & culture.TextInfo.ListSeparator)
-                        sr.WriteLine(maxdof_writestheLM_globaldof.ToString(culture))
+                        sr.WriteLine(globalDofToWrite.ToString(culture))
                     Next
                 Next
             End Using

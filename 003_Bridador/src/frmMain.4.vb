@@ -15,8 +15,8 @@ Partial Friend Class frmMain
     Public Sub MouseMoveFake(canReuseRotatableVertexBuffers As Boolean, Optional skipSlowies As Boolean = False)
         ' Replays the last known pointer position and button with zero clicks and zero delta. The
         ' view can then be re-hovered after a change that did not move the mouse.
-        Dim YouCanLookAtMePlease As New MouseEventArgs(CurrentMouseButton, 0, CurrentMouseLocation.X, CurrentMouseLocation.Y, 0)
-        HandleMouseMove(YouCanLookAtMePlease, canReuseRotatableVertexBuffers, skipSlowies)
+        Dim mouseArgs As New MouseEventArgs(CurrentMouseButton, 0, CurrentMouseLocation.X, CurrentMouseLocation.Y, 0)
+        HandleMouseMove(mouseArgs, canReuseRotatableVertexBuffers, skipSlowies)
     End Sub
 
     Private Sub pnlRender_MouseMove(unused As Object, eventArgs As Windows.Forms.MouseEventArgs)
@@ -359,8 +359,8 @@ Partial Friend Class frmMain
             ' request no sample size.
             If skipSlowies AndAlso My.Settings.NavigationDetail <= 3 Then
 
-                Dim fas As Integer? = My.Settings.NavigationDetail
-                If fas.HasValue Then desiredSampleSize = fas.Value ^ 2 / 4
+                Dim navigationDetail As Integer? = My.Settings.NavigationDetail
+                If navigationDetail.HasValue Then desiredSampleSize = navigationDetail.Value ^ 2 / 4
             End If
             CommonCode.WindowView.RefreshAll(refreshAll And canReuseRotatableVertexBuffers, False, desiredSampleSize, True)
         End If

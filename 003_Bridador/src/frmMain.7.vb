@@ -81,19 +81,19 @@ Partial Friend Class frmMain
         Dim model As ModelData = Project.ActiveSolutionModel
         Dim fieldMacro As ISolutionVariableMacro
         fieldMacro = Project.SolutionObjects.ActiveFieldMacro
-        Dim coiThing As SolutionVariableCollection.FieldVariableThingType
+        Dim activeThing As SolutionVariableCollection.FieldVariableThingType
         Dim fieldVariableId As FieldVariableType = FieldVariableType.None
         ' A field variable is looked up only when field variables are active and a macro exists.
         ' Otherwise it stays None and the message below is shown.
         If Not (model.FieldVariablesActive = False Or fieldMacro Is Nothing) Then
             fieldVariableId = fieldMacro(model.FieldVariableGroup.ActiveFieldVariables)
-            coiThing = fieldMacro.ActiveThing
+            activeThing = fieldMacro.ActiveThing
         End If
         If fieldVariableId = FieldVariableType.None Then
             Call MsgBox("No field variable is active.")
             Exit Sub
         End If
-        Dim fieldVariable = model.FieldVariableGroup.ActiveFieldVariables().Item(fieldVariableId, coiThing)
+        Dim fieldVariable = model.FieldVariableGroup.ActiveFieldVariables().Item(fieldVariableId, activeThing)
         Dim selectedNodeIds As List(Of Integer), selectedElemIds As List(Of Integer)
         If model.NamedSelections.CurrentType = SelectionType.Elements Then
             selectedElemIds = model.SelectedElements(True, True)
@@ -251,9 +251,9 @@ Partial Friend Class frmMain
         theMenu.Add("Solve", My.Resources.EqualsIcon, AddressOf mnuSolve_Click)
         theMenu.Add("Solve all configurations", Nothing, AddressOf mnuSolveAll_Click)
         theMenu.Add(New ToolStripSeparator)
-        Dim menuItemDeformedViewEditu As New ToolStripMenuItem("Deformed view", My.Resources.DeformedView, AddressOf btnDeformedView_Click)
-        menuItemDeformedViewEditu.Checked = Project.ActiveSolutionModel.IsDeformed
-        theMenu.Add(menuItemDeformedViewEditu)
+        Dim menuItemDeformedView As New ToolStripMenuItem("Deformed view", My.Resources.DeformedView, AddressOf btnDeformedView_Click)
+        menuItemDeformedView.Checked = Project.ActiveSolutionModel.IsDeformed
+        theMenu.Add(menuItemDeformedView)
         Dim MnuUndeformedShape As New ToolStripMenuItem("Undeformed shape", My.Resources.DefUnDef, AddressOf btnUndeformedOutline_Click)
         MnuUndeformedShape.Checked = Project.DisplayInfo.UndeformedOutline
         theMenu.Add(MnuUndeformedShape)

@@ -8,7 +8,7 @@ Partial Friend Class frmModel
 
     Private Sub SaveVideoToFile(ByVal timeLineAnimation As Boolean)
         Dim MovieFilename As String
-        Dim Unused1 As Bitmap
+        Dim frameBitmap As Bitmap
         Dim fp As String
         Dim k As New MPEGFunctions
         Dim FrameWidth As Integer = 0
@@ -47,15 +47,15 @@ Partial Friend Class frmModel
                 Refresh()
                 WindowView.RenderToFile(MovieFilename)
                 ' Every frame is rendered to and read back from the same file path.
-                Unused1 = New Bitmap(MovieFilename)
+                frameBitmap = New Bitmap(MovieFilename)
 
-                FrameWidth = Unused1.Width
-                FrameHeight = Unused1.Height
+                FrameWidth = frameBitmap.Width
+                FrameHeight = frameBitmap.Height
 
-                k.MpegMakeFrame(Unused1, i)
+                k.MpegMakeFrame(frameBitmap, i)
                 ' Disposing releases the file lock GDI+ holds on the image, so the next
                 ' RenderToFile can overwrite it.
-                Unused1.Dispose()
+                frameBitmap.Dispose()
             Next i
             Dim movieStream As MemoryStream = k.getMS
             Dim stringbits As Byte() = movieStream.ToArray

@@ -72,10 +72,10 @@ Friend Class frmMove
 
         ' Picking is offered only for Cartesian systems, because a picked delta is a plain
         ' difference of positions and only matches axis offsets there.
-        Dim ImADoingAPickToWorkOutTheStartAndEndOfMyMovesoOnly = TypeOf currentSystem Is CoordinateSystemCartesian
-        CmdPickPoints.Enabled = ImADoingAPickToWorkOutTheStartAndEndOfMyMovesoOnly
-        TxtPick.Enabled = ImADoingAPickToWorkOutTheStartAndEndOfMyMovesoOnly
-        If Not ImADoingAPickToWorkOutTheStartAndEndOfMyMovesoOnly Then ClearPickingMode()
+        Dim isCartesian = TypeOf currentSystem Is CoordinateSystemCartesian
+        CmdPickPoints.Enabled = isCartesian
+        TxtPick.Enabled = isCartesian
+        If Not isCartesian Then ClearPickingMode()
 
     End Sub
 
