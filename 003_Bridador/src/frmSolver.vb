@@ -55,7 +55,7 @@ Partial Friend Class frmSolver
     ''' </summary>
     Private Sub frmSolver_FormClosing(ByVal sender As Object, ByVal EventArgs As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
-        Dim clnc As Boolean = EventArgs.Cancel
+        Dim cancel As Boolean = EventArgs.Cancel
 
         If EventArgs.CloseReason = CloseReason.UserClosing Then
             If BackgroundSolver.IsBusy Then
@@ -69,13 +69,13 @@ Partial Friend Class frmSolver
                 End If
                 cmdCancel.Enabled = False
                 BackgroundSolver.CancelAsync()
-                clnc = True
+                cancel = True
             Else
-                clnc = False
+                cancel = False
             End If
         End If
 
-        EventArgs.Cancel = clnc
+        EventArgs.Cancel = cancel
     End Sub
 
     Private Sub frmSolver_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
