@@ -34,7 +34,7 @@ Friend Class KDTree
 		'Divide around the median point according to the current axis.
 		'Note that points with a given coordinate value may be split between
 		'the right and left sub-trees.
-		Dim MedianIndex As Integer = CInt(points.Count \ 2)
+		Dim MedianIndex As Integer = points.Count \ 2
 		' With 5 points the median index is 2, leaving 2 points on each side. With 4 points it is
 		' also 2, leaving 2 left and 1 right.
 		Dim MedianPoint As IKDTreePoint = points(MedianIndex)
