@@ -301,17 +301,14 @@ Class InpBlockTransform
         Select Case [Type]
             Case "C"
                 Dim pan = YVector(nodeCoordinates)
-                Dim ret = (pan.Cross(PointB.Minus(PointA))).Normalized
-                Return ret
+                Return (pan.Cross(PointB.Minus(PointA))).Normalized
             Case "S"
                 Dim pan = nodeCoordinates.Minus(PointA)
-                Dim ret = pan.Normalized
-                Return ret
+                Return pan.Normalized
             Case Else
                 ' Rectangular axes ignore the node. A=(1,0,0) and B=(1,1,0) give X=(1,0,0),
                 ' Y=(0,1,0) and Z=(0,0,1).
-                Dim pan = PointA.Normalized
-                Return pan
+                Return PointA.Normalized
         End Select
     End Function
     ''' <summary>
@@ -322,17 +319,14 @@ Class InpBlockTransform
         Select Case [Type]
             Case "C"
                 Dim pan = (PointB.Minus(PointA)).Cross(nodeCoordinates.Minus(PointA))
-                Dim ret = (pan).Normalized
-                Return ret
+                Return (pan).Normalized
             Case "S"
-                Dim pan = PointB.Minus(PointA).Cross(nodeCoordinates.Minus(PointA)).Normalized
-                Return pan
+                Return PointB.Minus(PointA).Cross(nodeCoordinates.Minus(PointA)).Normalized
             Case Else
                 ' (A×B)×A is the part of B perpendicular to A, so Y lies in the plane of A and
                 ' B.
                 Dim pan = (PointA.Cross(PointB).Cross(PointA))
-                Dim ret = (pan).Normalized
-                Return ret
+                Return (pan).Normalized
         End Select
     End Function
     Public Function ZVector(nodeCoordinates As VectorDouble) As VectorDouble

@@ -33,9 +33,7 @@ Public Structure LABColor
     Public Function ToRGB(ByRef clamped As Boolean) As Color
         Dim xyz() As Double = ToXYZ()
 
-        Dim solid As Color = XYZToRGB(xyz, clamped)
-
-        Return solid
+        Return XYZToRGB(xyz, clamped)
     End Function
 
     Private Function ToXYZ() As Double()

@@ -269,8 +269,7 @@ Friend Class MaxAndMinClass
     ''' </summary>
     Public Shared Function Symmetricize(max As Double, min As Double) As Double
         'only to be used for drawing the +/- legend part
-        Dim minmaxVal As Double = Math.Max(Math.Abs(max), Math.Abs(min))
-        Return minmaxVal
+        Return Math.Max(Math.Abs(max), Math.Abs(min))
     End Function
 
     ReadOnly Property SymmetricMax(components As ComponentCollection) As Double

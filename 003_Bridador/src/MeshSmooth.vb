@@ -321,8 +321,7 @@ Friend Class MeshSmooth
     Dim percentToMove As Double = 0.5
     Dim coordinates As VectorDouble = model.Mesh.Coordinates(nodeId)
     'The new coordinates are a percentage of the way towards the mid point.  e.g. 0.1 implies 10% of the way towards the mid point.
-    Dim newCoordinates As VectorDouble = coordinates.Plus((midPoint.Minus(coordinates)).Times(percentToMove))
-    Return newCoordinates
+    Return coordinates.Plus((midPoint.Minus(coordinates)).Times(percentToMove))
   End Function
 
 End Class

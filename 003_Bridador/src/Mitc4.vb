@@ -416,14 +416,12 @@ Class Mitc4
     'Eq. (7.1.1-10)
     ''' <summary>Ring/frusta cones are not supported.</summary>
     Private Function Thickness(ByVal r As Double, ByVal s As Double) As Double
-        Dim tNode = Me.ThisElement.Material.CalcProp(MaterialProp.Thickness)
-        Return tNode
+        Return Me.ThisElement.Material.CalcProp(MaterialProp.Thickness)
     End Function
 
     ''' <summary>Local node is 1, 2, ...</summary>
     Private Function Thickness(ByVal localNode As Integer) As Double
-        Dim tNode = Me.ThisElement.Material.CalcProp(MaterialProp.Thickness)
-        Return tNode
+        Return Me.ThisElement.Material.CalcProp(MaterialProp.Thickness)
     End Function
 
     Public Function RstToXyz(ByVal r As Double, ByVal s As Double, ByVal t As Double) As VectorDouble

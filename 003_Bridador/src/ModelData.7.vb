@@ -44,8 +44,7 @@ Partial Friend Class ModelData
             Next
             Return sum
         Else
-            Dim value = SurfaceIntegralScalar(theFace, fieldVariables, fieldVariableId, normal, pose, errorMessage)
-            Return value
+            Return SurfaceIntegralScalar(theFace, fieldVariables, fieldVariableId, normal, pose, errorMessage)
         End If
 
     End Function
@@ -103,9 +102,7 @@ Partial Friend Class ModelData
                             coordinates,
                             False, Function(index) faceFunction(index), Nothing, Nothing, Nothing, AnalysisType, True, False, pose)
 
-            Dim value As Double = m2(1, 1)
-
-            Return value
+            Return m2(1, 1)
         End With
 
     End Function
