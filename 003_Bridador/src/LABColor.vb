@@ -43,30 +43,30 @@ Public Structure LABColor
         Dim temp1 As Double = (A / 500) + temp
         Dim temp2 As Double = temp - (B / 200)
 
-        Dim xxx As Double
+        Dim xr As Double
         If temp1 ^ 3 > 0.008856 Then
-            xxx = temp1 ^ 3
+            xr = temp1 ^ 3
         Else
-            xxx = (temp1 - 16 / 116) / 7.787
+            xr = (temp1 - 16 / 116) / 7.787
         End If
 
-        Dim yyy As Double
+        Dim yr As Double
         If temp ^ 3 > 0.008856 Then
-            yyy = temp ^ 3
+            yr = temp ^ 3
         Else
-            yyy = (temp - 16 / 116) / 7.787
+            yr = (temp - 16 / 116) / 7.787
         End If
 
-        Dim zzz As Double
+        Dim zr As Double
         If temp2 ^ 3 > 0.008856 Then
-            zzz = temp2 ^ 3
+            zr = temp2 ^ 3
         Else
-            zzz = (temp2 - 16 / 116) / 7.787
+            zr = (temp2 - 16 / 116) / 7.787
         End If
 
-        Dim x As Double = xxx * 95.047
-        Dim y As Double = yyy * 100.0
-        Dim z As Double = zzz * 108.883
+        Dim x As Double = xr * 95.047
+        Dim y As Double = yr * 100.0
+        Dim z As Double = zr * 108.883
 
         Return {x, y, z}
     End Function
@@ -74,12 +74,12 @@ Public Structure LABColor
     Private Function XYZToRGB(ByVal xyz() As Double, ByRef clamped As Boolean) As Color
         Dim x As Double = xyz(0) / 100
         Dim y As Double = xyz(1) / 100
-        Dim zzz As Double = xyz(2) / 100
+        Dim z As Double = xyz(2) / 100
 
         ' Linear XYZ to linear sRGB matrix, followed by sRGB gamma encoding.
-        Dim r As Double = x * 3.2406 + y * -1.5372 + zzz * -0.4986
-        Dim g As Double = x * -0.9689 + y * 1.8758 + zzz * 0.0415
-        Dim blue As Double = x * 0.0557 + y * -0.204 + zzz * 1.057
+        Dim r As Double = x * 3.2406 + y * -1.5372 + z * -0.4986
+        Dim g As Double = x * -0.9689 + y * 1.8758 + z * 0.0415
+        Dim blue As Double = x * 0.0557 + y * -0.204 + z * 1.057
 
         r = If(r > 0.0031308, 1.055 * r ^ (1 / 2.4) - 0.055, 12.92 * r)
         g = If(g > 0.0031308, 1.055 * g ^ (1 / 2.4) - 0.055, 12.92 * g)
@@ -126,9 +126,9 @@ Public Structure LABColor
 
         Dim x As Double = r * 0.4124564 + g * 0.3575761 + blue * 0.1804375
         Dim y As Double = r * 0.2126729 + g * 0.7151522 + blue * 0.072175
-        Dim zzz As Double = r * 0.0193339 + g * 0.119192 + blue * 0.9503041
+        Dim z As Double = r * 0.0193339 + g * 0.119192 + blue * 0.9503041
 
-        Return {x * 100, y * 100, zzz * 100}
+        Return {x * 100, y * 100, z * 100}
     End Function
 
     Private Shared Function XYZToLAB(ByVal xyz() As Double) As LABColor
@@ -136,15 +136,15 @@ Public Structure LABColor
         ' about 0.
         Dim x As Double = xyz(0) / 95.047
         Dim y As Double = xyz(1) / 100.0
-        Dim zzz As Double = xyz(2) / 108.883
+        Dim z As Double = xyz(2) / 108.883
 
-        Dim xxx As Double = If(x > 0.008856, x ^ (1 / 3), 7.787 * x + 16 / 116)
-        Dim yyy As Double = If(y > 0.008856, y ^ (1 / 3), 7.787 * y + 16 / 116)
-        Dim zzzz As Double = If(zzz > 0.008856, zzz ^ (1 / 3), 7.787 * zzz + 16 / 116)
+        Dim fx As Double = If(x > 0.008856, x ^ (1 / 3), 7.787 * x + 16 / 116)
+        Dim fy As Double = If(y > 0.008856, y ^ (1 / 3), 7.787 * y + 16 / 116)
+        Dim fz As Double = If(z > 0.008856, z ^ (1 / 3), 7.787 * z + 16 / 116)
 
-        Dim lightness As Double = 116 * yyy - 16
-        Dim aValue As Double = 500 * (xxx - yyy)
-        Dim bValue As Double = 200 * (yyy - zzzz)
+        Dim lightness As Double = 116 * fy - 16
+        Dim aValue As Double = 500 * (fx - fy)
+        Dim bValue As Double = 200 * (fy - fz)
 
         Return New LABColor(lightness, aValue, bValue)
     End Function
