@@ -136,64 +136,64 @@ Class Mitc4
         ' Tying points at edge midpoints with t = 0. Transverse shear is sampled there and
         ' interpolated linearly across the element instead of taken at the Gauss point, which
         ' avoids shear locking.
-        Dim Gopp = CovariantBasis(0, 1, 0)
-        Dim Gadj = CovariantBasis(-1, 0, 0)
-        Dim Ggud = CovariantBasis(0, -1, 0)
-        Dim Ghyp = CovariantBasis(1, 0, 0)
+        Dim gTop = CovariantBasis(0, 1, 0)
+        Dim gLeft = CovariantBasis(-1, 0, 0)
+        Dim gBottom = CovariantBasis(0, -1, 0)
+        Dim gRight = CovariantBasis(1, 0, 0)
 
         '4-5
-        BPhi(4, 13) = 1 / 8 * (1 + r) * Ghyp(3).X
-        BPhi(4, 14) = 1 / 8 * (1 + r) * Ghyp(3).Y
-        BPhi(4, 15) = 1 / 8 * (1 + r) * Ghyp(3).Z
-        BPhi(4, 7) = 1 / 8 * (1 + r) * -Ghyp(3).X
-        BPhi(4, 8) = 1 / 8 * (1 + r) * -Ghyp(3).Y
-        BPhi(4, 9) = 1 / 8 * (1 + r) * -Ghyp(3).Z
-        BPhi(4, 16) = 1 / 8 * (1 + r) * (1 / 2 * thicknessC * (+Ghyp(2).Z * directorC.Y - Ghyp(2).Y * directorC.Z))
-        BPhi(4, 17) = 1 / 8 * (1 + r) * (1 / 2 * thicknessC * (+Ghyp(2).X * directorC.Z - Ghyp(2).Z * directorC.X))
-        BPhi(4, 18) = 1 / 8 * (1 + r) * (1 / 2 * thicknessC * (+Ghyp(2).Y * directorC.X - Ghyp(2).X * directorC.Y))
-        BPhi(4, 10) = 1 / 8 * (1 + r) * (1 / 2 * thicknessB * (+Ghyp(2).Z * directorB.Y - Ghyp(2).Y * directorB.Z))
-        BPhi(4, 11) = 1 / 8 * (1 + r) * (1 / 2 * thicknessB * (+Ghyp(2).X * directorB.Z - Ghyp(2).Z * directorB.X))
-        BPhi(4, 12) = 1 / 8 * (1 + r) * (1 / 2 * thicknessB * (+Ghyp(2).Y * directorB.X - Ghyp(2).X * directorB.Y))
+        BPhi(4, 13) = 1 / 8 * (1 + r) * gRight(3).X
+        BPhi(4, 14) = 1 / 8 * (1 + r) * gRight(3).Y
+        BPhi(4, 15) = 1 / 8 * (1 + r) * gRight(3).Z
+        BPhi(4, 7) = 1 / 8 * (1 + r) * -gRight(3).X
+        BPhi(4, 8) = 1 / 8 * (1 + r) * -gRight(3).Y
+        BPhi(4, 9) = 1 / 8 * (1 + r) * -gRight(3).Z
+        BPhi(4, 16) = 1 / 8 * (1 + r) * (1 / 2 * thicknessC * (+gRight(2).Z * directorC.Y - gRight(2).Y * directorC.Z))
+        BPhi(4, 17) = 1 / 8 * (1 + r) * (1 / 2 * thicknessC * (+gRight(2).X * directorC.Z - gRight(2).Z * directorC.X))
+        BPhi(4, 18) = 1 / 8 * (1 + r) * (1 / 2 * thicknessC * (+gRight(2).Y * directorC.X - gRight(2).X * directorC.Y))
+        BPhi(4, 10) = 1 / 8 * (1 + r) * (1 / 2 * thicknessB * (+gRight(2).Z * directorB.Y - gRight(2).Y * directorB.Z))
+        BPhi(4, 11) = 1 / 8 * (1 + r) * (1 / 2 * thicknessB * (+gRight(2).X * directorB.Z - gRight(2).Z * directorB.X))
+        BPhi(4, 12) = 1 / 8 * (1 + r) * (1 / 2 * thicknessB * (+gRight(2).Y * directorB.X - gRight(2).X * directorB.Y))
         '1-2
-        BPhi(4, 19) = 1 / 8 * (1 - r) * Gadj(3).X
-        BPhi(4, 20) = 1 / 8 * (1 - r) * Gadj(3).Y
-        BPhi(4, 21) = 1 / 8 * (1 - r) * Gadj(3).Z
-        BPhi(4, 1) = 1 / 8 * (1 - r) * -Gadj(3).X
-        BPhi(4, 2) = 1 / 8 * (1 - r) * -Gadj(3).Y
-        BPhi(4, 3) = 1 / 8 * (1 - r) * -Gadj(3).Z
-        BPhi(4, 22) = 1 / 8 * (1 - r) * (1 / 2 * thicknessD * (+Gadj(2).Z * directorD.Y - Gadj(2).Y * directorD.Z))
-        BPhi(4, 23) = 1 / 8 * (1 - r) * (1 / 2 * thicknessD * (+Gadj(2).X * directorD.Z - Gadj(2).Z * directorD.X))
-        BPhi(4, 24) = 1 / 8 * (1 - r) * (1 / 2 * thicknessD * (+Gadj(2).Y * directorD.X - Gadj(2).X * directorD.Y))
-        BPhi(4, 4) = 1 / 8 * (1 - r) * (1 / 2 * thicknessA * (+Gadj(2).Z * directorA.Y - Gadj(2).Y * directorA.Z))
-        BPhi(4, 5) = 1 / 8 * (1 - r) * (1 / 2 * thicknessA * (+Gadj(2).X * directorA.Z - Gadj(2).Z * directorA.X))
-        BPhi(4, 6) = 1 / 8 * (1 - r) * (1 / 2 * thicknessA * (+Gadj(2).Y * directorA.X - Gadj(2).X * directorA.Y))
+        BPhi(4, 19) = 1 / 8 * (1 - r) * gLeft(3).X
+        BPhi(4, 20) = 1 / 8 * (1 - r) * gLeft(3).Y
+        BPhi(4, 21) = 1 / 8 * (1 - r) * gLeft(3).Z
+        BPhi(4, 1) = 1 / 8 * (1 - r) * -gLeft(3).X
+        BPhi(4, 2) = 1 / 8 * (1 - r) * -gLeft(3).Y
+        BPhi(4, 3) = 1 / 8 * (1 - r) * -gLeft(3).Z
+        BPhi(4, 22) = 1 / 8 * (1 - r) * (1 / 2 * thicknessD * (+gLeft(2).Z * directorD.Y - gLeft(2).Y * directorD.Z))
+        BPhi(4, 23) = 1 / 8 * (1 - r) * (1 / 2 * thicknessD * (+gLeft(2).X * directorD.Z - gLeft(2).Z * directorD.X))
+        BPhi(4, 24) = 1 / 8 * (1 - r) * (1 / 2 * thicknessD * (+gLeft(2).Y * directorD.X - gLeft(2).X * directorD.Y))
+        BPhi(4, 4) = 1 / 8 * (1 - r) * (1 / 2 * thicknessA * (+gLeft(2).Z * directorA.Y - gLeft(2).Y * directorA.Z))
+        BPhi(4, 5) = 1 / 8 * (1 - r) * (1 / 2 * thicknessA * (+gLeft(2).X * directorA.Z - gLeft(2).Z * directorA.X))
+        BPhi(4, 6) = 1 / 8 * (1 - r) * (1 / 2 * thicknessA * (+gLeft(2).Y * directorA.X - gLeft(2).X * directorA.Y))
 
         '5-6
-        BPhi(5, 13) = 1 / 8 * (1 + s) * Gopp(3).X
-        BPhi(5, 14) = 1 / 8 * (1 + s) * Gopp(3).Y
-        BPhi(5, 15) = 1 / 8 * (1 + s) * Gopp(3).Z
-        BPhi(5, 19) = 1 / 8 * (1 + s) * -Gopp(3).X
-        BPhi(5, 20) = 1 / 8 * (1 + s) * -Gopp(3).Y
-        BPhi(5, 21) = 1 / 8 * (1 + s) * -Gopp(3).Z
-        BPhi(5, 16) = 1 / 8 * (1 + s) * (1 / 2 * thicknessC * (+Gopp(1).Z * directorC.Y - Gopp(1).Y * directorC.Z))
-        BPhi(5, 17) = 1 / 8 * (1 + s) * (1 / 2 * thicknessC * (+Gopp(1).X * directorC.Z - Gopp(1).Z * directorC.X))
-        BPhi(5, 18) = 1 / 8 * (1 + s) * (1 / 2 * thicknessC * (+Gopp(1).Y * directorC.X - Gopp(1).X * directorC.Y))
-        BPhi(5, 22) = 1 / 8 * (1 + s) * (1 / 2 * thicknessD * (+Gopp(1).Z * directorD.Y - Gopp(1).Y * directorD.Z))
-        BPhi(5, 23) = 1 / 8 * (1 + s) * (1 / 2 * thicknessD * (+Gopp(1).X * directorD.Z - Gopp(1).Z * directorD.X))
-        BPhi(5, 24) = 1 / 8 * (1 + s) * (1 / 2 * thicknessD * (+Gopp(1).Y * directorD.X - Gopp(1).X * directorD.Y))
+        BPhi(5, 13) = 1 / 8 * (1 + s) * gTop(3).X
+        BPhi(5, 14) = 1 / 8 * (1 + s) * gTop(3).Y
+        BPhi(5, 15) = 1 / 8 * (1 + s) * gTop(3).Z
+        BPhi(5, 19) = 1 / 8 * (1 + s) * -gTop(3).X
+        BPhi(5, 20) = 1 / 8 * (1 + s) * -gTop(3).Y
+        BPhi(5, 21) = 1 / 8 * (1 + s) * -gTop(3).Z
+        BPhi(5, 16) = 1 / 8 * (1 + s) * (1 / 2 * thicknessC * (+gTop(1).Z * directorC.Y - gTop(1).Y * directorC.Z))
+        BPhi(5, 17) = 1 / 8 * (1 + s) * (1 / 2 * thicknessC * (+gTop(1).X * directorC.Z - gTop(1).Z * directorC.X))
+        BPhi(5, 18) = 1 / 8 * (1 + s) * (1 / 2 * thicknessC * (+gTop(1).Y * directorC.X - gTop(1).X * directorC.Y))
+        BPhi(5, 22) = 1 / 8 * (1 + s) * (1 / 2 * thicknessD * (+gTop(1).Z * directorD.Y - gTop(1).Y * directorD.Z))
+        BPhi(5, 23) = 1 / 8 * (1 + s) * (1 / 2 * thicknessD * (+gTop(1).X * directorD.Z - gTop(1).Z * directorD.X))
+        BPhi(5, 24) = 1 / 8 * (1 + s) * (1 / 2 * thicknessD * (+gTop(1).Y * directorD.X - gTop(1).X * directorD.Y))
         '1-4
-        BPhi(5, 7) = 1 / 8 * (1 - s) * Ggud(3).X
-        BPhi(5, 8) = 1 / 8 * (1 - s) * Ggud(3).Y
-        BPhi(5, 9) = 1 / 8 * (1 - s) * Ggud(3).Z
-        BPhi(5, 1) = 1 / 8 * (1 - s) * -Ggud(3).X
-        BPhi(5, 2) = 1 / 8 * (1 - s) * -Ggud(3).Y
-        BPhi(5, 3) = 1 / 8 * (1 - s) * -Ggud(3).Z
-        BPhi(5, 10) = 1 / 8 * (1 - s) * (1 / 2 * thicknessB * (+Ggud(1).Z * directorB.Y - Ggud(1).Y * directorB.Z))
-        BPhi(5, 11) = 1 / 8 * (1 - s) * (1 / 2 * thicknessB * (+Ggud(1).X * directorB.Z - Ggud(1).Z * directorB.X))
-        BPhi(5, 12) = 1 / 8 * (1 - s) * (1 / 2 * thicknessB * (+Ggud(1).Y * directorB.X - Ggud(1).X * directorB.Y))
-        BPhi(5, 4) = 1 / 8 * (1 - s) * (1 / 2 * thicknessA * (+Ggud(1).Z * directorA.Y - Ggud(1).Y * directorA.Z))
-        BPhi(5, 5) = 1 / 8 * (1 - s) * (1 / 2 * thicknessA * (+Ggud(1).X * directorA.Z - Ggud(1).Z * directorA.X))
-        BPhi(5, 6) = 1 / 8 * (1 - s) * (1 / 2 * thicknessA * (+Ggud(1).Y * directorA.X - Ggud(1).X * directorA.Y))
+        BPhi(5, 7) = 1 / 8 * (1 - s) * gBottom(3).X
+        BPhi(5, 8) = 1 / 8 * (1 - s) * gBottom(3).Y
+        BPhi(5, 9) = 1 / 8 * (1 - s) * gBottom(3).Z
+        BPhi(5, 1) = 1 / 8 * (1 - s) * -gBottom(3).X
+        BPhi(5, 2) = 1 / 8 * (1 - s) * -gBottom(3).Y
+        BPhi(5, 3) = 1 / 8 * (1 - s) * -gBottom(3).Z
+        BPhi(5, 10) = 1 / 8 * (1 - s) * (1 / 2 * thicknessB * (+gBottom(1).Z * directorB.Y - gBottom(1).Y * directorB.Z))
+        BPhi(5, 11) = 1 / 8 * (1 - s) * (1 / 2 * thicknessB * (+gBottom(1).X * directorB.Z - gBottom(1).Z * directorB.X))
+        BPhi(5, 12) = 1 / 8 * (1 - s) * (1 / 2 * thicknessB * (+gBottom(1).Y * directorB.X - gBottom(1).X * directorB.Y))
+        BPhi(5, 4) = 1 / 8 * (1 - s) * (1 / 2 * thicknessA * (+gBottom(1).Z * directorA.Y - gBottom(1).Y * directorA.Z))
+        BPhi(5, 5) = 1 / 8 * (1 - s) * (1 / 2 * thicknessA * (+gBottom(1).X * directorA.Z - gBottom(1).Z * directorA.X))
+        BPhi(5, 6) = 1 / 8 * (1 - s) * (1 / 2 * thicknessA * (+gBottom(1).Y * directorA.X - gBottom(1).X * directorA.Y))
 
         'Transformation of B in Cartesian basis.
 
