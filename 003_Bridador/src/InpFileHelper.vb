@@ -300,11 +300,11 @@ Class InpBlockTransform
     Public Function XVector(nodeCoordinates As VectorDouble) As VectorDouble
         Select Case [Type]
             Case "C"
-                Dim pan = YVector(nodeCoordinates)
-                Return (pan.Cross(PointB.Minus(PointA))).Normalized
+                Dim yAxis = YVector(nodeCoordinates)
+                Return (yAxis.Cross(PointB.Minus(PointA))).Normalized
             Case "S"
-                Dim pan = nodeCoordinates.Minus(PointA)
-                Return pan.Normalized
+                Dim toNode = nodeCoordinates.Minus(PointA)
+                Return toNode.Normalized
             Case Else
                 ' Rectangular axes ignore the node. A=(1,0,0) and B=(1,1,0) give X=(1,0,0),
                 ' Y=(0,1,0) and Z=(0,0,1).
@@ -318,15 +318,15 @@ Class InpBlockTransform
     Public Function YVector(nodeCoordinates As VectorDouble) As VectorDouble
         Select Case [Type]
             Case "C"
-                Dim pan = (PointB.Minus(PointA)).Cross(nodeCoordinates.Minus(PointA))
-                Return (pan).Normalized
+                Dim tangent = (PointB.Minus(PointA)).Cross(nodeCoordinates.Minus(PointA))
+                Return (tangent).Normalized
             Case "S"
                 Return PointB.Minus(PointA).Cross(nodeCoordinates.Minus(PointA)).Normalized
             Case Else
                 ' (A×B)×A is the part of B perpendicular to A, so Y lies in the plane of A and
                 ' B.
-                Dim pan = (PointA.Cross(PointB).Cross(PointA))
-                Return (pan).Normalized
+                Dim perpendicular = (PointA.Cross(PointB).Cross(PointA))
+                Return (perpendicular).Normalized
         End Select
     End Function
     Public Function ZVector(nodeCoordinates As VectorDouble) As VectorDouble
