@@ -47,12 +47,12 @@ Friend Class InpBlockNode
             Try
                 Dim newCoordsFile As IEnumerable(Of LineAndNumber) = InpFile.ReadFileLines(filepath1)
                 Dim lineNo As Integer = 0
-                For Each linn As LineAndNumber In newCoordsFile
+                For Each fileLine As LineAndNumber In newCoordsFile
                     ' Lines starting with "*" are skipped.
-                    If (linn.Text.StartsWith("*")) Then
+                    If (fileLine.Text.StartsWith("*")) Then
                         Continue For
                     End If
-                    Dim st2() As String = linn.Text.Split(","c)
+                    Dim st2() As String = fileLine.Text.Split(","c)
                     coordsData.Add(st2)
                     lineNo += 1
                 Next

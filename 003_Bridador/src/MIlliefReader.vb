@@ -21,9 +21,9 @@ Public Class Sty0000Reader
     ''' </summary>
     Public Shared Function Read(fileName As String) As Sty0000Reader
         Try
-            Dim milliefLines = CommonUtilities.ReadAllLinesSharing(fileName)
+            Dim rawLines = CommonUtilities.ReadAllLinesSharing(fileName)
             Dim lines As New List(Of String)
-            For Each line In milliefLines
+            For Each line In rawLines
                 If Not line.StartsWith("#") Then
                     lines.Add(line)
                 End If

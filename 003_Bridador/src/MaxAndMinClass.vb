@@ -435,13 +435,13 @@ Friend Class MaxAndMinClass
         Writer.WriteStartElement("maxandmin")
         For i = 0 To Values.HighestIndex()
             If Values.HasValue(i) Then
-                Dim tempid As Integer = i - IdOffset
+                Dim componentId As Integer = i - IdOffset
                 Writer.WriteStartElement("component")
                 Dim componentname As String
-                If tempid = NoComponent Then
+                If componentId = NoComponent Then
                     componentname = ""
                 Else
-                    componentname = components.Name(tempid)
+                    componentname = components.Name(componentId)
                 End If
                 Writer.WriteAttributeString("name", componentname)
                 Writer.WriteAttributeString("max", Values.MaxValue(i))

@@ -462,10 +462,10 @@ Friend Class MedFile
                     ' The key is only stable because every stored group array is sorted and
                     ' free of duplicates. The sets {5,2} and {2,5} both become "2,5" and so
                     ' share one family.
-                    Dim founder = FamilyKey(cell.Groups)
-                    If Not familyNumbers.ContainsKey(founder) Then
+                    Dim groupsKey = FamilyKey(cell.Groups)
+                    If Not familyNumbers.ContainsKey(groupsKey) Then
                         Call familyGroups.Add(cell.Groups)
-                        familyNumbers(founder) = -familyGroups.Count
+                        familyNumbers(groupsKey) = -familyGroups.Count
                     End If
                 End If
             Next
@@ -479,10 +479,10 @@ Friend Class MedFile
         For n = 1 To NodeX.Count
             Dim groupsForThisNode As Integer() = Nothing
             If NodeGroups.TryGetValue(n, groupsForThisNode) AndAlso groupsForThisNode.Length > 0 Then
-                Dim founder = FamilyKey(groupsForThisNode)
-                If Not nodeFamilyNumbers.ContainsKey(founder) Then
+                Dim groupsKey = FamilyKey(groupsForThisNode)
+                If Not nodeFamilyNumbers.ContainsKey(groupsKey) Then
                     Call nodeFamilyGroups.Add(groupsForThisNode)
-                    nodeFamilyNumbers(founder) = nodeFamilyGroups.Count
+                    nodeFamilyNumbers(groupsKey) = nodeFamilyGroups.Count
                 End If
             End If
         Next

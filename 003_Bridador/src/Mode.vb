@@ -97,16 +97,16 @@ Friend Class Mode
             thing = thing & ", " & Me.DecayRateWithUnit.PrettyString(4)
         End If
         Dim txt As String = "Mode " & modeNo & " <" & thing & ">"
-        Dim fred As New ManagerCustomTreeNode(txt, New ModeOperations(solutionObjects, model, modes, modeNo, Me), "")
+        Dim modeNode As New ManagerCustomTreeNode(txt, New ModeOperations(solutionObjects, model, modes, modeNo, Me), "")
         ' Field variable sub-nodes are added only for solution models.
         If model.IsSolution Then
-            fred.Nodes.AddRange(solutionObjects.ManagerTreeNodesFieldMacros(Me.FieldVariables, model, modelerModel, modelerStressStiffening, modelerHasElasticSupport).ToArray)
+            modeNode.Nodes.AddRange(solutionObjects.ManagerTreeNodesFieldMacros(Me.FieldVariables, model, modelerModel, modelerStressStiffening, modelerHasElasticSupport).ToArray)
         End If
         If ManagerNodeExpanded Then
-            fred.Expand()
+            modeNode.Expand()
         End If
         Me.ViewChanges.Manager = False
-        Return fred
+        Return modeNode
     End Function
 
     Public Sub WriteLimlFile(ByRef Writer As Xml.XmlWriter, modeNo As Integer, model As ModelData,

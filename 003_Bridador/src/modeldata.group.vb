@@ -336,10 +336,10 @@ Partial Friend Class ModelData
                 bad.Add(elemId)
             Else
                 Dim elemWay As OrientationType = poses(elemId).Way
-                Dim senseless = spElementOrientation.OrientationWayCheck(Me, elemId, elemWay)
+                Dim wayCheckMessage = spElementOrientation.OrientationWayCheck(Me, elemId, elemWay)
                 ' An orientation with no pose error is still counted as bad if OrientationWayCheck
                 ' returns a non-empty text.
-                If (Not String.IsNullOrEmpty(senseless)) Then bad.Add(elemId)
+                If (Not String.IsNullOrEmpty(wayCheckMessage)) Then bad.Add(elemId)
             End If
             If poses(elemId).OffsetError Then badOffset.Add(elemId)
         Next
