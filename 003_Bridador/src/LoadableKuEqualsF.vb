@@ -232,27 +232,27 @@ Friend Class LoadableKuEqualsF
     Public Sub SolveScaleV(ByVal tempFolder As String)
         ' Every dof gets a factor of 1 in global dof order before the electric potential entries
         ' are overwritten.
-        Dim bwe As GlobalVector = New GlobalVector(Me)
+        Dim scaleFactors As GlobalVector = New GlobalVector(Me)
         For i = 1 To NumberOfDofs
-            bwe.AddValue(1)
+            scaleFactors.AddValue(1)
         Next
 
         For i = 1 To NumberOfNodes
-            bwe.Value(i, PointLoad.PointLoadType.ElectricPotential) = 1000000000
+            scaleFactors.Value(i, PointLoad.PointLoadType.ElectricPotential) = 1000000000
         Next
 
         ' Entry (row, col) is multiplied by d(row)*d(col), with ja giving the column.
-        _Equations.MultiplyByDiagonalMatrixLandR(Function(index) bwe.ValueByGlobalDof(index))
+        _Equations.MultiplyByDiagonalMatrixLandR(Function(index) scaleFactors.ValueByGlobalDof(index))
 
         For i = 1 To NumberOfDofs
-            _Equations.LoadOrDispl(i) *= bwe.ValueByGlobalDof(i)
+            _Equations.LoadOrDispl(i) *= scaleFactors.ValueByGlobalDof(i)
         Next
 
         _Equations.Solve(tempFolder)
 
         ' Turns the scaled solution y back into u = D*y.
         For i = 1 To NumberOfDofs
-            _Equations.LoadOrDispl(i) *= bwe.ValueByGlobalDof(i)
+            _Equations.LoadOrDispl(i) *= scaleFactors.ValueByGlobalDof(i)
         Next
     End Sub
     Public Sub Solve(ByVal tempFolder As String)

@@ -658,10 +658,10 @@ Friend Class MeshClass
             ElementNodes = Me._element(m)
 
             Dim NotCandidate As Boolean = False
-            For Each dat In DisallowedNodes
+            For Each disallowedNode In DisallowedNodes
                 Dim DisallowedIncluded As Boolean = False
                 For i = 1 To ElementNodes.EType
-                    If ElementNodes.Node(i) = dat Then
+                    If ElementNodes.Node(i) = disallowedNode Then
                         DisallowedIncluded = True
                         Exit For
                     End If
@@ -686,10 +686,10 @@ Friend Class MeshClass
                 'may still be adjacent to it.
                 If elemId <> CandidateElemID OrElse faceId <> CandidateFaceID Then
                     Dim NotAdjacent As Boolean = False
-                    For Each AAnod In DisallowedNodes
+                    For Each disallowedNode In DisallowedNodes
                         Dim ContainsANODs As Boolean = False
                         For a = 1 To ElementNodes.NumFaceNodes(CandidateFaceID)
-                            If ElementNodes.Node(ElementNodes.FaceAnyNode(a, CandidateFaceID)) = AAnod Then
+                            If ElementNodes.Node(ElementNodes.FaceAnyNode(a, CandidateFaceID)) = disallowedNode Then
                                 ContainsANODs = True
                                 Exit For
                             End If
