@@ -63,8 +63,7 @@ Class Mitc4
             Next
         Next
 
-        Dim result As New ElementMatrix(ThisElement.Dofs(), ThisElement.Links, stiffness, Nothing)
-        Return result
+        Return New ElementMatrix(ThisElement.Dofs(), ThisElement.Links, stiffness, Nothing)
     End Function
 
     ''' <summary>
@@ -506,10 +505,7 @@ Class Mitc4
 
         ' Only isotropic materials give a matrix here. Otherwise this is Nothing.
         Dim stressDincl = ElasticityMatrix()
-        Dim result As Double()
-        result = stressDincl.Matrix.TimesVector(shellStress)
-
-        Return result
+        Return stressDincl.Matrix.TimesVector(shellStress)
     End Function
 
     ''' <summary>Integrate strains across element.</summary>
