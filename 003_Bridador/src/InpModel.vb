@@ -416,7 +416,7 @@ Friend Class InpModel
             ' arriving in any order still work: a higher id pads the lower slots, and those real
             ' nodes later overwrite their placeholder coordinates.
             For i = model.NumNodes + 1 To nodeId
-                model.AddNode(1.0633823966279327E+37, 1.0633823966279327E+37, 1.0633823966279327E+37) 'so that the result of next moves to the correct number
+                model.AddNode(NoValue, NoValue, NoValue) 'so that the result of next moves to the correct number
             Next
             model.Mesh.Coordinates(nodeId) = Me(nodeId)              'try to get the same number in the SMA 
         Next
@@ -600,7 +600,7 @@ Friend Class InpModel
             ' This must be the same placeholder value that ToModel writes. Any node still carrying
             ' it in X was only padding and is deleted. A real node whose X is exactly this value
             ' would be deleted too.
-            If model.Mesh.X(nodeId) = 1.0633823966279327E+37 Then nodeList.Add(nodeId)
+            If model.Mesh.X(nodeId) = NoValue Then nodeList.Add(nodeId)
         Next
         MeshTools.DeleteNodes(model, nodeList)
         Dim elemList = New List(Of Integer)
