@@ -176,7 +176,7 @@ Partial Class ModelToInpConverter
                 For Each axis In {X, Y, Z}
                     dloadBlock = Nothing
                     If loadItem.ForcePerMassLoadVector(axis).IsConstantUniform() Then
-                        loadValue = CType(loadItem.ForcePerMassLoadVector(axis).NativeValue(), Double)
+                        loadValue = loadItem.ForcePerMassLoadVector(axis).NativeValue()
                         dloadBlock = New InpBlockDload(InpBlockDload.FaceLoadKeyword.Dload, "")
                     ElseIf Not loadItem.ForcePerMassLoadVector(axis).DependsOnPosition Then
                         ' For a time-only component, the amplitude holds the values and the
@@ -344,7 +344,7 @@ Partial Class ModelToInpConverter
                             ' only the scaling factor.
                             LoadStepBlocks.Add(New InpBlockDsload(amplitudeBlock.Name, nsID, thicknessScalingFactor))
                         Else
-                            Dim loadValue As Double = CType(normPressureLoad.NativeValue(), Double)
+                            Dim loadValue As Double = normPressureLoad.NativeValue()
                             LoadStepBlocks.Add(New InpBlockDsload("", nsID, loadValue * thicknessScalingFactor))
                         End If
                     End If
@@ -434,7 +434,7 @@ Partial Class ModelToInpConverter
                                 LoadStepBlocks.Add(New InpBlockDsload(amplitudeBlock.Name, surfaceLabelN, thicknessScalingFactor / 2))
                                 LoadStepBlocks.Add(New InpBlockDsload(amplitudeBlock.Name, surfaceLabelP, -thicknessScalingFactor / 2))
                             Else
-                                Dim loadValue = CType(bodyForceVector.NativeValue(), Double)
+                                Dim loadValue = bodyForceVector.NativeValue()
                                 LoadStepBlocks.Add(New InpBlockDsload("", surfaceLabelN, loadValue * thicknessScalingFactor / 2))
                                 LoadStepBlocks.Add(New InpBlockDsload("", surfaceLabelP, loadValue * -thicknessScalingFactor / 2))
                             End If
@@ -463,7 +463,7 @@ Partial Class ModelToInpConverter
             End If
             ' A later entry overwrites the earlier one. Any overwrite that changes the type has
             ' already raised the error above.
-            faceAmplitudes(New InpAFace(linePressure.ElementId, linePressure.FaceNo)) = CType(If(dependsOnTime, AmplitudeType.TimeDependent, AmplitudeType.NoAmplitude), AmplitudeType)
+            faceAmplitudes(New InpAFace(linePressure.ElementId, linePressure.FaceNo)) = If(dependsOnTime, AmplitudeType.TimeDependent, AmplitudeType.NoAmplitude)
         Next
     End Sub
 End Class
