@@ -97,8 +97,7 @@ Friend Class spCCXNoExtraContactStep : Inherits SelectionPropertyBase0
     Public Overrides Function EditUI(allowTimeDependence As Boolean, ByVal namedSelections As NamedSelectionCollection, ByVal maxNodeId As Integer, ByVal solver As SolverType, ByVal analysisType As AnalysisTypeType, ic As Boolean) As Boolean
         ' OK adds the item and Cancel leaves the model unchanged. The text lists the conditions
         ' under which the extra *STEP block is written.
-        Dim res = (MsgBox("By default, Bridador creates an extra *STEP block when the model has:" & vbCrLf & "- Nonlinear Static 3D and" & vbCrLf & "- quasi-static and" & vbCrLf & "- contact or elastic bonded contact." & vbCrLf & "This is to ensure that contact stiffness maintains its specified value throughout the time period." & vbCrLf & vbCrLf & "Include this item (" & DefaultNameShared() & ") to disable the extra *STEP block.", MsgBoxStyle.OkCancel, CommonUtilities.Capitalize(DefaultName)) = MsgBoxResult.Ok)
-        Return res
+        Return (MsgBox("By default, Bridador creates an extra *STEP block when the model has:" & vbCrLf & "- Nonlinear Static 3D and" & vbCrLf & "- quasi-static and" & vbCrLf & "- contact or elastic bonded contact." & vbCrLf & "This is to ensure that contact stiffness maintains its specified value throughout the time period." & vbCrLf & vbCrLf & "Include this item (" & DefaultNameShared() & ") to disable the extra *STEP block.", MsgBoxStyle.OkCancel, CommonUtilities.Capitalize(DefaultName)) = MsgBoxResult.Ok)
     End Function
 
     Public Shared Function ValidityAnalysisType(ByVal analysisType As AnalysisTypeType, ByVal solver As SolverType) As Boolean

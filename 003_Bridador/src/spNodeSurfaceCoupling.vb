@@ -889,8 +889,7 @@ Class spNodeSurfaceCoupling
                 VertexList.Add(vp)
             Next
         End If
-        Dim Buffers() As VertexBufferWrapper = {New VertexBufferWrapper(slimDXDevice, PrimitiveType.LineList, VertexList.ToArray, False)}
-        Return Buffers
+        Return {New VertexBufferWrapper(slimDXDevice, PrimitiveType.LineList, VertexList.ToArray, False)}
     End Function
     'This procedure added to make sure all members of a class are implemented.
     Public Overrides Sub UpdateUnitSystem(ByVal system As UnitSystem)

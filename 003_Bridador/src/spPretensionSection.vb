@@ -1101,8 +1101,7 @@ Friend Class spPretensionSection
                     End If
                     positiveNormals.Add(posVec)
                 Next
-                Dim normal As VectorDouble = MedianVector(positiveNormals)
-                Return normal
+                Return MedianVector(positiveNormals)
             Else
                 Return Nothing
             End If
