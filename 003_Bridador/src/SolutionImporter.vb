@@ -343,52 +343,52 @@ Friend Class SolutionImporter
 
                     Dim ipt As Integer = 0
                     Dim plynum As Integer = 0
-                    Dim ptvx As String = animfile.ElementTensor2DNames(tIndex)
-                    Dim strnsn As Integer = 0
-                    If ptvx.StartsWith("Stress (PLY/IPT") Then
+                    Dim tensorName As String = animfile.ElementTensor2DNames(tIndex)
+                    Dim tensorKind As Integer = 0
+                    If tensorName.StartsWith("Stress (PLY/IPT") Then
                         ' The ply name is parsed by dropping the last character and splitting on
                         ' spaces. For example, "Stress (PLY/IPT 3 2)" becomes Stress, (PLY/IPT, 3,
                         ' 2, giving plynum 3 and integration point 2. Any other token count leaves
-                        ' strnsn at 0, so the tensor is written as a generic _xx/_yy/_xy variable.
-                        Dim ptvxs = ptvx.Remove(ptvx.Length - 1).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
-                        If ptvxs.Count = 4 And Not reinterpretations.IsEmpty Then
-                            plynum = CommonUtilities.ValInt(ptvxs(2))
-                            Dim ipnum = CommonUtilities.ValInt(ptvxs(3))
+                        ' tensorKind at 0, so the tensor is written as a generic _xx/_yy/_xy variable.
+                        Dim nameParts = tensorName.Remove(tensorName.Length - 1).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+                        If nameParts.Count = 4 And Not reinterpretations.IsEmpty Then
+                            plynum = CommonUtilities.ValInt(nameParts(2))
+                            Dim ipnum = CommonUtilities.ValInt(nameParts(3))
 
                             ipt = reinterpretations.PlyIdToPlyNum(plynum)
                             ' Only the ply's mid integration point is kept. Every other point sets
-                            ' strnsn 6, which writes nothing for this tensor.
+                            ' tensorKind 6, which writes nothing for this tensor.
                             If ipnum = reinterpretations.PlyIdToMidIntPoint(plynum) Then
                                 'stress in central iplane of ply ipt
-                                strnsn = 4
+                                tensorKind = 4
                             Else
                                 'stress at bottom / top of ply ipt
-                                strnsn = 6
+                                tensorKind = 6
                             End If
                         End If
-                    ElseIf ptvx.StartsWith("Strain (PLY/IPT") Then
-                        Dim ptvxs = ptvx.Remove(ptvx.Length - 1).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
-                        If ptvxs.Count = 4 And Not reinterpretations.IsEmpty Then
-                            plynum = CommonUtilities.ValInt(ptvxs(2))
-                            Dim ipnum = CommonUtilities.ValInt(ptvxs(3))
+                    ElseIf tensorName.StartsWith("Strain (PLY/IPT") Then
+                        Dim nameParts = tensorName.Remove(tensorName.Length - 1).Split({" "c}, StringSplitOptions.RemoveEmptyEntries)
+                        If nameParts.Count = 4 And Not reinterpretations.IsEmpty Then
+                            plynum = CommonUtilities.ValInt(nameParts(2))
+                            Dim ipnum = CommonUtilities.ValInt(nameParts(3))
 
                             ipt = reinterpretations.PlyIdToPlyNum(plynum)
                             If ipnum = reinterpretations.PlyIdToMidIntPoint(plynum) Then
                                 'strain in central iplane of ply ipt
-                                strnsn = 5
+                                tensorKind = 5
                             Else
                                 'strain at bottom / top of ply ipt
-                                strnsn = 6
+                                tensorKind = 6
                             End If
                         End If
                     Else
-                        Select Case ptvx
+                        Select Case tensorName
                             Case "Stress (lower)"
-                                strnsn = 1
+                                tensorKind = 1
                             Case "Stress (membrane)"
-                                strnsn = 2
+                                tensorKind = 2
                             Case "Stress (upper)"
-                                strnsn = 3
+                                tensorKind = 3
                             Case Else
                                 'all other arbitary 2d variables
                         End Select
@@ -398,7 +398,7 @@ Friend Class SolutionImporter
                     ' lower/membrane/upper, goes to the generic _xx/_yy/_xy variables. In that
                     ' case the layer buffer gets only transverse shears and is never written.
                     If reinterpretations.IsEmpty Then
-                        strnsn = 0
+                        tensorKind = 0
                     End If
 
                     'composite main body
@@ -407,7 +407,7 @@ Friend Class SolutionImporter
                         ' Only the in-plane XX, YY and XY components come from the 2D tensor. The
                         ' other three components are zero.
                         Dim st As Vector6 = Vector6.From1BasedArray(0, animfile.ElementTensor2DValues(tIndex, i).XX, animfile.ElementTensor2DValues(tIndex, i).YY, 0, animfile.ElementTensor2DValues(tIndex, i).XY, 0, 0)
-                        Select Case strnsn
+                        Select Case tensorKind
                             Case 6
                                 'already dealt with
                             Case 1
@@ -478,7 +478,7 @@ Friend Class SolutionImporter
                                 ElementValue(model, time, v2, id, st.YY)
                                 ElementValue(model, time, v3, id, st.XY)
                             Case Else
-                                ' strnsn is only ever set to 0 through 6 above, so this branch is
+                                ' tensorKind is only ever set to 0 through 6 above, so this branch is
                                 ' not reached from this method.
                                 Throw New Exception("E998162") 'should never happen
                         End Select

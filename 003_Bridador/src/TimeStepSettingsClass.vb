@@ -118,14 +118,14 @@ Class TimeStepSettingsClass
             ' or older, a nonzero "timepointsend" shorter than the time period replaces the time
             ' period, with a warning, when regular output applies with solver CCX.
             If fileFormatVersion <= 27 Then
-                Dim rtpewu As New ValueWithUnit(QuantityType.Time)
-                rtpewu.FromLimlFileString(xpiter.Current.GetAttribute("timepointsend", ""))
-                If Not rtpewu.UserValue = 0 AndAlso rtpewu.NativeValue < TimePeriod AndAlso
+                Dim timePointsEnd As New ValueWithUnit(QuantityType.Time)
+                timePointsEnd.FromLimlFileString(xpiter.Current.GetAttribute("timepointsend", ""))
+                If Not timePointsEnd.UserValue = 0 AndAlso timePointsEnd.NativeValue < TimePeriod AndAlso
                     solver = SolverType.CCX AndAlso
                     GlobalPropertyValidity.Useful(PropID.RegularTimePoints, analysisType, solver) AndAlso
                     OutputTimes = OutputTimesType.Regular Then
                     FileReadError("End time for 'Regular time points' is no longer available. Time period will be changed from " & _
-                                      TimePeriodWithUnit.ToString() & " to the value of End time, " & rtpewu.ToString() & " which will omit the final time step.")
+                                      TimePeriodWithUnit.ToString() & " to the value of End time, " & timePointsEnd.ToString() & " which will omit the final time step.")
                     TimePeriodWithUnit.FromLimlFileString(xpiter.Current.GetAttribute("timepointsend", ""))
                 End If
             End If
