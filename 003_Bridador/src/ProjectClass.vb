@@ -218,9 +218,9 @@ Friend Class ProjectClass
             ScaleLengthUnits(ModelerModel, fileUnitSystem)
 
         ElseIf FileName.ToUpper.EndsWith(".XYZ") Then
-            Dim eeM As ModelData = CreateNewModel()
-            ModelData.ReadXYZFile(FileName, eeM)
-            ModelerModel = eeM
+            Dim xyzModel As ModelData = CreateNewModel()
+            ModelData.ReadXYZFile(FileName, xyzModel)
+            ModelerModel = xyzModel
             ScaleLengthUnits(ModelerModel, fileUnitSystem)
 
         ElseIf FileName.ToUpper.EndsWith(".STEP") Or FileName.ToUpper.EndsWith(".STP") Or

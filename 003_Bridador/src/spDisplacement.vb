@@ -306,9 +306,9 @@ Friend Class spDisplacement
         Next
         ' With a constant direction, one rotation is computed up front and shared by every
         ' arrow. Otherwise each node gets its own rotation in the loop below.
-        Dim didone As Boolean = Not Me.VectorValue.DependsOnPosition
+        Dim isConstantDirection As Boolean = Not Me.VectorValue.DependsOnPosition
         Dim rotationMatrix As SlimDX.Matrix
-        If didone Then
+        If isConstantDirection Then
             'Do the precalculations here.
             Dim direction As VectorDouble = Me.VectorValue.NativeTimeless()
             rotationMatrix = SlimDXCommon.RotationMatrix(-1 * direction.ToVector3)
@@ -332,7 +332,7 @@ Friend Class spDisplacement
                 'Copy the base shape to the positions in the vertex buffer.
                 Array.Copy(initialCoordinates, 0, c, arrayIndex, initialNumEntities)
                 arrayIndex += initialNumEntities
-                If Not didone Then
+                If Not isConstantDirection Then
                     Dim direction = DirectionAtNode(model.Mesh, nodeId)
                     rotationMatrix = SlimDXCommon.RotationMatrix(-1 * direction.ToVector3)
                     ' The rotation is applied while the arrow still sits at the origin.

@@ -53,11 +53,11 @@ Friend Class spGravity
 
             ' This is the force per unit volume, acceleration times density. For example,
             ' density 7850 with grav (0, -9.81, 0) gives (0, -77008.5, 0).
-            Dim gloz = grav.Times(m.Prop(MaterialProp.FirstDensity))
+            Dim forcePerVolume = grav.Times(m.Prop(MaterialProp.FirstDensity))
             If elem.IsLine() And Not m.IsSpring6DofSpringDamperGap Then
                 ' Line elements other than springs, dampers and gaps get a force per length,
                 ' which is the volume force scaled by the material's BeamDensity property.
-                Dim gforce = gloz.Times(m.CalcProp(MaterialProp.BeamDensity, False))
+                Dim gforce = forcePerVolume.Times(m.CalcProp(MaterialProp.BeamDensity, False))
                 ' The offset is added to the deformed coordinates before the line integral.
                 ' poses is indexed by element number, so it needs an entry at every index up
                 ' to NumElements.
@@ -67,19 +67,19 @@ Friend Class spGravity
                 ' In 2D models only flat elements are loaded. Other elements get no body force
                 ' from this loop.
                 If elem.IsFlat Then
-                    directComponentsSolid = ElementMatrices.LoadVectorUniformBodyForceMembrane(elem, gloz.X, gloz.Y, m.CalcProp(MaterialProp.Thickness, False), False)
+                    directComponentsSolid = ElementMatrices.LoadVectorUniformBodyForceMembrane(elem, forcePerVolume.X, forcePerVolume.Y, m.CalcProp(MaterialProp.Thickness, False), False)
                 End If
             ElseIf model.IsAxisymmetric() Then
                 ' Axisymmetric elements take only the Y component, and the radial X component
                 ' is passed as zero.
-                directComponentsSolid = ElementMatrices.LoadVectorUniformBodyForceMembrane(elem, 0.0, gloz.Y, 0.0, True)
+                directComponentsSolid = ElementMatrices.LoadVectorUniformBodyForceMembrane(elem, 0.0, forcePerVolume.Y, 0.0, True)
             ElseIf elem.IsVolume Then
                 ' Volume elements get the acceleration and density separately rather than
-                ' gloz. Column 1 of the integrated result is the load vector.
+                ' forcePerVolume. Column 1 of the integrated result is the load vector.
                 directComponentsSolid = elem.IntegrateMatrix(New IntegrandGravity(elem, eq, m.Prop(MaterialProp.FirstDensity), grav), False, eq, False).Column(1)
             ElseIf elem.IsFlat() Then
                 Using cs = CurvedShell.Create(elem, poses(ee), Nothing)
-                    ' Shells in 3D receive the raw acceleration, not gloz. The shell object is
+                    ' Shells in 3D receive the raw acceleration, not forcePerVolume. The shell object is
                     ' disposed once its 6-DOF load vector is built.
                     offsetLoads6DofElement = cs.BodyForceLoadVector(Nothing, Function(position As VectorDouble) grav)
                 End Using
