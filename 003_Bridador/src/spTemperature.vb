@@ -1,4 +1,3 @@
-Imports TxtWriter = System.Xml.XmlWriter
 Imports XPath = System.Xml.XPath
 Imports System.Windows.Forms
 Imports SlimDX
@@ -75,7 +74,7 @@ Class spTemperature
         Return New spTemperature(Nothing, 0, Nothing) With {.ViewChanges = ViewChanges, ._StartTime = _StartTime.DeepCopy, ._EndTime = _EndTime.DeepCopy, .ScalarValue = ScalarValue.DeepCopy, ._UseInterval = _UseInterval}
     End Function
 
-    Public Overrides Sub WriteLimlFile(Writer As TxtWriter)
+    Public Overrides Sub WriteLimlFile(Writer As System.Xml.XmlWriter)
         Writer.WriteStartElement(TypeName)
         Writer.WriteAttributeString("selection", "", NsName)
         ' Interval is written only when on. The times themselves are expected to go out with the

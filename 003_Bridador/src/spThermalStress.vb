@@ -1,4 +1,3 @@
-Imports TxtWriter = System.Xml.XmlWriter
 Imports XPath = System.Xml.XPath
 
 ''' <summary>
@@ -116,7 +115,7 @@ Class spThermalStress
         Return tn
     End Function
 
-    Public Overrides Sub WriteLimlFile(Writer As TxtWriter)
+    Public Overrides Sub WriteLimlFile(Writer As System.Xml.XmlWriter)
         Writer.WriteStartElement(TypeName)
         WriteLimlFileCommon(Writer)
         Writer.WriteEndElement()
