@@ -1,5 +1,4 @@
 Imports Bridador.Common
-Imports INT = System.Int32
 
 Class spCentrifugal
     Inherits SelectionPropertyBase0
@@ -41,7 +40,7 @@ Class spCentrifugal
     ''' is added to stiffness. For Buckling3D it is negated and passed through the mass slot. Other
     ''' analysis types get nothing.
     ''' </summary>
-    Public Sub AddSpinSofteningMatrixPointMass(ByVal model As ModelData, ByVal matrices As ILoadable, ByVal numNodes As INT, ByVal poses As List(Of ElementPose))
+    Public Sub AddSpinSofteningMatrixPointMass(ByVal model As ModelData, ByVal matrices As ILoadable, ByVal numNodes As Integer, ByVal poses As List(Of ElementPose))
         Dim mass = New LoadableVector(New GeneralDofKnower(numNodes, PointLoad.PointLoadType.DisplX), model.IsAxisymmetric(), True)
         model.SelectionProperties.ApplyMatrices(model, Nothing, mass, Nothing, poses)
         Dim m As ElementMatrix
@@ -103,7 +102,7 @@ Class spCentrifugal
         ' VB applies ^ before unary minus, so w is -(|ω|^2); for 10 rad/s w = -100. Mass terms
         ' turned into spin softening are scaled by -ω².
         Dim w = -AngularVelocity.NativeTimeless.Magnitude() ^ 2
-        Dim innerIndexMin As INT
+        Dim innerIndexMin As Integer
         For i = 1 To spinSofteningMatrix.NumberOfNodes
             If spinSofteningMatrix.EnforcingSymmetry Then
                 innerIndexMin = i
@@ -318,7 +317,7 @@ Class spCentrifugal
         Dim ReferenceCoordinates = thisElement.GetAllCoordinatesNonDeformed(Nothing)
         Dim inverseJacobianMatrix As LittleMatrix
 
-        For GaussPoint As INT = 1 To thisElement.IntegrationPoints(False, False).NumPoints
+        For GaussPoint As Integer = 1 To thisElement.IntegrationPoints(False, False).NumPoints
 
             its = thisElement.IntegrationPoints(False, False).R(GaussPoint)
             Etas = thisElement.IntegrationPoints(False, False).S(GaussPoint)
@@ -366,7 +365,7 @@ Class spCentrifugal
                 accelerationY = material.Prop(MaterialProp.FirstDensity) * angularSpeed ^ 2 * accelerationY
             End If
             factor = thisElement.IntegrationPoints(False, False).Weight(GaussPoint)
-            For i As INT = 1 To thisElement.Etype
+            For i As Integer = 1 To thisElement.Etype
 
                 ' Only the first two of each node's three entries are filled. The Z entry stays
                 ' zero.
@@ -377,7 +376,7 @@ Class spCentrifugal
         ' Scales by 2π to cover the full circumference. A per-radian entry of 1.5 becomes about
         ' 9.42.
         If isAxi Then
-            For i As INT = 1 To thisElement.Etype
+            For i As Integer = 1 To thisElement.Etype
                 loadVector((i - 1) * 3 + 1) *= 2 * Math.PI
                 loadVector((i - 1) * 3 + 2) *= 2 * Math.PI
             Next
