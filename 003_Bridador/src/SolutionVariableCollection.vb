@@ -2554,12 +2554,12 @@ Friend Class SolutionVariableCollection
         ' missing, state 2 means corners 2 and 3 were.
         edgeState = 0
         If lineEdge Then
-            If tempArray(1) = CSng(NoValue) AndAlso tempArray(4) = CSng(NoValue) Then
+            If tempArray(1) = NoValue AndAlso tempArray(4) = NoValue Then
                 tempArray(1) = tempArray(2)
                 tempArray(4) = tempArray(3)
                 edgeState = 1
             End If
-            If tempArray(2) = CSng(NoValue) AndAlso tempArray(3) = CSng(NoValue) Then
+            If tempArray(2) = NoValue AndAlso tempArray(3) = NoValue Then
                 tempArray(2) = tempArray(1)
                 tempArray(3) = tempArray(4)
                 edgeState = 2
@@ -2567,9 +2567,9 @@ Friend Class SolutionVariableCollection
         End If
 
         ' This check runs after the beam fill-in above, so only values still missing force state
-        ' 3. tempArray holds Singles, which is why NoValue is compared in its CSng form.
+        ' 3. tempArray holds Singles, the same type as NoValue.
         For Face As Integer = 1 To FaceShape
-            If tempArray(Face) = CSng(NoValue) Then
+            If tempArray(Face) = NoValue Then
                 'If there is no value for any of the nodes in this face, draw the face in the no-value color
                 edgeState = 3
             Else
