@@ -51,7 +51,7 @@ Public Class NodeContactState
 			Return CInt(value.Value)
 		End If
 		' Nodes with no recorded state get this fixed value instead of 0 or 1.
-		Return 1.0633823966279327E+37
+		Return NoValue
 	End Function
 
 	Public Function NodeIds() As List(Of Integer)

@@ -56,7 +56,7 @@ Class NodeFieldVariable
                     Return ValuesSingle(nodeID)
                 End If
             Else
-                Return 1.0633823966279327E+37
+                Return NoValue
             End If
         End Get
         Set(value As Double)
@@ -90,7 +90,7 @@ Class NodeFieldVariable
                 Dim olduBound As Integer = UBound(ValuesDouble)
                 ReDim Preserve ValuesDouble((fitNodeId + 10) * 2)
                 For i As Integer = olduBound + 1 To UBound(ValuesDouble)
-                    ValuesDouble(i) = 1.0633823966279327E+37
+                    ValuesDouble(i) = NoValue
                 Next
             End If
         Else

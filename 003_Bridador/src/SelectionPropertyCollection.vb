@@ -1015,9 +1015,9 @@ Friend Class SelectionPropertyCollection
             statusLine = "A new " & typeName & " object has been created with the active solution's " & FieldMacroCommon.DisplayNameStatic (solutionVariable) & "."
         End If
         For nodeId = 1 To solutionModel.NumNodes
-            ' Nodes holding 1.0633823966279327E+37 in the solution are skipped and keep their
+            ' Nodes holding NoValue in the solution are skipped and keep their
             ' previous value in the load.
-            If solutionModel.FieldVariableGroup.ActiveFieldVariables.NodeValue(solutionVariable, nodeId) <> 1.0633823966279327E+37 Then
+            If solutionModel.FieldVariableGroup.ActiveFieldVariables.NodeValue(solutionVariable, nodeId) <> NoValue Then
                 Dim valueBase As Double = CommonUtilities.ValDbl(solutionModel.FieldVariableGroup.ActiveFieldVariables.NodeValue(solutionVariable, nodeId).ToString)
                 DirectCast(existingLoad, SelectionPropertyNodeValuesBase).NativeValue(nodeId) = valueBase
             End If

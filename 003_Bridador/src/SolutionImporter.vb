@@ -440,10 +440,10 @@ Friend Class SolutionImporter
                                         ElementValue(model, time, FieldVariableNames.PlyVariable(FieldVariableType.StressVV, ipt, 0), id, newStress.VV)
                                         ElementValue(model, time, FieldVariableNames.PlyVariable(FieldVariableType.StressUV, ipt, 0), id, newStress.UV)
                                     End If
-                                    ' Results whose UU equals exactly 1.0633823966279327E+37 are
+                                    ' Results whose UU equals exactly NoValue are
                                     ' not turned to ply axes. In this stress case, UU/VV/UV are
                                     ' still written above.
-                                    If Not excludeMacros.Contains(FieldVariableType.Stress11) AndAlso newStress.UU <> 1.0633823966279327E+37 Then
+                                    If Not excludeMacros.Contains(FieldVariableType.Stress11) AndAlso newStress.UU <> NoValue Then
                                         'turn to ply axes
                                         Dim plyRotation = LittleMatrix.RotationMatrixAxisAngle(VectorDouble.UnitAxis(AxisType.Z), model.Element(id).MaterialNeverNone.PlyAnglePlyOrNot(ipt))
                                         Dim plyStrain = newStress.Transform(plyRotation, 1, True)
@@ -458,7 +458,7 @@ Friend Class SolutionImporter
                                     Dim newStrain = reinterpretations.TransformShellVector6ToMaterial(id, st, False)
                                     ' For strain, a UU equal to the same sentinel value writes
                                     ' nothing at all for this element and ply.
-                                    If newStrain.UU <> 1.0633823966279327E+37 Then
+                                    If newStrain.UU <> NoValue Then
                                         'turn to ply axes
                                         Dim plyRotation = LittleMatrix.RotationMatrixAxisAngle(VectorDouble.UnitAxis(AxisType.Z), model.Element(id).MaterialNeverNone.PlyAnglePlyOrNot(ipt))
                                         Dim plyStrain = newStrain.Transform(plyRotation, 1, True)

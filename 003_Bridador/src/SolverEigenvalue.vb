@@ -225,7 +225,7 @@ Module SolverEigenvalue
                             For node = 1 To nodesPerSegment
                                 ' Nodes whose X value equals this constant are skipped and left
                                 ' unset.
-                                If equations.EigenVectorReal(node, PointLoad.PointLoadType.DisplX, modeNumber) <> 1.0633823966279327E+37 Then
+                                If equations.EigenVectorReal(node, PointLoad.PointLoadType.DisplX, modeNumber) <> NoValue Then
                                     GenerateDisplacementForOtherSegment(model, segment, psi, equations, node, node, modeNumber, segment1Eigenvector, cyclicCoupledDofs)
                                 End If
                             Next
@@ -516,7 +516,7 @@ Module SolverEigenvalue
                 masterNode = nodesPerSegment * (masterSegment - 1) + model.CyclicMasterSlavePair(0, masterIndex)
                 slaveNode = nodesPerSegment * (slaveSegment - 1) + model.CyclicMasterSlavePair(1, masterIndex)
                 For Each fv As FieldVariableType In vec
-                    If model.Modes(modeNo, fv, masterNode) <> 1.0633823966279327E+37 Then
+                    If model.Modes(modeNo, fv, masterNode) <> NoValue Then
                         model.Modes(modeNo, fv, slaveNode) = model.Modes(modeNo, fv, masterNode)
                     End If
                 Next

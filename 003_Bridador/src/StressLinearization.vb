@@ -119,9 +119,9 @@ Friend Class StressLinearization
                             ' This value marks missing data throughout the class. Leaving the loop
                             ' keeps the marker unchanged instead of adding shape-function terms to
                             ' it, so AddPoint can still recognise it and set Invalid.
-                            If StressAtNode = 1.0633823966279327E+37 Then
+                            If StressAtNode = NoValue Then
                                 ErrorMessage = "Stress data is missing from element " & CStr(elem) & "."
-                                stress = 1.0633823966279327E+37
+                                stress = NoValue
                                 Exit For
                             End If
                             stress += StressAtNode * ShapeFunctions(i)
@@ -138,8 +138,8 @@ Friend Class StressLinearization
                     ErrorMessage = "Part of the line has no elements on it."
                     ' The marker point is still added so that there are always MaxPoint + 1
                     ' samples with even spacing, as DistanceFromCenter assumes.
-                    AddPoint(1.0633823966279327E+37, 1.0633823966279327E+37, 1.0633823966279327E+37,
-                        1.0633823966279327E+37, 1.0633823966279327E+37, 1.0633823966279327E+37)
+                    AddPoint(NoValue, NoValue, NoValue,
+                        NoValue, NoValue, NoValue)
                 End If
 
             Next
@@ -320,7 +320,7 @@ Friend Class StressLinearization
 
         For Each StressComponent As FieldVariableType In FieldMacroCommon.StressTensorComponents
             ' Any component carrying the missing-data marker invalidates the whole linearization.
-            If dummy(StressComponent, 1) = 1.0633823966279327E+37 Then
+            If dummy(StressComponent, 1) = NoValue Then
                 Invalid = True
             End If
         Next

@@ -238,7 +238,7 @@ Friend Class TableData
                 If row <= Me._NumberOfRows Then
                     If Me.IsString Then
                         Return StringData(row)
-                    ElseIf Me.DoubleData(row) = 1.0633823966279327E+37 Then
+                    ElseIf Me.DoubleData(row) = NoValue Then
                         Return "n/a"
                     Else
                         Return Me.DoubleData(row).ToString(CommonCode.SolutionNumberFormat(Me.DoublePrecision), culture)
@@ -299,7 +299,7 @@ Friend Class TableData
                         ' Rows skipped over are padded with the same sentinel that ValueString
                         ' reports as "n/a". Writing only row 3 of an empty column leaves rows
                         ' 1 and 2 showing "n/a" and NumberOfRows at 3.
-                        Me.DoubleData.Add(1.0633823966279327E+37)
+                        Me.DoubleData.Add(NoValue)
                     End If
                 Next
                 Me._NumberOfRows = row

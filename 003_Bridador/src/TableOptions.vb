@@ -247,7 +247,7 @@ Friend Class TableOptions
         If EndTime <> 0 Then
             ' The sentinel end time is written as an empty timeto element, which ReadLimlFile
             ' turns back into the same sentinel.
-            If EndTime = 1.0633823966279327E+37 Then
+            If EndTime = NoValue Then
                 Writer.WriteElementString("timeto", "")
             Else
                 Writer.WriteElementString("timeto", EndTime)
@@ -316,7 +316,7 @@ Friend Class TableOptions
                         StartTime = ValDbl(xpiter.Current.Value)
                     Case "timeto"
                         If xpiter.Current.Value = "" Then
-                            EndTime = 1.0633823966279327E+37
+                            EndTime = NoValue
                         Else
                             EndTime = ValDbl(xpiter.Current.Value)
                         End If

@@ -157,7 +157,7 @@ Class UIStateClass
             StatusBarMouseInfo &= "      " & fieldMacro.ActiveCombinedNameSubNameForDisplay(fieldVariables) & ": "
             ' The comparison is exact: only a node value equal to this constant is shown as n/a,
             ' and any other value is converted and formatted.
-            If value = 1.0633823966279327E+37 Then
+            If value = NoValue Then
                 StatusBarMouseInfo &= "n/a"
             Else
                 StatusBarMouseInfo &= unit.MakeString(unit.ConvertToUser(value), format)

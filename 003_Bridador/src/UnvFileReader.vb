@@ -28,7 +28,7 @@ Friend Class UnvFileReader
       For i = 0 To nodesDataSet.Content.Length \ 2 - 1
         Dim nodeId As Integer = ValInt(nodesDataSet.Content(i * 2).Substring(0, 10))
         For j As Integer = model.NumNodes + 1 To nodeId
-          model.AddNode(1.0633823966279327E+37, 1.0633823966279327E+37, 1.0633823966279327E+37)
+          model.AddNode(NoValue, NoValue, NoValue)
         Next
         model.Mesh.X(nodeId) = ParseFortranDouble(nodesDataSet.Content(i * 2 + 1).Substring(0, 25))
         model.Mesh.Y(nodeId) = ParseFortranDouble(nodesDataSet.Content(i * 2 + 1).Substring(25, 25))
