@@ -309,23 +309,23 @@ Friend Class StressLinearization
     Public Sub AddPoint(stressXX As Double, stressYY As Double, stressZZ As Double,
                             stressXY As Double, stressYZ As Double, stressZX As Double)
 
-        Dim dummy As New FieldVariablesAtPoints(1)
+        Dim pointStresses As New FieldVariablesAtPoints(1)
 
-        dummy(FieldVariableType.StressXX, 1) = stressXX
-        dummy(FieldVariableType.StressYY, 1) = stressYY
-        dummy(FieldVariableType.StressZZ, 1) = stressZZ
-        dummy(FieldVariableType.StressXY, 1) = stressXY
-        dummy(FieldVariableType.StressYZ, 1) = stressYZ
-        dummy(FieldVariableType.StressZX, 1) = stressZX
+        pointStresses(FieldVariableType.StressXX, 1) = stressXX
+        pointStresses(FieldVariableType.StressYY, 1) = stressYY
+        pointStresses(FieldVariableType.StressZZ, 1) = stressZZ
+        pointStresses(FieldVariableType.StressXY, 1) = stressXY
+        pointStresses(FieldVariableType.StressYZ, 1) = stressYZ
+        pointStresses(FieldVariableType.StressZX, 1) = stressZX
 
         For Each StressComponent As FieldVariableType In FieldMacroCommon.StressTensorComponents
             ' Any component carrying the missing-data marker invalidates the whole linearization.
-            If dummy(StressComponent, 1) = NoValue Then
+            If pointStresses(StressComponent, 1) = NoValue Then
                 Invalid = True
             End If
         Next
 
-        InputData.Add(dummy)
+        InputData.Add(pointStresses)
 
     End Sub
 

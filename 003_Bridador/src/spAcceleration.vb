@@ -150,9 +150,9 @@ Friend Class spAcceleration
     End Sub
 
     Public Overrides Function ComponentsByName() As LoadComponentsByName
-        Dim junk As New LoadComponentsByName
-        junk.AddScalar(ScalarValue, QuantityType.Acceleration, "value")
-        Return junk
+        Dim lcbn As New LoadComponentsByName
+        lcbn.AddScalar(ScalarValue, QuantityType.Acceleration, "value")
+        Return lcbn
     End Function
 
 
