@@ -1475,15 +1475,15 @@ Class NastranWriter
             ElseIf TypeOf item Is spForce Or TypeOf item Is spMoment Or TypeOf item Is spPressure Or TypeOf item Is spLinePressure Or TypeOf item Is spHydrostaticPressure Or TypeOf item Is spTraction Then
                 BulkdDataText2.AppendLine(FieldGuide)
                 TitleComment(item.DisplayName)
-                Dim pig As New LoadableTimeVector(1, Nothing) 'Pig is both forces and moms
+                Dim nodalLoads As New LoadableTimeVector(1, Nothing) 'Holds both forces and moments
                 ' Loads are resolved to nodal forces and moments at time index 0. Zero vectors are
                 ' skipped, so nodes with only moments produce no FORCE entry.
-                item.ApplyLoads(Model, pig, Nothing, Nothing, Poses)
+                item.ApplyLoads(Model, nodalLoads, Nothing, Nothing, Poses)
 
-                For Each node In pig.Nodes
-                    Dim force As New VectorDouble(pig(New NodeAndDof(node, PointLoad.PointLoadType.ForceX), 0),
-                                                  pig(New NodeAndDof(node, PointLoad.PointLoadType.ForceY), 0),
-                                                  pig(New NodeAndDof(node, PointLoad.PointLoadType.ForceZ), 0))
+                For Each node In nodalLoads.Nodes
+                    Dim force As New VectorDouble(nodalLoads(New NodeAndDof(node, PointLoad.PointLoadType.ForceX), 0),
+                                                  nodalLoads(New NodeAndDof(node, PointLoad.PointLoadType.ForceY), 0),
+                                                  nodalLoads(New NodeAndDof(node, PointLoad.PointLoadType.ForceZ), 0))
 
                     If Not force.IsZero Then
                         SIDOtherLoads = 2
@@ -1498,9 +1498,9 @@ Class NastranWriter
                         AddEntry(entry)
                     End If
 
-                    Dim mom As New VectorDouble(pig(New NodeAndDof(node, PointLoad.PointLoadType.MomX), 0),
-                                                pig(New NodeAndDof(node, PointLoad.PointLoadType.MomY), 0),
-                                                pig(New NodeAndDof(node, PointLoad.PointLoadType.MomZ), 0))
+                    Dim mom As New VectorDouble(nodalLoads(New NodeAndDof(node, PointLoad.PointLoadType.MomX), 0),
+                                                nodalLoads(New NodeAndDof(node, PointLoad.PointLoadType.MomY), 0),
+                                                nodalLoads(New NodeAndDof(node, PointLoad.PointLoadType.MomZ), 0))
 
                     If Not mom.IsZero Then
                         SIDOtherLoads = 2
