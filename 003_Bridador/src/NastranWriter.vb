@@ -997,10 +997,10 @@ Class NastranWriter
                             Dim w3 = (wn.Cross(NormalVector)).Cross(wn).NormalizedReally
 
                             'extract the local bdf axes at node isn
-                            Dim bassin = cs.CovariantBasis(s, r, 0)
+                            Dim basis = cs.CovariantBasis(s, r, 0)
 
-                            Dim ustar1 As VectorDouble = bassin(1).Normalized
-                            Dim ustar2 As VectorDouble = bassin(2).Normalized
+                            Dim ustar1 As VectorDouble = basis(1).Normalized
+                            Dim ustar2 As VectorDouble = basis(2).Normalized
 
                             'average
                             Dim ustar = (ustar1.Plus(ustar2)).Normalized
