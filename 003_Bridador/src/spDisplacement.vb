@@ -224,7 +224,7 @@ Friend Class spDisplacement
             If model.Solver = SolverType.Radioss AndAlso model.AnalysisType = AnalysisTypeType.NonlinearDynResp3D AndAlso ScalarValue.NativeValueAtTime(0) <> 0 Then
                 node.ReportError("Displacement is not zero at time = 0. The initial condition for displacement will be zero regardless.", ErrorSeverity.Warning)
             End If
-            Bug32Check(node, Me.NamedSelection, Me.ScalarValue, model)
+            CheckCcxBeamDisplacement(node, Me.NamedSelection, Me.ScalarValue, model)
         End If
         If Me.ManagerNodeExpanded Then node.Expand()
         ' The Manager flag is cleared once the node is rebuilt. EditUI and ChangeUnits set it
@@ -233,7 +233,7 @@ Friend Class spDisplacement
         Return node
     End Function
 
-    Public Shared Sub Bug32Check(ByVal treeNode As ManagerCustomTreeNode, ByVal namedSelection As INamedSelection, ByVal displacement As LoadScalar, ByVal model As ModelData)
+    Public Shared Sub CheckCcxBeamDisplacement(ByVal treeNode As ManagerCustomTreeNode, ByVal namedSelection As INamedSelection, ByVal displacement As LoadScalar, ByVal model As ModelData)
         ' The check applies only to CCX with a non-default distance and an existing selection.
         If model.Solver = SolverType.CCX AndAlso Not displacement.Component.IsDefault AndAlso namedSelection IsNot Nothing Then
             Dim warn = False

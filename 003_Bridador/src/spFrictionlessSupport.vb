@@ -157,7 +157,7 @@ Inherits SelectionPropertyBaseWithNamedSelection
          '************************************** Check for old, invalid load components
          SelectionPropertyHelper.NonRampedErrorCheck(ReturnNode, model, Me.Displacement.Component, Me.FromV4or5, False)
 
-			spDisplacement.Bug32Check(ReturnNode, Me.NamedSelection, Me.Displacement, model)
+			spDisplacement.CheckCcxBeamDisplacement(ReturnNode, Me.NamedSelection, Me.Displacement, model)
 
          spMoment.NonAxisAlignedBeamBCBugCheck(model.NamedSelections.NodesInSelection(model, True, Me.NamedSelection), model, ReturnNode)
       End If
