@@ -45,7 +45,7 @@ Friend Class MaterialMatrixOutput
             For j As Integer = 1 To 3
                 ' Dividing by the vacuum permittivity, 8.854187817620389E-12 F/m, gives relative
                 ' values; e.g. 7.97E-11 / 8.854E-12 ≈ 9.0.
-                s += TableString(material.PermittivityMatrix3D()(i, j) / 8.854187817620389E-12)
+                s += TableString(material.PermittivityMatrix3D()(i, j) / PermittivityOfFreeSpaceSI)
             Next j
             strs.Add(s)
         Next i

@@ -535,7 +535,7 @@ Partial Class MaterialProperties
       ' The entries are relative permittivities, which is why PropQuantity lists them as
       ' dimensionless. Multiplying by the electric constant in farads per metre gives absolute
       ' permittivity, so an entered 4 becomes about 3.54E-11.
-      PermittivityMatrix = PermittivityMatrix.Times(8.854187817620389E-12)
+      PermittivityMatrix = PermittivityMatrix.Times(PermittivityOfFreeSpaceSI)
 
       'Correct the permittivity to account for stress:
       If Prop(MaterialProp.PermittivityConstantStress) <> 0 Then

@@ -353,18 +353,18 @@ Friend Class MaterialWrapper
         ' CalcPermittivity2DY behaves the same.
         Select Case EMType
             Case MaterialTypeType.IsotropicEM
-                Return Prop(MaterialProp.FirstEM) * 8.854187817620389E-12
+                Return Prop(MaterialProp.FirstEM) * PermittivityOfFreeSpaceSI
             Case MaterialTypeType.OrthotropicEM
-                Return Prop(MaterialProp.Permittivity11_U) * 8.854187817620389E-12
+                Return Prop(MaterialProp.Permittivity11_U) * PermittivityOfFreeSpaceSI
         End Select
     End Function
 
     Public Function CalcPermittivity2DY() As Double
         Select Case EMType
             Case MaterialTypeType.IsotropicEM
-                Return Prop(MaterialProp.FirstEM) * 8.854187817620389E-12
+                Return Prop(MaterialProp.FirstEM) * PermittivityOfFreeSpaceSI
             Case MaterialTypeType.OrthotropicEM
-                Return Prop(MaterialProp.Permittivity22_V) * 8.854187817620389E-12
+                Return Prop(MaterialProp.Permittivity22_V) * PermittivityOfFreeSpaceSI
         End Select
     End Function
 
