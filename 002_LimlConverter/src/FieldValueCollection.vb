@@ -130,7 +130,7 @@ Friend Class FieldValueCollection
                         ' becomes 26.85. This must stay the inverse of the +273.15 in
                         ' ReadLimlFile. Element values are never converted on either side.
                         If convertTemperatures And itemtype = FieldValueType.Temperature Then
-                            Writer.WriteAttributeString(FieldValueShortName(itemtype), Items(itemtype)(nodeId) - 273.15)
+                            Writer.WriteAttributeString(FieldValueShortName(itemtype), Items(itemtype)(nodeId) - CelsiusOffset)
                         Else
                             Writer.WriteAttributeString(FieldValueShortName(itemtype), Items(itemtype)(nodeId))
                         End If
@@ -187,7 +187,7 @@ Friend Class FieldValueCollection
                         If ftype > 0 Then
                             Dim value As Double = ValDbl(xpiter.Current.Value)
                             If convertTemperatures And ftype = FieldValueType.Temperature Then
-                                value += 273.15
+                                value += CelsiusOffset
                             End If
                             If swapVelXY And ftype = FieldValueType.VorticityZ Then
                                 value = -value

@@ -39,7 +39,7 @@ Friend Class InitialConditionsCollection
                                 Temp = CommonUtilities.ValDbl(xpiter.Current.GetAttribute("value", ""))
                                 If convertTemperatures Then
                                     ' Adds 273.15, so a stored 20 becomes 293.15.
-                                    Temp = Temp + 273.15
+                                    Temp = Temp + CelsiusOffset
                                 End If
                                 NodeTemperatures.NativeValue(NodeID) = Temp
                                 'store that we've read in the node
@@ -70,7 +70,7 @@ Friend Class InitialConditionsCollection
                             newSelection(IDX) = True
                         End If
                     Next
-                    SelectionProperties.Add(New spTemperature(273.15, newSelection))
+                    SelectionProperties.Add(New spTemperature(CelsiusOffset, newSelection))
                 End If
             End If
         End If

@@ -569,7 +569,7 @@ Friend Class spConvection
                 If convertTemperatures Then
                     ' This subtracts the kelvin-to-Celsius offset, so a native 300 is written
                     ' as 26.85. The coefficient below is written unconverted.
-                    Writer.WriteAttributeString("ambienttemp", "", CStr(AmbientTemperature.NativeValueTimeless - 273.15))
+                    Writer.WriteAttributeString("ambienttemp", "", CStr(AmbientTemperature.NativeValueTimeless - CelsiusOffset))
                 Else
                     Writer.WriteAttributeString("ambienttemp", "", CStr(AmbientTemperature.NativeValueTimeless))
                 End If

@@ -100,7 +100,7 @@ Friend Class NodePropertyCollection
                     Else
                         plTypeName = "temperature"
                         ' This shifts by the kelvin to Celsius offset, so 300 becomes 26.85.
-                        If convertTemperatures Then v = L.Value - 273.15
+                        If convertTemperatures Then v = L.Value - CelsiusOffset
                     End If
                 End If
                 If L.Type = PointLoadType.Pressure Then plTypeName = "pressure"

@@ -91,7 +91,7 @@ Friend Class NodeTemperatureCollection
 
                         ' Celsius to Kelvin, e.g. 20 becomes 293.15; WriteLimlFile subtracts the
                         ' same offset for "temperature" elements.
-                        If convertTemperatures Then TempValue += 273.15
+                        If convertTemperatures Then TempValue += CelsiusOffset
 
                         ' "temperature" entries overwrite an earlier value for the same node.
                         NativeValue(NID) = TempValue
@@ -133,7 +133,7 @@ Friend Class NodeTemperatureCollection
                 Else
                     nodeString = "temperature"
 
-                    If convertTemperatures Then tempValue = NativeValue(nid) - 273.15
+                    If convertTemperatures Then tempValue = NativeValue(nid) - CelsiusOffset
                 End If
 
                 Writer.WriteStartElement(nodeString)

@@ -504,7 +504,7 @@ Friend Class SelectionPropertyCollection
                 eid = ValInt(xpiter.Current.GetAttribute("eid", ""))
                 faceid = ValInt(xpiter.Current.GetAttribute("faceid", ""))
                 val1 = ValDbl(xpiter.Current.GetAttribute("ambienttemp", ""))
-                If convertTemperatures Then val1 += 273.15
+                If convertTemperatures Then val1 += CelsiusOffset
                 val2 = ValDbl(xpiter.Current.GetAttribute("coefficient", ""))
                 ' A coefficient child element is reported and ignored. Only the coefficient
                 ' attribute read above is kept.
@@ -535,7 +535,7 @@ Friend Class SelectionPropertyCollection
                 eid = ValInt(xpiter.Current.GetAttribute("eid", ""))
                 faceid = ValInt(xpiter.Current.GetAttribute("faceid", ""))
                 val1 = ValDbl(xpiter.Current.GetAttribute("ambienttemp", ""))
-                If convertTemperatures Then val1 += 273.15
+                If convertTemperatures Then val1 += CelsiusOffset
                 val2 = ValDbl(xpiter.Current.GetAttribute("emissivity", ""))
                 thisTemporaryFaceLoadFound = False
                 For Each thisTemporaryFaceLoad In tempList
@@ -1435,7 +1435,7 @@ Friend Class SelectionPropertyCollection
                     Do
                         nid = ValInt(xpiter.Current.GetAttribute("nid", ""))
                         value = ValDbl(xpiter.Current.GetAttribute("value", ""))
-                        If convertTemperatures Then value += 273.15
+                        If convertTemperatures Then value += CelsiusOffset
                         ' Temperatures use the file id unshifted (timeStep - 1), so file step 0
                         ' lands on key 0, unlike the forces and face loads.
                         timeStepLoads.Add(nid, PointLoad.PointLoadType.Temperature, timeStep - 1, value)
@@ -1489,7 +1489,7 @@ Friend Class SelectionPropertyCollection
                 Do
                     nid = ValInt(xpiter.Current.GetAttribute("nid", ""))
                     value = ValDbl(xpiter.Current.GetAttribute("value", ""))
-                    If convertTemperatures Then value += 273.15
+                    If convertTemperatures Then value += CelsiusOffset
                     ' -100 is a marker key read back by TimeStepTemperatures.Convert and by the
                     ' step-0 pruning in TimeStepLoads.Convert. It must not collide with a real
                     ' step number.
@@ -1782,7 +1782,7 @@ Friend Class SelectionPropertyCollection
                 'Special case: transient thermal temperature initial condition
                 If Not Temperature.TryGetValue(0, initialTemperature) Then
                     If convertTemperatures Then
-                        initialTemperature = 273.15
+                        initialTemperature = CelsiusOffset
                     Else
                         initialTemperature = 0
                     End If

@@ -74,7 +74,7 @@ Class spRadiation : Inherits SelectionPropertyBase
                 Writer.WriteAttributeString("faceid", "", face.FaceID)
                 ' v7 takes the ambient temperature offset by 273.15 from the native kelvin
                 ' value, that is, in Celsius.
-                Writer.WriteAttributeString("ambienttemp", "", Me.AmbientTemperature.NativeValueTimeless - 273.15)
+                Writer.WriteAttributeString("ambienttemp", "", Me.AmbientTemperature.NativeValueTimeless - CelsiusOffset)
                 Writer.WriteAttributeString("emissivity", "", Me.Emissivity.NativeValueTimeless)
                 Writer.WriteEndElement() 'radiation
             Next
