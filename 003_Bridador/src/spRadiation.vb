@@ -83,7 +83,7 @@ Class spRadiation
             ' Ta^2)(T + Ta)(T - Ta), which turns the radiation into a film coefficient. This
             ' only matches radiated flux with absolute temperatures. Example: emissivity 1, T
             ' = Ta = 300 gives 5.67e-8 * 180000 * 600, about 6.12.
-            Dim c0 As New DelegateVectorToDouble(Function(position) 5.670373 * 10 ^ -8 * emissivity(position) * (faceTemp ^ 2 + ambientTemp(position) ^ 2) * (faceTemp + ambientTemp(position)))
+            Dim c0 As New DelegateVectorToDouble(Function(position) StefanBoltzmannSI * emissivity(position) * (faceTemp ^ 2 + ambientTemp(position) ^ 2) * (faceTemp + ambientTemp(position)))
             ' c1 = -c0 * Ta, so c0 multiplies the unknown temperature and c1 carries the
             ' ambient part of the same coefficient.
             Dim c1 As New DelegateVectorToDouble(Function(position) -c0(position) * ambientTemp(position)) 'this is the form K(c1)=c0 <-heat flux
