@@ -10,7 +10,7 @@ Friend Class GeneralDofKnower
     ''' Indexed by the dof type's enum value, so values 0 to 30 fit. An entry of 0 means that type
     ''' has not been seen yet.
     ''' </summary>
-    Dim DofTypeToDofNumber(30) As Integer
+    Dim DofTypeToDofNumber(PointLoad.PointLoadType.MaxTypes) As Integer
     ''' <summary>
     ''' Column 0 is never used, so at most seven distinct dof types can be stored.
     ''' </summary>
