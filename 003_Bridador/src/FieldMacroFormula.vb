@@ -110,7 +110,7 @@ Friend Class FieldMacroFormula
         ret.Add(New VariableData(FieldVariableType.StressZX, "s.zx"))
         ' Each of these loops adds 40 plies times 3 positions per component; with six components
         ' that is 720 entries.
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressXX, imesh, iz), "s.xx." + CStr(imesh) + charZ(iz + 1)))
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressYY, imesh, iz), "s.yy." + CStr(imesh) + charZ(iz + 1)))
@@ -123,7 +123,7 @@ Friend Class FieldMacroFormula
         ret.Add(New VariableData(FieldVariableType.StressPrincipal1, "s1"))
         ret.Add(New VariableData(FieldVariableType.StressPrincipal2, "s2"))
         ret.Add(New VariableData(FieldVariableType.StressPrincipal3, "s3"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressPrincipal1, imesh, iz), "s1." + CStr(imesh) + charZ(iz + 1)))
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressPrincipal2, imesh, iz), "s2." + CStr(imesh) + charZ(iz + 1)))
@@ -131,13 +131,13 @@ Friend Class FieldMacroFormula
             Next
         Next
         ret.Add(New VariableData(FieldVariableType.StressVonMises, "vm"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressVonMises, imesh, iz), "vm." + CStr(imesh) + charZ(iz + 1)))
             Next
         Next
         ret.Add(New VariableData(FieldVariableType.StressTresca, "tr"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressTresca, imesh, iz), "tr." + CStr(imesh) + charZ(iz + 1)))
             Next
@@ -149,7 +149,7 @@ Friend Class FieldMacroFormula
         ret.Add(New VariableData(FieldVariableType.StressUV, "s.uv"))
         ret.Add(New VariableData(FieldVariableType.StressVW, "s.vw"))
         ret.Add(New VariableData(FieldVariableType.StressWU, "s.wu"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressUU, imesh, iz), "s.uu." + CStr(imesh) + charZ(iz + 1)))
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StressVV, imesh, iz), "s.vv." + CStr(imesh) + charZ(iz + 1)))
@@ -167,7 +167,7 @@ Friend Class FieldMacroFormula
         ret.Add(New VariableData(FieldVariableType.Stress11, "s.11"))
         ret.Add(New VariableData(FieldVariableType.Stress22, "s.22"))
         ret.Add(New VariableData(FieldVariableType.Stress12, "s.12"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.Stress11, imesh, iz), "s.11." + CStr(imesh) + charZ(iz + 1)))
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.Stress22, imesh, iz), "s.22." + CStr(imesh) + charZ(iz + 1)))
@@ -195,7 +195,7 @@ Friend Class FieldMacroFormula
         ret.Add(New VariableData(FieldVariableType.StrainXY, "g.xy"))
         ret.Add(New VariableData(FieldVariableType.StrainYZ, "g.yz"))
         ret.Add(New VariableData(FieldVariableType.StrainZX, "g.zx"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StrainXX, imesh, iz), "e.xx." + CStr(imesh) + charZ(iz + 1)))
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.StrainYY, imesh, iz), "e.yy." + CStr(imesh) + charZ(iz + 1)))
@@ -208,7 +208,7 @@ Friend Class FieldMacroFormula
         ret.Add(New VariableData(FieldVariableType.Strain11, "e.11"))
         ret.Add(New VariableData(FieldVariableType.Strain22, "e.22"))
         ret.Add(New VariableData(FieldVariableType.Strain12, "g.12"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.Strain11, imesh, iz), "e.11." + CStr(imesh) + charZ(iz + 1)))
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.Strain22, imesh, iz), "e.22." + CStr(imesh) + charZ(iz + 1)))
@@ -218,7 +218,7 @@ Friend Class FieldMacroFormula
         ret.Add(New VariableData(FieldVariableType.PrincipalStrain1, "e1"))
         ret.Add(New VariableData(FieldVariableType.PrincipalStrain2, "e2"))
         ret.Add(New VariableData(FieldVariableType.PrincipalStrain3, "e3"))
-        For imesh = 1 To 40
+        For imesh = 1 To FieldVariableNames.MaxCompositePlies
             For iz = -1 To 1
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.PrincipalStrain1, imesh, iz), "e1." + CStr(imesh) + charZ(iz + 1)))
                 ret.Add(New VariableData(FieldVariableNames.PlyVariable(FieldVariableType.PrincipalStrain2, imesh, iz), "e2." + CStr(imesh) + charZ(iz + 1)))

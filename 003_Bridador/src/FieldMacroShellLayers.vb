@@ -166,7 +166,7 @@ Partial Friend Class FieldMacroShellLayers
                 ' The fixed bound of 40 plies must equal the bound in ActiveMaxAndMin. Plies past
                 ' 40 can still be written by the Generate methods, but they are in no component
                 ' list.
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     ' sp values -1, 0 and 1 are the bottom, midplane and top positions that
                     ' FieldVariableSubName decodes.
                     For sp = -1 To 1 Step 1
@@ -192,7 +192,7 @@ Partial Friend Class FieldMacroShellLayers
                 r("").Add(FieldVariableType.StressVonMises)
                 ' StressVonMisesTop has its own sub name and shares this range with the plies.
                 r("").Add(FieldVariableType.StressVonMisesTop)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("").Add(FieldVariableNames.PlyVariable(FieldVariableType.StressVonMises, pn, sp))
                     Next
@@ -210,7 +210,7 @@ Partial Friend Class FieldMacroShellLayers
                 r("γXY").Add(FieldVariableType.StrainXY)
                 r("γYZ").Add(FieldVariableType.StrainYZ)
                 r("γZX").Add(FieldVariableType.StrainZX)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("εXX").Add(FieldVariableNames.PlyVariable(FieldVariableType.StrainXX, pn, sp))
                         r("εYY").Add(FieldVariableNames.PlyVariable(FieldVariableType.StrainYY, pn, sp))
@@ -227,7 +227,7 @@ Partial Friend Class FieldMacroShellLayers
                 r("1").Add(FieldVariableType.StressPrincipal1)
                 r("2").Add(FieldVariableType.StressPrincipal2)
                 r("3").Add(FieldVariableType.StressPrincipal3)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("1").Add(FieldVariableNames.PlyVariable(FieldVariableType.StressPrincipal1, pn, sp))
                         r("2").Add(FieldVariableNames.PlyVariable(FieldVariableType.StressPrincipal2, pn, sp))
@@ -247,7 +247,7 @@ Partial Friend Class FieldMacroShellLayers
                 r("XY").Add(FieldVariableType.StressXY)
                 r("YZ").Add(FieldVariableType.StressYZ)
                 r("ZX").Add(FieldVariableType.StressZX)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("XX").Add(FieldVariableNames.PlyVariable(FieldVariableType.StressXX, pn, sp))
                         r("YY").Add(FieldVariableNames.PlyVariable(FieldVariableType.StressYY, pn, sp))
@@ -264,7 +264,7 @@ Partial Friend Class FieldMacroShellLayers
                 r("1").Add(FieldVariableType.PrincipalStrain1)
                 r("2").Add(FieldVariableType.PrincipalStrain2)
                 r("3").Add(FieldVariableType.PrincipalStrain3)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("1").Add(FieldVariableNames.PlyVariable(FieldVariableType.PrincipalStrain1, pn, sp))
                         r("2").Add(FieldVariableNames.PlyVariable(FieldVariableType.PrincipalStrain2, pn, sp))
@@ -274,7 +274,7 @@ Partial Friend Class FieldMacroShellLayers
             Case FieldVariableType.StressTresca
                 r("") = New List(Of FieldVariableType)
                 r("").Add(FieldVariableType.StressTresca)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("").Add(FieldVariableNames.PlyVariable(FieldVariableType.StressTresca, pn, sp))
                     Next
@@ -308,7 +308,7 @@ Partial Friend Class FieldMacroShellLayers
                 r("11").Add(FieldVariableType.Stress11)
                 r("22").Add(FieldVariableType.Stress22)
                 r("12").Add(FieldVariableType.Stress12)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("11").Add(FieldVariableNames.PlyVariable(FieldVariableType.Stress11, pn, sp))
                         r("22").Add(FieldVariableNames.PlyVariable(FieldVariableType.Stress22, pn, sp))
@@ -322,7 +322,7 @@ Partial Friend Class FieldMacroShellLayers
                 r("11").Add(FieldVariableType.Strain11)
                 r("22").Add(FieldVariableType.Strain22)
                 r("12").Add(FieldVariableType.Strain12)
-                For pn = 1 To 40
+                For pn = 1 To FieldVariableNames.MaxCompositePlies
                     For sp = -1 To 1 Step 1
                         r("11").Add(FieldVariableNames.PlyVariable(FieldVariableType.Strain11, pn, sp))
                         r("22").Add(FieldVariableNames.PlyVariable(FieldVariableType.Strain22, pn, sp))
@@ -377,7 +377,7 @@ Partial Friend Class FieldMacroShellLayers
                 If multivariableFv <> FieldVariableType.None Then
                     ' Plies 1 to 40 at bottom, midplane and top add 120 ids, the same ply set
                     ' ComponentsStatic lists for each component.
-                    For pn = 1 To 40
+                    For pn = 1 To FieldVariableNames.MaxCompositePlies
                         For sp = -1 To 1
                             row.Add(FieldVariableNames.PlyVariable(multivariableFv, pn, sp))
                         Next
