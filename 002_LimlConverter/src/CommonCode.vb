@@ -281,7 +281,7 @@ Module CommonCode
     If Not FieldValuesFromShortNames.TryGetValue(FieldValueName, Nothing) Then
       ' An unknown name returns the FieldValueType whose value is 0 instead of throwing. Callers
       ' must treat that value as "not found".
-      Return CType(0, FieldValueType)
+      Return FieldValueType.None
     End If
     Return FieldValuesFromShortNames(FieldValueName)
   End Function

@@ -108,7 +108,7 @@ Class ModeCollection
     If Items.ContainsKey(_ActiveModeNo) Then
       Return Items.Item(_ActiveModeNo).ActiveFieldValueType
     Else
-      Return CType(0, FieldValueType)
+      Return FieldValueType.None
     End If
   End Function
 

@@ -277,10 +277,10 @@ Friend Class ModelData
     ''' </summary>
     Public Shared Function AnalysisTypeByCode(ByVal code As String) As AnalysisTypeType
         Dim II As AnalysisTypeType
-        ' Every value from Static2D to 28 must have a case in AnalysisTypeCode, otherwise that
-        ' call throws during the lookup. The bound 28 is fixed here, the same as the number of
+        ' Every value from Static2D to MaxCode must have a case in AnalysisTypeCode, otherwise that
+        ' call throws during the lookup. MaxCode, 28, is the same as the number of
         ' Validities rows.
-        For II = AnalysisTypeType.Static2D To CType(28, AnalysisTypeType)
+        For II = AnalysisTypeType.Static2D To AnalysisTypeType.MaxCode
             If AnalysisTypeCode(II) = UCase$(code) Then Return II
         Next
     End Function
