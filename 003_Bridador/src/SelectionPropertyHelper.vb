@@ -259,7 +259,7 @@ Friend Class SelectionPropertyHelper
 
             End If
 
-        ElseIf allowedTypes <> CType(0, SelectionType) And (allowedTypes And SelectionType.WholeModel) = 0 Then
+        ElseIf allowedTypes <> SelectionType.None And (allowedTypes And SelectionType.WholeModel) = 0 Then
             'no selection but it should have something attached
             outlineNode.ReportError(noItemsMessage, ErrorSeverity.Fatal)
         End If

@@ -890,7 +890,7 @@ Friend Class UnitClass
     ' reference. Only units of this quantity are added, so items from here always pass the check
     ' in UpdateFromControl.
     Dim chooser = New UnitChooserControl(QuantityId)
-    For unitId = CType(1, UnitType) To UnitType.Last
+    For unitId = UnitType.First To UnitType.Last
       If QuantitiesOfUnits(unitId) = QuantityId Then
         Dim uclass = New UnitClass(QuantityId, unitId)
         chooser.Items.Add(uclass)
@@ -974,7 +974,7 @@ Friend Class UnitClass
   Public Function SetFromString(symbol As String) As Boolean
     ' If string is valid, set object and return True, else return False without setting object.
 
-    For unitId As UnitType = 1 To UnitType.Last
+    For unitId As UnitType = UnitType.First To UnitType.Last
       ' The first id in enum order whose symbol and quantity both match wins. The whole string
       ' must equal the symbol, with no trimming.
       If symbol = Symbols(CInt(unitId)) AndAlso QuantitiesOfUnits(unitId) = QuantityId Then
