@@ -5,7 +5,7 @@ Class ElementMatrix
     Private Links() As Integer
     Private EnforceSymmetry As Boolean
     Private _Dofs As New List(Of PointLoad.PointLoadType)
-    Private DofReverse(47) As Integer
+    Private DofReverse(PointLoad.PointLoadType.MaxTypes) As Integer
     Sub New(ByVal eType As Integer, ByVal elementDofs As IEnumerable(Of PointLoad.PointLoadType), ByVal elementLinks() As Integer, Optional ByVal enforceSymmetry As Boolean = True)
         _NumberOfNodes = eType
         Dim dof As Integer = 1

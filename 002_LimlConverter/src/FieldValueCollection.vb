@@ -231,7 +231,7 @@ Friend Class FieldValueCollection
         If xpiter.Current.MoveToChild("reactions", "") Then
             Dim ftype As FieldValueType
             ' Only load types 1 to 6 map to reaction quantities. Other indices do nothing.
-            For i As Integer = 1 To 47
+            For i As Integer = 1 To PointLoad.PointLoadType.MaxTypes
                 If (i = 1 Or i = 2 Or i = 3 Or i = 4 Or i = 5 Or i = 6) AndAlso xpiter.Current.MoveToChild(PointLoad.TypeToTypeName(i), "") Then
                     Select Case i
                         Case 1
