@@ -955,8 +955,8 @@ Class EquationsEigenvalue
     Public Sub UnApplyMpc(mpc As MpcLowLevel, dofMeaningProvider As IDofKnower)
         'calculate all the eigenvectors
         For loop1 As Integer = 1 To ActualNumberOfEigenVectors
-            Dim EigenvotherReal As Double = 0
-            Dim EigenvectorImag As Double = 0
+            Dim condensedReal As Double = 0
+            Dim condensedImag As Double = 0
             Dim globalDofRetained As Integer
             'go through all the retained varables calculating the condensed eigenvalue
             For Each var In mpc.RetainedTerms
@@ -964,18 +964,18 @@ Class EquationsEigenvalue
                 globalDofRetained = dofMeaningProvider.GetGlobalDof(var.NodeId, var.Dof)
                 'calculate the value of the condensed eigenvectors
                 If globalDofRetained > 0 Then
-                    EigenvotherReal -= Me.EigenVectorReal(globalDofRetained, loop1) * var.Value
+                    condensedReal -= Me.EigenVectorReal(globalDofRetained, loop1) * var.Value
                     If Complex Then
-                        EigenvectorImag -= Me.EigenVectorImag(globalDofRetained, loop1) * var.Value
+                        condensedImag -= Me.EigenVectorImag(globalDofRetained, loop1) * var.Value
                     End If
                 End If
             Next
             'store the value of the condensed eigenvectorq
             Dim globalDofCondensed = dofMeaningProvider.GetGlobalDof(mpc.CondensedTerm.NodeId, mpc.CondensedTerm.Dof)
             If globalDofCondensed > 0 Then
-                Me.EigenvectorsReal(globalDofCondensed, loop1) = EigenvotherReal / mpc.CondensedTerm.Value
+                Me.EigenvectorsReal(globalDofCondensed, loop1) = condensedReal / mpc.CondensedTerm.Value
                 If Complex Then
-                    Me.EigenvectorsImag(globalDofCondensed, loop1) = EigenvectorImag / mpc.CondensedTerm.Value
+                    Me.EigenvectorsImag(globalDofCondensed, loop1) = condensedImag / mpc.CondensedTerm.Value
                 End If
             End If
         Next
