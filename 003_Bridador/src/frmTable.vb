@@ -187,11 +187,11 @@ Partial Class frmTable
                 listControl.Items.Add(LvwItem)
             Next
             For Each Component In selectedComponentNames
-                Dim Ckdalready = False
+                Dim alreadyListed = False
                 For Each LvwItem As ListViewItem In listControl.Items
-                    If LvwItem.Text = Component And CStr(LvwItem.Tag) = "c" Then Ckdalready = True
+                    If LvwItem.Text = Component And CStr(LvwItem.Tag) = "c" Then alreadyListed = True
                 Next
-                If Ckdalready = False Then
+                If alreadyListed = False Then
                     Dim LvwItem = New ListViewItem(Component)
                     LvwItem.Tag = "c"
                     LvwItem.Group = g1
@@ -211,11 +211,11 @@ Partial Class frmTable
             End If
         Next
         For Each nsname In selectedNamedSelectionNames
-            Dim Ckdalready = False
+            Dim alreadyListed = False
             For Each LvwItem As ListViewItem In listControl.Items
-                If LvwItem.Text = nsname And CStr(LvwItem.Tag) = "n" Then Ckdalready = True
+                If LvwItem.Text = nsname And CStr(LvwItem.Tag) = "n" Then alreadyListed = True
             Next
-            If Ckdalready = False Then
+            If alreadyListed = False Then
                 Dim LvwItem = New ListViewItem(nsname)
                 LvwItem.Tag = "n"
                 LvwItem.Group = g2
