@@ -32,34 +32,34 @@ Public Class frmChangeUnits
     ''' mm when converting and 1 mm when keeping.
     ''' </summary>
     Private Sub RefreshLabels()
-        Dim VwColt As New ValueWithUnit(CommonCode.Project.ModelerModel.DefaultUnitSystem(QuantityType.Length))
-        VwColt.UserValue = 1.0#
-        ' VwColt is never passed to ChangeUnits, so it stays the source on the left of each arrow.
-        Dim VwColt2 As ValueWithUnit = VwColt.DeepCopy
-        Dim VwColt3 As ValueWithUnit = VwColt.DeepCopy
+        Dim exampleLength As New ValueWithUnit(CommonCode.Project.ModelerModel.DefaultUnitSystem(QuantityType.Length))
+        exampleLength.UserValue = 1.0#
+        ' exampleLength is never passed to ChangeUnits, so it stays the source on the left of each arrow.
+        Dim convertedExample As ValueWithUnit = exampleLength.DeepCopy
+        Dim keptExample As ValueWithUnit = exampleLength.DeepCopy
         If rdoSI.Checked Then
-            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), True)
-            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), False)
+            convertedExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), True)
+            keptExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), False)
         End If
         If rdoMMGS.Checked Then
-            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Mmgs, True), True)
-            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Mmgs, True), False)
+            convertedExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Mmgs, True), True)
+            keptExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Mmgs, True), False)
         End If
         If rdoIPSR.Checked Then
-            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Ips, True), True)
-            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Ips, True), False)
+            convertedExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Ips, True), True)
+            keptExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Ips, True), False)
         End If
         If rdoIpsMass.Checked Then
-            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.IpsMass, True), True)
-            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.IpsMass, True), False)
+            convertedExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.IpsMass, True), True)
+            keptExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.IpsMass, True), False)
         End If
         If rdoFpsr.Checked Then
-            VwColt2.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), True)
-            VwColt3.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), False)
+            convertedExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), True)
+            keptExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), False)
         End If
-        rdoConvertValues.Text = "Convert values. Eg. " & VwColt.ToString & " -> " & VwColt2.ToString
+        rdoConvertValues.Text = "Convert values. Eg. " & exampleLength.ToString & " -> " & convertedExample.ToString
         ' The unit is read from the model before any change, so it names the current length unit.
-        rdoKeepValues.Text = "Keep values unchanged. Eg. " & VwColt.ToString & " -> " & VwColt3.ToString & _
+        rdoKeepValues.Text = "Keep values unchanged. Eg. " & exampleLength.ToString & " -> " & keptExample.ToString & _
             ". Node coordinates will be treated as having units of " & _
             CommonCode.Project.ModelerModel.DefaultUnitSystem(QuantityType.Length).ToString & "."
     End Sub
