@@ -342,9 +342,9 @@ Partial Friend Class frmMain
 
         For Each d In data.Keys
             Dim line As String = d.ToString()
-            For aintY As Integer = 0 To number - 1
+            For curveIndex As Integer = 0 To number - 1
                 line &= vbTab
-                If data(d)(aintY) IsNot Nothing Then line &= data(d)(aintY).Value.ToString()
+                If data(d)(curveIndex) IsNot Nothing Then line &= data(d)(curveIndex).Value.ToString()
             Next
             str.AppendLine(line)
         Next
@@ -402,9 +402,9 @@ Partial Friend Class frmMain
 
                 For Each d In data.Keys
                     Dim line As String = d.ToString(culture)
-                    For aintY As Integer = 0 To number - 1
+                    For curveIndex As Integer = 0 To number - 1
                         line &= culture.TextInfo.ListSeparator & " "
-                        If data(d)(aintY) IsNot Nothing Then line &= data(d)(aintY).Value.ToString(culture)
+                        If data(d)(curveIndex) IsNot Nothing Then line &= data(d)(curveIndex).Value.ToString(culture)
                     Next
                     file.WriteLine(line)
                 Next
