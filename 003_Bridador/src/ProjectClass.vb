@@ -988,38 +988,38 @@ Friend Class ProjectClass
             mainForm.toolbarPost.Enabled = (ActiveThing = ActiveThingType.PostPro)
             mainForm.toolbarModeler.Enabled = (ActiveThing = ActiveThingType.PrePro)
 
-            Dim PrepreModeling = (ActiveThing = ActiveThingType.PrePro) Or (ActiveThing = ActiveThingType.PostPro)
-            mainForm.ToolBarSelectMethod.Enabled = PrepreModeling
+            Dim preOrPostProcessing = (ActiveThing = ActiveThingType.PrePro) Or (ActiveThing = ActiveThingType.PostPro)
+            mainForm.ToolBarSelectMethod.Enabled = preOrPostProcessing
             For Each obj As ToolStripItem In mainForm.mnuEdit.DropDownItems
-                obj.Enabled = PrepreModeling
+                obj.Enabled = preOrPostProcessing
             Next
             mainForm.mnuInvertSelection.Enabled = True
             mainForm.mnuDelete.Enabled = (ActiveThing = ActiveThingType.PrePro)
 
-            mainForm.toolBarSelectionMode.Enabled = PrepreModeling
+            mainForm.toolBarSelectionMode.Enabled = preOrPostProcessing
 
-            mainForm.mnuOpenCracks.Enabled = PrepreModeling
+            mainForm.mnuOpenCracks.Enabled = preOrPostProcessing
             mainForm.cmdExitOpenCracks.Visible = UIState.OpenCracks Or UIState.ExplodedView
 
             mainForm.MnuExplodedView.Enabled = True
 
-            mainForm.btnShowLoads.Enabled = PrepreModeling
-            mainForm.mnuShowLoadsAndConstraints.Enabled = PrepreModeling
-            mainForm.btnNodeElementNumbers.Enabled = PrepreModeling
-            mainForm.mnuShowNodeAndElementNumbers.Enabled = PrepreModeling
-            mainForm.btnElementAxes.Enabled = PrepreModeling
-            mainForm.mnuShowElementAxes.Enabled = PrepreModeling
+            mainForm.btnShowLoads.Enabled = preOrPostProcessing
+            mainForm.mnuShowLoadsAndConstraints.Enabled = preOrPostProcessing
+            mainForm.btnNodeElementNumbers.Enabled = preOrPostProcessing
+            mainForm.mnuShowNodeAndElementNumbers.Enabled = preOrPostProcessing
+            mainForm.btnElementAxes.Enabled = preOrPostProcessing
+            mainForm.mnuShowElementAxes.Enabled = preOrPostProcessing
 
-            mainForm.btnThickShells.Enabled = PrepreModeling
-            mainForm.mnuShowElementThickness.Enabled = PrepreModeling
+            mainForm.btnThickShells.Enabled = preOrPostProcessing
+            mainForm.mnuShowElementThickness.Enabled = preOrPostProcessing
 
-            mainForm.btnHiddenLine.Enabled = PrepreModeling
-            mainForm.mnuShowElementSurfaces.Enabled = PrepreModeling
+            mainForm.btnHiddenLine.Enabled = preOrPostProcessing
+            mainForm.mnuShowElementSurfaces.Enabled = preOrPostProcessing
 
             mainForm.btnModelEdges.Enabled = True
             mainForm.mnuShowModelEdges.Enabled = True
-            mainForm.btnWireFrame.Enabled = PrepreModeling
-            mainForm.mnuShowElementEdges.Enabled = PrepreModeling
+            mainForm.btnWireFrame.Enabled = preOrPostProcessing
+            mainForm.mnuShowElementEdges.Enabled = preOrPostProcessing
 
             mainForm.CuttingPlaneScrollBar.Enabled = True
 
@@ -1028,13 +1028,13 @@ Friend Class ProjectClass
             mainForm.btnAnimate.Enabled = Not CommonCode.Project.ActiveSolutionModel.HasTime
             mainForm.btnStopAnimation.Visible = UIState.IsAnimating
 
-            mainForm.mnuTapeMeasure.Enabled = PrepreModeling
-            mainForm.btnTapeMeasure.Enabled = PrepreModeling
-            mainForm.mnuSurfaceArea.Enabled = PrepreModeling
-            mainForm.mnuMass.Enabled = PrepreModeling
-            mainForm.mnuVolume.Enabled = PrepreModeling
-            mainForm.MnuCenterOfMass.Enabled = PrepreModeling
-            mainForm.SelectDuplicateElementsToolStripMenuItem.Enabled = PrepreModeling
+            mainForm.mnuTapeMeasure.Enabled = preOrPostProcessing
+            mainForm.btnTapeMeasure.Enabled = preOrPostProcessing
+            mainForm.mnuSurfaceArea.Enabled = preOrPostProcessing
+            mainForm.mnuMass.Enabled = preOrPostProcessing
+            mainForm.mnuVolume.Enabled = preOrPostProcessing
+            mainForm.MnuCenterOfMass.Enabled = preOrPostProcessing
+            mainForm.SelectDuplicateElementsToolStripMenuItem.Enabled = preOrPostProcessing
 
             mainForm.mnuSelectRectangle.Checked = UIState.MouseMode = MouseModeType.SelectRectangle
             mainForm.btnRectangleSelect.Checked = UIState.MouseMode = MouseModeType.SelectRectangle
