@@ -751,13 +751,13 @@ Friend Class BeamSection
         End If
         Dim A11 As Double = 1 + 4 * B
         Dim A2 As Double = Math.Pow(B, 3) * (B + 4)
-        Dim Bee2 As Double = Math.Pow(B, 2)
+        Dim BSquared As Double = Math.Pow(B, 2)
         Dim C11 As Double = 1 + 6 * B + 10 * Math.Pow(B, 2)
         Dim D As Double = Math.Pow(B, 4) * (Math.Pow(B, 2) + 6 * B + 10)
         Dim tau As Double = Math.Sqrt(Math.Pow(A11 - A2, 2) + 36 * Math.Pow(B, 4))
         Dim kappa_plus As Double = 1 / 2 * (A11 + A2 + tau)
         Dim kappa_minus As Double = 1 / 2 * (A11 + A2 - tau)
-        Dim dee As Double = (1 / 2 * (C11 - D) * (A11 - A2) + 15 * Math.Pow(B, 4) * (1 + 4 * B + Bee2)) / tau
+        Dim dee As Double = (1 / 2 * (C11 - D) * (A11 - A2) + 15 * Math.Pow(B, 4) * (1 + 4 * B + BSquared)) / tau
         Dim C_plus As Double = (C11 + D) / 2 + dee
         Dim C_minus As Double = (C11 + D) / 2 - dee
         Dim kappa_u As Double = 5 * kappa_minus ^ 2 / (6 * (1 + B) ^ 2 * C_minus)
