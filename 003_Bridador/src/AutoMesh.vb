@@ -545,20 +545,20 @@ Class AutoMesh
     Private Shared Sub FindIntersectionPoint(ByVal thisElement As ElementWrapper, ByRef xIntersect As Double, ByRef yIntersect As Double) 'Called only by planes mesher
         ' Finds the intesection of two splines whose derivatives at the end point is known
         ' Fits a quadratic to second-order points, and direct assignment for points 1 and 3 in a linear element.
-        Dim Bone(20) As Double
-        thisElement.ShapeFunctionDerivatives(thisElement.Node_R(1), 0, 0, Bone, Nothing, Nothing)
+        Dim dNdr(20) As Double
+        thisElement.ShapeFunctionDerivatives(thisElement.Node_R(1), 0, 0, dNdr, Nothing, Nothing)
         Dim dx1dr As Double = 0
         Dim dy1dr As Double = 0
         For i As Integer = 1 To thisElement.Etype
-            dx1dr += Bone(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).X
-            dy1dr += Bone(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).Y
+            dx1dr += dNdr(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).X
+            dy1dr += dNdr(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).Y
         Next
-        thisElement.ShapeFunctionDerivatives(thisElement.Node_R(3), 0, 0, Bone, Nothing, Nothing)
+        thisElement.ShapeFunctionDerivatives(thisElement.Node_R(3), 0, 0, dNdr, Nothing, Nothing)
         Dim dx1ds As Double = 0
         Dim dy1ds As Double = 0
         For i As Integer = 1 To thisElement.Etype
-            dx1ds += Bone(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).X
-            dy1ds += Bone(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).Y
+            dx1ds += dNdr(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).X
+            dy1ds += dNdr(i) * thisElement.GetCoordinatesNonDeformed(i, Nothing).Y
         Next
         Dim theta As Double = Math.Atan2(dy1dr, dx1dr) - Math.Atan2(dy1ds, dx1ds)
         ' Parallel tangents have no single crossing, so the midside node is used instead.
@@ -571,15 +571,15 @@ Class AutoMesh
         ' Each row is the line through an end node along its tangent: -dy*x + dx*y = -dy*x0 +
         ' dx*y0. Example: ends (0,0) and (2,0) with midside (1,1) give tangents (1,2) and (1,-2).
         ' The lines are y = 2x and y = 4 - 2x, and the control point is (1,2).
-        Dim UnknownCply As New LittleMatrix(2, 2)
+        Dim tangentLines As New LittleMatrix(2, 2)
         Dim cF(2) As Double
-        UnknownCply.Value(1, 1) = -dy1dr
-        UnknownCply.Value(1, 2) = dx1dr
-        UnknownCply.Value(2, 1) = -dy1ds
-        UnknownCply.Value(2, 2) = dx1ds
+        tangentLines.Value(1, 1) = -dy1dr
+        tangentLines.Value(1, 2) = dx1dr
+        tangentLines.Value(2, 1) = -dy1ds
+        tangentLines.Value(2, 2) = dx1ds
         cF(1) = -dy1dr * thisElement.GetCoordinatesNonDeformed(1, Nothing).X + dx1dr * thisElement.GetCoordinatesNonDeformed(1, Nothing).Y
         cF(2) = -dy1ds * thisElement.GetCoordinatesNonDeformed(3, Nothing).X + dx1ds * thisElement.GetCoordinatesNonDeformed(3, Nothing).Y
-        Dim invert As LittleMatrix = UnknownCply.Inverse(False, False)
+        Dim invert As LittleMatrix = tangentLines.Inverse(False, False)
         xIntersect = invert.Value(1, 1) * cF(1) + invert.Value(1, 2) * cF(2)
         yIntersect = invert.Value(2, 1) * cF(1) + invert.Value(2, 2) * cF(2)
     End Sub
