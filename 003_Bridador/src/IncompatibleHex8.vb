@@ -77,15 +77,15 @@ Friend Class IncompatibleHex8
         Dim T_II_inv As LittleMatrix
         Dim Kalpha As LittleMatrix
         Dim matElasticity As Tensor4thOrder
-        Dim Klink As LittleMatrix
+        Dim condensedStiffness As LittleMatrix
 
 
         'Get the solid stiffness
         'Eq.(26):  K_Iu * u_tilde + K_II * alpha = P_enforcement
         matElasticity = ThisElement.ElasticityTensor(Pose)
-        ' Klink starts as the plain 24 x 24 solid stiffness and receives the condensation term in
+        ' condensedStiffness starts as the plain 24 x 24 solid stiffness and receives the condensation term in
         ' place below.
-        Klink = ThisElement.IntegrateMatrix(New IntegrandMatrixStiffnessSolid(ThisElement, matElasticity, Nothing), False, NodeCoordinates, False)
+        condensedStiffness = ThisElement.IntegrateMatrix(New IntegrandMatrixStiffnessSolid(ThisElement, matElasticity, Nothing), False, NodeCoordinates, False)
         Ka = ThisElement.IntegrateMatrix(New IntegrandMatrixStiffnessIncompatibleHex8Ua(ThisElement, matElasticity, GCorrection), False, NodeCoordinates, False)
         T_II_inv = ThisElement.IntegrateMatrix(New IntegrandMatrixStiffnessIncompatibleHex8Aa(ThisElement, matElasticity, GCorrection), False, NodeCoordinates, False).Inverse(True, False)
         ' A singular K_II leaves nothing to condense, so the element is rejected rather than given
@@ -102,11 +102,11 @@ Friend Class IncompatibleHex8
         Kalpha.MatrixMatrixMultiply(Ka, T_II_inv, 1.0#, False, False)
         ' Static condensation: K_Iu * inv(K_II) * transpose(K_Iu) is taken off the solid
         ' stiffness, so the nine interior DOFs never reach the global system.
-        Klink.MatrixMatrixMultiply(Kalpha, Ka, -1.0#, False, True)
+        condensedStiffness.MatrixMatrixMultiply(Kalpha, Ka, -1.0#, False, True)
 
 
         ' Only translational DOFs per node; the interior modes carry no DOF of their own.
-        Return New ElementMatrix(ThisElement.Dofs, ThisElement.Links, Klink,
+        Return New ElementMatrix(ThisElement.Dofs, ThisElement.Links, condensedStiffness,
                                  New PointLoad.PointLoadType() {PointLoad.PointLoadType.DisplX, PointLoad.PointLoadType.DisplY,
                                                                 PointLoad.PointLoadType.DisplZ})
     End Function
@@ -308,7 +308,7 @@ Friend Class IntegrandMatrixStiffnessIncompatibleHex8Ua
     Public Function Value(R As Double, S As Double, T As Double, NR() As Double, NS() As Double, NT() As Double, inverseJacobian As LittleMatrix) As LittleMatrix Implements IIntegrandMatrix.Value
 
         Dim Nstrain As Integer
-        Dim Nodeson As Integer
+        Dim NumNodes As Integer
         Dim Dimensions As Integer
         Dim StrainDisplacement As LittleMatrix
         Dim G As LittleMatrix
@@ -318,23 +318,23 @@ Friend Class IntegrandMatrixStiffnessIncompatibleHex8Ua
         Nstrain = 6
         Dimensions = 3
         ' Fixed at 8 nodes; this integrand serves HEX8 only.
-        Nodeson = 8
-        StrainDisplacement = ElementMatrices.StrainDisplacementSolid(Nodeson, inverseJacobian, NR, NS, NT)
+        NumNodes = 8
+        StrainDisplacement = ElementMatrices.StrainDisplacementSolid(NumNodes, inverseJacobian, NR, NS, NT)
 
         G = IncompatibleHex8.UncorrectedG(R, S, T, inverseJacobian)
         ' UncorrectedG returns a new matrix on each call, so adding the correction in place leaves
         ' the shared cache untouched.
         G.Add(Me.GCorrection, 0)
 
-        'StrainDisplacement is a Nstrain x 3*Nodeson matrix matrix.
+        'StrainDisplacement is a Nstrain x 3*NumNodes matrix matrix.
         'D is a Nstrain x Nstrain matrix.
-        'K contains interior DOFs \alpha and so is (3*Nodeson x 9).
+        'K contains interior DOFs \alpha and so is (3*NumNodes x 9).
         '       K = transpose(S-D) * D * G
 
-        temp1 = New LittleMatrix(Dimensions * Nodeson, Nstrain)
+        temp1 = New LittleMatrix(Dimensions * NumNodes, Nstrain)
         ' transpose(StrainDisplacement) * D, 24 x 6.
         temp1.MatrixMatrixMultiply(StrainDisplacement, Me.Elasticity.Matrix, 1.0#, True, False)
-        Result = New LittleMatrix(Dimensions * Nodeson, Dimensions * 3)
+        Result = New LittleMatrix(Dimensions * NumNodes, Dimensions * 3)
         ' 24 x 6 times 6 x 9 gives the 24 x 9 coupling block.
         Result.MatrixMatrixMultiply(temp1, G, 1.0#, False, False)
         Return Result
