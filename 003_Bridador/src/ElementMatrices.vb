@@ -1320,9 +1320,9 @@ Friend Class ElementMatrices
                         Next
                     Next
                 Case IntegralMode.TractionLoadVector
-                    Dim befortim = vector(position).Times(weight * radius)
+                    Dim weightedTraction = vector(position).Times(weight * radius)
                     For node As Integer = 1 To numNodesFace
-                        Dim elementSideForce As VectorDouble = befortim.Times(N(node))
+                        Dim elementSideForce As VectorDouble = weightedTraction.Times(N(node))
                         localMatrix((faceToElementNode(node) - 1) * 6 + 1, 1) += elementSideForce.X
                         localMatrix((faceToElementNode(node) - 1) * 6 + 2, 1) += elementSideForce.Y
                         localMatrix((faceToElementNode(node) - 1) * 6 + 3, 1) += elementSideForce.Z
