@@ -5,7 +5,7 @@
 Public Class CelFile
 
     ' The element lines read for each elset name, keyed by the name.
-    Private ElsetsDumb As Dictionary(Of String, List(Of String))
+    Private ElsetLines As Dictionary(Of String, List(Of String))
 
     ''' <summary>
     ''' Reads the given file and records its element lines by elset name.
@@ -15,7 +15,7 @@ Public Class CelFile
     Public Sub New(fileName As String)
         ' Lines come in pairs; if the count is odd, the last unpaired line is ignored.
         Dim g = CommonUtilities.ReadAllLinesSharing(fileName).ToArray
-        ElsetsDumb = New Dictionary(Of String, List(Of String))
+        ElsetLines = New Dictionary(Of String, List(Of String))
 
         ' Lines come in pairs: a header line holding the elset name, then an element line.
         For i = 0 To g.GetUpperBound(0) - 1 Step 2
@@ -24,15 +24,15 @@ Public Class CelFile
 
             Dim lines As List(Of String)
             ' Repeated names add to one list in file order.
-            If Not ElsetsDumb.TryGetValue(name, lines) Then
+            If Not ElsetLines.TryGetValue(name, lines) Then
                 lines = New List(Of String)
-                ElsetsDumb(name) = lines
+                ElsetLines(name) = lines
             End If
             lines.Add(g(i + 1))
         Next
     End Sub
     Public Function ElsetNames() As IEnumerable(Of String)
-        Return ElsetsDumb.Keys
+        Return ElsetLines.Keys
     End Function
 
     ' Returns the numbers on each element line recorded for the given elset name, without the first number of each line.
@@ -40,8 +40,8 @@ Public Class CelFile
         ' An unknown name returns an empty list, not an error.
         Dim Values As New List(Of Integer())
 
-        If ElsetsDumb.ContainsKey(elsetName) Then
-            For Each line In ElsetsDumb(elsetName)
+        If ElsetLines.ContainsKey(elsetName) Then
+            For Each line In ElsetLines(elsetName)
                 Dim words() As String = line.Split(New Char() {","c})
                 ' Element line, first number is element number.
                 Dim n = words.Length - 1
