@@ -603,7 +603,7 @@ Friend Class ViewSettings
         MdlVector = Vector3.TransformCoordinate(New Vector3(0, 0, 0), GetMatWorld())
         NewNearClipZWorld = Math.Max(NewNearClipZWorld, MdlVector.Z)
         NewFarClipZWorld = Math.Min(NewFarClipZWorld, MdlVector.Z)
-        Dim NewPapZ As Single
+        Dim NewPaddingZ As Single
 
         ' The screen's +Z, towards the viewer, expressed in model coordinates. Its dot product
         ' with a model point gives that point's depth without a full transform.
@@ -619,12 +619,12 @@ Friend Class ViewSettings
         ' Padding is twice the depth span, but at least minPadding, 40 pixels' worth of world
         ' units, and 1e-7. Example: depths from -3 to 5 give a span of 8 and padding of 16, so
         ' FarClipZWorld = -19 and NearClipZWorld = 21.
-        NewPapZ = 2 * (NewNearClipZWorld - NewFarClipZWorld)
-        NewPapZ = Math.Max(NewPapZ, CSng(minPadding))
-        NewPapZ = Math.Max(NewPapZ, WorldUnitsPerPixel * 40)
-        NewPapZ = Math.Max(NewPapZ, 1.0E-07F)
-        FarClipZWorld = NewFarClipZWorld - NewPapZ
-        NearClipZWorld = NewNearClipZWorld + NewPapZ
+        NewPaddingZ = 2 * (NewNearClipZWorld - NewFarClipZWorld)
+        NewPaddingZ = Math.Max(NewPaddingZ, CSng(minPadding))
+        NewPaddingZ = Math.Max(NewPaddingZ, WorldUnitsPerPixel * 40)
+        NewPaddingZ = Math.Max(NewPaddingZ, 1.0E-07F)
+        FarClipZWorld = NewFarClipZWorld - NewPaddingZ
+        NearClipZWorld = NewNearClipZWorld + NewPaddingZ
         BuildMatrices()
     End Sub
     Public Property WireFrame As Boolean

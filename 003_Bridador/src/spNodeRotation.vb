@@ -204,14 +204,14 @@ Class spNodeRotation
         ' One template symbol is scaled and rotated once, then copied to each visible node.
         Dim VertexBufferTemp As SlimDXCommon.VertexPositionNormalColor2() = SlimDXCommon.MakeRotationConstraintSymbol()
         'scale to screen
-        Dim VerticesThisPapa As Integer = VertexBufferTemp.Length
-        For i As Integer = 0 To VerticesThisPapa - 1
+        Dim VerticesPerSymbol As Integer = VertexBufferTemp.Length
+        For i As Integer = 0 To VerticesPerSymbol - 1
             Display.ScaleSymbolToScreen(VertexBufferTemp(i).position, 2)
         Next
 
         'calculate direction cosine matrix
         Dim dcm As SlimDX.Matrix = SlimDXCommon.RotationMatrix(-Me.VectorValue.NativeTimeless.ToVector3)
-        For i As Integer = 0 To VerticesThisPapa - 1
+        For i As Integer = 0 To VerticesPerSymbol - 1
             VertexBufferTemp(i).position = SlimDX.Vector3.TransformCoordinate(VertexBufferTemp(i).position, dcm)
             VertexBufferTemp(i).normal = SlimDX.Vector3.TransformNormal(VertexBufferTemp(i).normal, dcm)
         Next
@@ -221,7 +221,7 @@ Class spNodeRotation
         For Each nd As Integer In NamedSelection.ToNodeSelection(Model)
             ' Both loops walk the same ToNodeSelection with the same visibility test, so the count
             ' matches the copies.
-            If Model.NodeVisible(nd) Then nVertices = nVertices + VerticesThisPapa
+            If Model.NodeVisible(nd) Then nVertices = nVertices + VerticesPerSymbol
 
         Next
         Dim VertexBuffer(nVertices - 1) As SlimDXCommon.VertexPositionNormalColor2
@@ -230,10 +230,10 @@ Class spNodeRotation
         For Each nd As Integer In NamedSelection.ToNodeSelection(Model)
             If Model.NodeVisible(nd) Then
                 'copy VertexBufferTemp values to VertexBuffer
-                Array.Copy(VertexBufferTemp, 0, VertexBuffer, VertexNumber, VerticesThisPapa)
-                VertexNumber += VerticesThisPapa
+                Array.Copy(VertexBufferTemp, 0, VertexBuffer, VertexNumber, VerticesPerSymbol)
+                VertexNumber += VerticesPerSymbol
                 'offset each triangle added (overwrites)
-                For i As Integer = VertexNumber - VerticesThisPapa To VertexNumber - 1
+                For i As Integer = VertexNumber - VerticesPerSymbol To VertexNumber - 1
                     VertexBuffer(i).position += Model.NodeCoordinatesDisplay(nd).ToVector3
                 Next i
             End If
