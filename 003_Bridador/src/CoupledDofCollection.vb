@@ -478,40 +478,40 @@ Friend Class CoupledDofCollection
     ''' (cos, sin, 0).
     ''' </summary>
     Private Function OneAxisRotationMatrix(ByVal CoordinateAxis As AxisType, ByVal TransformAngleRad As Double) As LittleMatrix
-        Dim ScrapMatrix As New LittleMatrix(3, 3)
+        Dim rotation As New LittleMatrix(3, 3)
         Select Case CoordinateAxis
             Case AxisType.X
-                ScrapMatrix(1, 1) = 1
-                ScrapMatrix(1, 2) = 0
-                ScrapMatrix(1, 3) = 0
-                ScrapMatrix(2, 1) = 0
-                ScrapMatrix(2, 2) = Math.Cos(TransformAngleRad)
-                ScrapMatrix(2, 3) = -Math.Sin(TransformAngleRad)
-                ScrapMatrix(3, 1) = 0
-                ScrapMatrix(3, 2) = Math.Sin(TransformAngleRad)
-                ScrapMatrix(3, 3) = Math.Cos(TransformAngleRad)
+                rotation(1, 1) = 1
+                rotation(1, 2) = 0
+                rotation(1, 3) = 0
+                rotation(2, 1) = 0
+                rotation(2, 2) = Math.Cos(TransformAngleRad)
+                rotation(2, 3) = -Math.Sin(TransformAngleRad)
+                rotation(3, 1) = 0
+                rotation(3, 2) = Math.Sin(TransformAngleRad)
+                rotation(3, 3) = Math.Cos(TransformAngleRad)
             Case AxisType.Y
-                ScrapMatrix(1, 1) = Math.Cos(TransformAngleRad)
-                ScrapMatrix(1, 2) = 0
-                ScrapMatrix(1, 3) = Math.Sin(TransformAngleRad)
-                ScrapMatrix(2, 1) = 0
-                ScrapMatrix(2, 2) = 1
-                ScrapMatrix(2, 3) = 0
-                ScrapMatrix(3, 1) = -Math.Sin(TransformAngleRad)
-                ScrapMatrix(3, 2) = 0
-                ScrapMatrix(3, 3) = Math.Cos(TransformAngleRad)
+                rotation(1, 1) = Math.Cos(TransformAngleRad)
+                rotation(1, 2) = 0
+                rotation(1, 3) = Math.Sin(TransformAngleRad)
+                rotation(2, 1) = 0
+                rotation(2, 2) = 1
+                rotation(2, 3) = 0
+                rotation(3, 1) = -Math.Sin(TransformAngleRad)
+                rotation(3, 2) = 0
+                rotation(3, 3) = Math.Cos(TransformAngleRad)
             Case AxisType.Z
-                ScrapMatrix(1, 1) = Math.Cos(TransformAngleRad)
-                ScrapMatrix(1, 2) = -Math.Sin(TransformAngleRad)
-                ScrapMatrix(1, 3) = 0
-                ScrapMatrix(2, 1) = Math.Sin(TransformAngleRad)
-                ScrapMatrix(2, 2) = Math.Cos(TransformAngleRad)
-                ScrapMatrix(2, 3) = 0
-                ScrapMatrix(3, 1) = 0
-                ScrapMatrix(3, 2) = 0
-                ScrapMatrix(3, 3) = 1
+                rotation(1, 1) = Math.Cos(TransformAngleRad)
+                rotation(1, 2) = -Math.Sin(TransformAngleRad)
+                rotation(1, 3) = 0
+                rotation(2, 1) = Math.Sin(TransformAngleRad)
+                rotation(2, 2) = Math.Cos(TransformAngleRad)
+                rotation(2, 3) = 0
+                rotation(3, 1) = 0
+                rotation(3, 2) = 0
+                rotation(3, 3) = 1
         End Select
-        Return ScrapMatrix
+        Return rotation
     End Function
 
     ''' <summary>
@@ -519,42 +519,42 @@ Friend Class CoupledDofCollection
     ''' matrix is passed to ApplyNodeTransform once with each flag value.
     ''' </summary>
     Private Sub RotateNode(ByVal equations As ILoadable, ByVal TransformedNode As Int32, ByVal CoordinateAxis As AxisType, ByVal TransformAngleRad As Double)
-        Dim ScrapMatrix As New LittleMatrix(3, 3)
+        Dim rotation As New LittleMatrix(3, 3)
         If NonZero(TransformAngleRad) Then
             Select Case CoordinateAxis
                 Case AxisType.X
-                    ScrapMatrix(1, 1) = 1
-                    ScrapMatrix(1, 2) = 0
-                    ScrapMatrix(1, 3) = 0
-                    ScrapMatrix(2, 1) = 0
-                    ScrapMatrix(2, 2) = Math.Cos(TransformAngleRad)
-                    ScrapMatrix(2, 3) = -Math.Sin(TransformAngleRad)
-                    ScrapMatrix(3, 1) = 0
-                    ScrapMatrix(3, 2) = Math.Sin(TransformAngleRad)
-                    ScrapMatrix(3, 3) = Math.Cos(TransformAngleRad)
+                    rotation(1, 1) = 1
+                    rotation(1, 2) = 0
+                    rotation(1, 3) = 0
+                    rotation(2, 1) = 0
+                    rotation(2, 2) = Math.Cos(TransformAngleRad)
+                    rotation(2, 3) = -Math.Sin(TransformAngleRad)
+                    rotation(3, 1) = 0
+                    rotation(3, 2) = Math.Sin(TransformAngleRad)
+                    rotation(3, 3) = Math.Cos(TransformAngleRad)
                 Case AxisType.Y
-                    ScrapMatrix(1, 1) = Math.Cos(TransformAngleRad)
-                    ScrapMatrix(1, 2) = 0
-                    ScrapMatrix(1, 3) = Math.Sin(TransformAngleRad)
-                    ScrapMatrix(2, 1) = 0
-                    ScrapMatrix(2, 2) = 1
-                    ScrapMatrix(2, 3) = 0
-                    ScrapMatrix(3, 1) = -Math.Sin(TransformAngleRad)
-                    ScrapMatrix(3, 2) = 0
-                    ScrapMatrix(3, 3) = Math.Cos(TransformAngleRad)
+                    rotation(1, 1) = Math.Cos(TransformAngleRad)
+                    rotation(1, 2) = 0
+                    rotation(1, 3) = Math.Sin(TransformAngleRad)
+                    rotation(2, 1) = 0
+                    rotation(2, 2) = 1
+                    rotation(2, 3) = 0
+                    rotation(3, 1) = -Math.Sin(TransformAngleRad)
+                    rotation(3, 2) = 0
+                    rotation(3, 3) = Math.Cos(TransformAngleRad)
                 Case AxisType.Z
-                    ScrapMatrix(1, 1) = Math.Cos(TransformAngleRad)
-                    ScrapMatrix(1, 2) = -Math.Sin(TransformAngleRad)
-                    ScrapMatrix(1, 3) = 0
-                    ScrapMatrix(2, 1) = Math.Sin(TransformAngleRad)
-                    ScrapMatrix(2, 2) = Math.Cos(TransformAngleRad)
-                    ScrapMatrix(2, 3) = 0
-                    ScrapMatrix(3, 1) = 0
-                    ScrapMatrix(3, 2) = 0
-                    ScrapMatrix(3, 3) = 1
+                    rotation(1, 1) = Math.Cos(TransformAngleRad)
+                    rotation(1, 2) = -Math.Sin(TransformAngleRad)
+                    rotation(1, 3) = 0
+                    rotation(2, 1) = Math.Sin(TransformAngleRad)
+                    rotation(2, 2) = Math.Cos(TransformAngleRad)
+                    rotation(2, 3) = 0
+                    rotation(3, 1) = 0
+                    rotation(3, 2) = 0
+                    rotation(3, 3) = 1
             End Select
-            equations.ApplyNodeTransform(TransformedNode, ScrapMatrix, True)
-            equations.ApplyNodeTransform(TransformedNode, ScrapMatrix, False)
+            equations.ApplyNodeTransform(TransformedNode, rotation, True)
+            equations.ApplyNodeTransform(TransformedNode, rotation, False)
         End If
     End Sub
 
