@@ -127,9 +127,9 @@ Friend Class SolutionImporter
                     '
                     ' Mapping vector variables to Bridador variables
                     '
-                    Dim block As FieldVariableType
-                    Dim blocking As FieldVariableType
-                    Dim blockingst As FieldVariableType
+                    Dim xVariable As FieldVariableType
+                    Dim yVariable As FieldVariableType
+                    Dim zVariable As FieldVariableType
 
                     Dim name = animfile.NodeVectorNames(vIndex)
 
@@ -137,45 +137,45 @@ Friend Class SolutionImporter
                     ' becomes three user variables, name_X, name_Y and name_Z.
                     Select Case name
                         Case "Displacement"
-                            block = FieldVariableType.DisplacementX
-                            blocking = FieldVariableType.DisplacementY
-                            blockingst = FieldVariableType.DisplacementZ
+                            xVariable = FieldVariableType.DisplacementX
+                            yVariable = FieldVariableType.DisplacementY
+                            zVariable = FieldVariableType.DisplacementZ
                         Case "Velocity"
-                            block = FieldVariableType.VelocityX
-                            blocking = FieldVariableType.VelocityY
-                            blockingst = FieldVariableType.VelocityZ
+                            xVariable = FieldVariableType.VelocityX
+                            yVariable = FieldVariableType.VelocityY
+                            zVariable = FieldVariableType.VelocityZ
                         Case "Acceleration"
-                            block = FieldVariableType.AccelerationX
-                            blocking = FieldVariableType.AccelerationY
-                            blockingst = FieldVariableType.AccelerationZ
+                            xVariable = FieldVariableType.AccelerationX
+                            yVariable = FieldVariableType.AccelerationY
+                            zVariable = FieldVariableType.AccelerationZ
                         Case "Rotational Velocity"
-                            block = FieldVariableType.AngularVelocityX
-                            blocking = FieldVariableType.AngularVelocityY
-                            blockingst = FieldVariableType.AngularVelocityZ
+                            xVariable = FieldVariableType.AngularVelocityX
+                            yVariable = FieldVariableType.AngularVelocityY
+                            zVariable = FieldVariableType.AngularVelocityZ
                         Case "Reaction Forces"
-                            block = FieldVariableType.ReactionForceX
-                            blocking = FieldVariableType.ReactionForceY
-                            blockingst = FieldVariableType.ReactionForceZ
+                            xVariable = FieldVariableType.ReactionForceX
+                            yVariable = FieldVariableType.ReactionForceY
+                            zVariable = FieldVariableType.ReactionForceZ
                         Case "Reaction Moments"
-                            block = FieldVariableType.ReactionMomentX
-                            blocking = FieldVariableType.ReactionMomentY
-                            blockingst = FieldVariableType.ReactionMomentZ
+                            xVariable = FieldVariableType.ReactionMomentX
+                            yVariable = FieldVariableType.ReactionMomentY
+                            zVariable = FieldVariableType.ReactionMomentZ
                         Case "Rotational DOF"
-                            block = FieldVariableType.RotationX
-                            blocking = FieldVariableType.RotationY
-                            blockingst = FieldVariableType.RotationZ
+                            xVariable = FieldVariableType.RotationX
+                            yVariable = FieldVariableType.RotationY
+                            zVariable = FieldVariableType.RotationZ
                         Case Else
-                            block = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable(name & "_X")
-                            blocking = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable(name & "_Y")
-                            blockingst = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable(name & "_Z")
+                            xVariable = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable(name & "_X")
+                            yVariable = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable(name & "_Y")
+                            zVariable = FieldVariableNames.GetInstance.AddOrFindUserDefinedVariable(name & "_Z")
                     End Select
 
                     For i = 0 To animfile.Nodes.Count - 1
                         Dim id = animfile.ToUserNode(i)
                         If id <= model.NumNodes Then
-                            model.TimeSteps.FieldVariables(time).NodeValue(block, id) = animfile.NodeVectorValues(vIndex, i).X
-                            model.TimeSteps.FieldVariables(time).NodeValue(blocking, id) = animfile.NodeVectorValues(vIndex, i).Y
-                            model.TimeSteps.FieldVariables(time).NodeValue(blockingst, id) = animfile.NodeVectorValues(vIndex, i).Z
+                            model.TimeSteps.FieldVariables(time).NodeValue(xVariable, id) = animfile.NodeVectorValues(vIndex, i).X
+                            model.TimeSteps.FieldVariables(time).NodeValue(yVariable, id) = animfile.NodeVectorValues(vIndex, i).Y
+                            model.TimeSteps.FieldVariables(time).NodeValue(zVariable, id) = animfile.NodeVectorValues(vIndex, i).Z
                         End If
                     Next
                 Next
