@@ -1344,13 +1344,13 @@ Friend MustInherit Class CurvedShell
     ' first two rows are kept.
     Dim eExGbar As LittleMatrix = LittleMatrix.FromRowVectors(gRst(1), gRst(2), gRst(3))
 
-    Dim cRespect = New LittleMatrix(3, Me.ThisElement.Etype)
-    cRespect.MatrixMatrixMultiply(eExGbar, Bbar, 1, False, False)
+    Dim gradientLocal = New LittleMatrix(3, Me.ThisElement.Etype)
+    gradientLocal.MatrixMatrixMultiply(eExGbar, Bbar, 1, False, False)
 
     Dim cxy = New LittleMatrix(2, Me.ThisElement.Etype)
     For row = 1 To 2
       For localNodeIter = 1 To Me.ThisElement.Etype
-        cxy(row, localNodeIter) = cRespect(row, localNodeIter)
+        cxy(row, localNodeIter) = gradientLocal(row, localNodeIter)
       Next
     Next
 
