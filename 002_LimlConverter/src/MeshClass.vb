@@ -16,9 +16,9 @@ Class MeshClass
   End Class
 
   Private Node(0) As NodeRecord
-  Private _NNGESGlobal As Integer
+  Private _NumberOfNodes As Integer
   Private _element(10000) As ElementImplementation
-  Private _NEGESGlobal As Integer
+  Private _NumberOfElements As Integer
   Public ViewChanges As ViewInvalidation
 
   Public Sub New()
@@ -30,17 +30,17 @@ Class MeshClass
   Public Function AddNode(Optional ByVal X As Double = 0, Optional ByVal Y As Double = 0, Optional ByVal Z As Double = 0) As Integer
     ViewChanges.MeshInterior = True
     ViewChanges.Manager = True
-    _NNGESGlobal += 1
+    _NumberOfNodes += 1
     ' Capacity doubles from the new count. Adding node 1 to the one-slot array resizes it to 0..2,
     ' and node 3 resizes it to 0..6.
-    If UBound(Node) < _NNGESGlobal Then
-      ReDim Preserve Node(_NNGESGlobal * 2)
+    If UBound(Node) < _NumberOfNodes Then
+      ReDim Preserve Node(_NumberOfNodes * 2)
     End If
-    Node(_NNGESGlobal) = New NodeRecord
-    Node(_NNGESGlobal).X = X
-    Node(_NNGESGlobal).Y = Y
-    Node(_NNGESGlobal).Z = Z
-    Return _NNGESGlobal
+    Node(_NumberOfNodes) = New NodeRecord
+    Node(_NumberOfNodes).X = X
+    Node(_NumberOfNodes).Y = Y
+    Node(_NumberOfNodes).Z = Z
+    Return _NumberOfNodes
   End Function
 
   Public Function ElementsConnectedToNode(ByVal nodeID As Integer) As IList(Of Integer)
@@ -51,17 +51,17 @@ Class MeshClass
   Public Sub AddElement()
     ViewChanges.MeshInterior = True
     ViewChanges.Manager = True
-    _NEGESGlobal += 1
-    If UBound(_element) < _NEGESGlobal Then
-      ReDim Preserve _element(_NEGESGlobal * 2)
+    _NumberOfElements += 1
+    If UBound(_element) < _NumberOfElements Then
+      ReDim Preserve _element(_NumberOfElements * 2)
     End If
-    _element(_NEGESGlobal) = New ElementImplementation()
+    _element(_NumberOfElements) = New ElementImplementation()
   End Sub
 
   Default Public WriteOnly Property ElementNode(ByVal elemID As Integer, ByVal localNode As Integer) As Integer
     Set(ByVal value As Integer)
       ' Node numbers outside 1 to NumberOfNodes are ignored without error.
-      If value > 0 And value <= _NNGESGlobal Then
+      If value > 0 And value <= _NumberOfNodes Then
         If _element(elemID)(localNode) <> value Then _
         ViewChanges.MeshInterior = True
         ' Detach the element from the node it replaces before attaching it to the new one, so each
@@ -150,13 +150,13 @@ Class MeshClass
 
   Public ReadOnly Property NumberOfNodes() As Integer
     Get
-      Return _NNGESGlobal
+      Return _NumberOfNodes
     End Get
   End Property
 
   Public ReadOnly Property NumberOfElements() As Integer
     Get
-      Return _NEGESGlobal
+      Return _NumberOfElements
     End Get
   End Property
 
@@ -172,7 +172,7 @@ Class MeshClass
                          ByVal importingV78File As Boolean)
     Dim NodeId As Integer
     ' Elements are always passed on. Node coordinates change only when values are not converted.
-    For ElemId As Integer = 1 To _NEGESGlobal
+    For ElemId As Integer = 1 To _NumberOfElements
       _element(ElemId).ChangeUnits(newSystem, convertValues, importingV78File)
     Next
     If convertValues Then
@@ -191,7 +191,7 @@ Class MeshClass
 
   Public Sub UpdateUnitSystem(ByVal system As UnitSystem)
     Dim elemId As Integer
-    For elemId = 1 To _NEGESGlobal
+    For elemId = 1 To _NumberOfElements
       Me.Element(elemId).UpdateUnitSystem(system)
     Next
   End Sub

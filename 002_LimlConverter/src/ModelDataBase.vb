@@ -248,7 +248,7 @@ Friend MustInherit Class ModelDataBase
         Get
 
             If DeformEnabled Or deformed Then
-                Return SuperDeform(NodeID, 1)
+                Return DeformedCoordinate(NodeID, 1)
             Else
                 Return (Mesh.X(NodeID))
             End If
@@ -261,7 +261,7 @@ Friend MustInherit Class ModelDataBase
     Property YGlobal(ByVal NodeID As Integer, Optional ByVal deformed As Boolean = False) As Double
         Get
             If DeformEnabled Or deformed Then
-                Return SuperDeform(NodeID, 2)
+                Return DeformedCoordinate(NodeID, 2)
             Else
                 Return (Mesh.Y(NodeID))
             End If
@@ -275,7 +275,7 @@ Friend MustInherit Class ModelDataBase
         Get
 
             If DeformEnabled Or deformed Then
-                Return SuperDeform(NodeID, 3)
+                Return DeformedCoordinate(NodeID, 3)
             Else
                 Return (Mesh.Z(NodeID))
             End If
@@ -289,7 +289,7 @@ Friend MustInherit Class ModelDataBase
     ''' Axes 1, 2 and 3 map to X, Y and Z, and any other axis returns 0. A deform field value of 0
     ''' or less leaves that axis undeformed.
     ''' </summary>
-    Private Function SuperDeform(ByVal nodeId As Integer, ByVal axis As Integer) As Double
+    Private Function DeformedCoordinate(ByVal nodeId As Integer, ByVal axis As Integer) As Double
         Dim c As Double
 
         Select Case axis

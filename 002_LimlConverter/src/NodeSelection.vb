@@ -215,16 +215,16 @@ Friend Class NodeSelection
         ToFacesToRemove.Clear()
 
         'remove the edges of faces that can be represented by a larger face.
-        For Each FinFaceSel As AFace In ToFaceSel
+        For Each selectedFace As AFace In ToFaceSel
             ' A flat edge is dropped when an adjacent selected face is face 5 or 6 of a flat
             ' element, or any face of a volume element.
-            If FinFaceSel.FaceID < 5 And model.Element(FinFaceSel.ElemID).IsFlat() Then
-                For Each adjaceneFace As AFace In model.AdjacentFaces(FinFaceSel)
+            If selectedFace.FaceID < 5 And model.Element(selectedFace.ElemID).IsFlat() Then
+                For Each adjaceneFace As AFace In model.AdjacentFaces(selectedFace)
                     If ToFaceSel.ContainsFace(adjaceneFace) Then
                         If ((adjaceneFace.FaceID = 5 Or adjaceneFace.FaceID = 6) And model.Element(adjaceneFace.ElemID).IsFlat()) _
                             Or model.Element(adjaceneFace.ElemID).IsVolume() Then
 
-                            ToFacesToRemove.Add(FinFaceSel)
+                            ToFacesToRemove.Add(selectedFace)
                             Exit For
                         End If
                     End If
