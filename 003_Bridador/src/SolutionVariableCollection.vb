@@ -1428,8 +1428,8 @@ Friend Class SolutionVariableCollection
 
         Dim minValue As Double = maxAndMin.DisplaySetMin(components)
         Dim maxValue As Double = maxAndMin(components)
-        Dim teksturvb As VertexBufferWrapper = MakeFieldVariables(Display, slimDXDevice, minValue, maxValue, displayName, theDisplayUnit)
-        teksturvb.RenderHudDeferred(SlimDXResources.GetInstance.Texture_Font, False)
+        Dim labelsVb As VertexBufferWrapper = MakeFieldVariables(Display, slimDXDevice, minValue, maxValue, displayName, theDisplayUnit)
+        labelsVb.RenderHudDeferred(SlimDXResources.GetInstance.Texture_Font, False)
 
         ' This is the hit area over the unit text: 9 pixels per character and 13 high, scaled like
         ' the display. "MPa" gives 27 by 13 before scaling.
