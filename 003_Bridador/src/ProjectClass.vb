@@ -919,7 +919,7 @@ Friend Class ProjectClass
 
 
     Public Function ManagerTreeNodes() As List(Of TreeNode)
-        Dim miNodes As New List(Of TreeNode)
+        Dim treeNodes As New List(Of TreeNode)
 
         'code is here to allow changes in thing order
         Dim beforeGeomNodes As New List(Of TreeNode)
@@ -935,19 +935,19 @@ Friend Class ProjectClass
             End If
         Next
 
-        miNodes.AddRange(beforeGeomNodes)
-        miNodes.Add(Geometries.ManagerTreeNode(ModelerModel))
+        treeNodes.AddRange(beforeGeomNodes)
+        treeNodes.Add(Geometries.ManagerTreeNode(ModelerModel))
 
-        miNodes.AddRange(afterGeomNodes)
-        miNodes.AddRange(_BackgroundPictures.ManagerTreeNodes())
-        miNodes.AddRange(SavedViews.ManagerTreeNodes())
+        treeNodes.AddRange(afterGeomNodes)
+        treeNodes.AddRange(_BackgroundPictures.ManagerTreeNodes())
+        treeNodes.AddRange(SavedViews.ManagerTreeNodes())
         CommonCode.GraphicsTimer?.BeginSection("ProjectClass.ManagerTreeNodes solution")
-        miNodes.AddRange(ActiveSolutionModel.ManagerTreeNodes(Me))
+        treeNodes.AddRange(ActiveSolutionModel.ManagerTreeNodes(Me))
         CommonCode.GraphicsTimer?.EndSection()
         Configurations.Manager()
         ' Clears the flag because the tree was just rebuilt.
         ViewChanges.Manager = False
-        Return miNodes
+        Return treeNodes
     End Function
 
 
@@ -1578,17 +1578,17 @@ Friend Class ProjectClass
         End If
 
         'variables that are possible and that are defined in this model.
-        Dim possiblesMapOs As New Dictionary(Of FieldVariableType, Boolean)
+        Dim definedInModel As New Dictionary(Of FieldVariableType, Boolean)
         For Each v In possibles.Keys
-            possiblesMapOs(v) = False
+            definedInModel(v) = False
             If Me.Configurations.ActiveConfiguration.SolutionModel().FieldVariableGroup.HasVariable(v) Then
-                possiblesMapOs(v) = True
+                definedInModel(v) = True
             End If
         Next
 
         'remove variables possible in other models but that are not considered in this model
-        For Each v In possiblesMapOs.Keys
-            If Not possiblesMapOs(v) Then
+        For Each v In definedInModel.Keys
+            If Not definedInModel(v) Then
                 possibles.Remove(v)
             End If
         Next
