@@ -335,13 +335,13 @@ Module SolverStatic
             If closedGapElements(gapIndex) <> isClosedNow Then changedGapCount += 1
             closedGapElements(gapIndex) = isClosedNow
         Next
-        Dim gapsUunchanged As Boolean = changedGapCount = 0
+        Dim gapsUnchanged As Boolean = changedGapCount = 0
 
 
         progress.AddConvergencePoint(totalIteration, maxDisplacementErrorForConvergence, Nothing, Nothing, Nothing, changeCount, totalCount + changedGapCount, model.ConvergenceTolerance)
 
         ' Any gap state change blocks convergence, whatever the displacement metric says.
-        Return contactsConverged And gapsUunchanged
+        Return contactsConverged And gapsUnchanged
 
     End Function
 
