@@ -145,8 +145,8 @@ Class GmshFile
                                         Dim NodeId As Integer = model.AddNode(gmshDubs(1), gmshDubs(2), gmshDubs(3))
                                         gmshToNativeNodeId(CInt(gmshDubs(0))) = NodeId
                                         If Not parametricCoordinates = 0 Then
-                                            Dim junk = ReadLineOfNumbers(reader)
-                                            junk = ReadLineOfNumbers(reader)
+                                            Dim skippedLine = ReadLineOfNumbers(reader)
+                                            skippedLine = ReadLineOfNumbers(reader)
                                         End If
                                     Next n1
                                 Else
@@ -171,10 +171,10 @@ Class GmshFile
                                         ' for curve and surface entities and a second one for
                                         ' surfaces. Points and volumes have none.
                                         If parametricCoordinates = 1 And (entityDimension = 1 Or entityDimension = 2) Then
-                                            Dim junk = ReadLineOfNumbers(reader)
+                                            Dim skippedLine = ReadLineOfNumbers(reader)
                                         End If
                                         If parametricCoordinates = 1 And entityDimension = 2 Then
-                                            Dim junk = ReadLineOfNumbers(reader)
+                                            Dim skippedLine = ReadLineOfNumbers(reader)
                                         End If
                                     Next n1
                                 End If
