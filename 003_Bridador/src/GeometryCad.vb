@@ -699,15 +699,15 @@ Friend Class GeometryCad
                 'if every meshed id is not present in the triangulation, then we need to renumber
                 For Each surfaceId In allSurfaceIds.Keys
                     Dim triExists = meshPreviewSurfaces.ContainsKey(surfaceId)
-                    Dim mesExists = meshedSurfaceIds.ContainsKey(surfaceId)
+                    Dim meshExists = meshedSurfaceIds.ContainsKey(surfaceId)
 
                     ' Any id present in only one of the two sets marks a mismatch. Those ids
                     ' are logged with "-" for the side that lacks them.
-                    If triExists And mesExists Then
+                    If triExists And meshExists Then
 
                     Else
                         badMatch = True
-                        DebugLog.GetInstance.AppendLine("      " & If(triExists, surfaceId.ToString, "-").PadRight(14, " ") & If(mesExists, surfaceId.ToString, "-").PadRight(5, " "), DebugLog.LogLevel.Info)
+                        DebugLog.GetInstance.AppendLine("      " & If(triExists, surfaceId.ToString, "-").PadRight(14, " ") & If(meshExists, surfaceId.ToString, "-").PadRight(5, " "), DebugLog.LogLevel.Info)
                     End If
                 Next
                 DebugLog.GetInstance.AppendLine("Count " & meshPreviewSurfaces.Count.ToString.PadRight(14, " ") & meshedSurfaceIds.Count.ToString.PadRight(5, " "), DebugLog.LogLevel.Info)
