@@ -28,8 +28,8 @@ Partial Friend Class frmMain
     Private Sub NewConfigurationToolStripMenuItem1_Click(sender As Object, e As EventArgs)
         ' The undo snapshot is taken before the new configuration is added, so undo removes it.
         Project.SaveForUndo()
-        Dim coni As ConfigurationClass = Project.Configurations.Add("Configuration")
-        Project.Configurations.SetActiveConfiguration(coni)
+        Dim newConfiguration As ConfigurationClass = Project.Configurations.Add("Configuration")
+        Project.Configurations.SetActiveConfiguration(newConfiguration)
         ' Contour textures and mesh geometry are invalidated before the refresh because the active
         ' configuration has changed.
         Call InvalidateContourPlotTextures()
@@ -39,11 +39,11 @@ Partial Friend Class frmMain
 
     Private Sub DeleteToolStripMenuItem_Click(sender As Object, e As EventArgs)
         Project.SaveForUndo()
-        Dim coni As ConfigurationClass = Project.Configurations.ActiveConfiguration
+        Dim configurationToDelete As ConfigurationClass = Project.Configurations.ActiveConfiguration
         ' Graphs are cleared and the view refreshed only if the deletion succeeded. Otherwise the
         ' undo snapshot is the only effect.
-        If Project.Configurations.Delete(coni) Then
-            Project.Timeline.Graphs.Clear(coni)
+        If Project.Configurations.Delete(configurationToDelete) Then
+            Project.Timeline.Graphs.Clear(configurationToDelete)
             Call InvalidateContourPlotTextures()
             InvalidateMeshGeometry()
             WindowView.RefreshAll(False, True, Nothing, True)
