@@ -333,31 +333,31 @@ Class ComponentOperations
     Shared Function SyncWithTreeSelection(selectedNodes As IEnumerable, userDeselected As Boolean) As Boolean
 
         'Check if all selected nodes are children of the same component collection and if so create list of ids.
-        Dim cops As New List(Of ComponentOperations)
+        Dim selectedComponentOps As New List(Of ComponentOperations)
         ' Any selected node that is not backed by a ComponentOperations ends the scan, and the
         ' whole selection is treated as not being component nodes.
         For Each selectedNode As TreeNode In selectedNodes
             Dim node = TryCast(selectedNode, ManagerCustomTreeNode)
-            Dim cops1 = If(node Is Nothing, Nothing, TryCast(node.OperationsObject, ComponentOperations))
-            If cops1 Is Nothing Then
-                cops = Nothing
+            Dim componentOps = If(node Is Nothing, Nothing, TryCast(node.OperationsObject, ComponentOperations))
+            If componentOps Is Nothing Then
+                selectedComponentOps = Nothing
                 Exit For
             End If
-            cops.Add(cops1)
+            selectedComponentOps.Add(componentOps)
         Next
         ' Nothing means at least one node was not a component node. An empty list means no
         ' significant nodes are selected at all.
-        If cops Is Nothing Then
+        If selectedComponentOps Is Nothing Then
             'Not the components node. Remove all component selections.
             SyncedModel = Nothing
             Return False
-        ElseIf cops.Count > 0 Then
+        ElseIf selectedComponentOps.Count > 0 Then
             'get a model
-            Dim syncModel = cops(0).Model
+            Dim syncModel = selectedComponentOps(0).Model
             'Find the set of selected component ids
             Dim componentIds As New HashSet(Of Integer)
             ' The set collapses duplicate ids, e.g. two nodes for component 3 give one entry.
-            For Each ids In cops
+            For Each ids In selectedComponentOps
                 componentIds.Add(ids.ComponentId)
             Next
             'Clear current selection
