@@ -357,8 +357,8 @@ Class ComponentOperations
             'Find the set of selected component ids
             Dim componentIds As New HashSet(Of Integer)
             ' The set collapses duplicate ids, e.g. two nodes for component 3 give one entry.
-            For Each ids In selectedComponentOps
-                componentIds.Add(ids.ComponentId)
+            For Each componentOps In selectedComponentOps
+                componentIds.Add(componentOps.ComponentId)
             Next
             'Clear current selection
             syncModel.NamedSelections.ClearCurrent()
