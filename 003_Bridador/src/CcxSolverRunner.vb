@@ -624,21 +624,21 @@ Class CcxSolverRunner
             Dim htMidSides As Dictionary(Of NodePair, Integer) = New Dictionary(Of NodePair, Integer)
             For Each elementId As Integer In htElemNumbers.Keys
                 Dim element As ElementWrapper = model.Element(elementId)
-                For lNoeud As Integer = 1 To element.Etype
+                For localNode As Integer = 1 To element.Etype
                     Dim cn1 As Integer, cn2 As Integer
-                    If element.CornerNodesOfMidsideNode(lNoeud, cn1, cn2) Then
+                    If element.CornerNodesOfMidsideNode(localNode, cn1, cn2) Then
                         Dim node1 As Integer = element(cn1)
                         Dim node2 As Integer = element(cn2)
-                        Dim midNode As Integer = element(lNoeud)
+                        Dim midNode As Integer = element(localNode)
                         htMidSides(New NodePair(node1, node2)) = midNode
                     End If
-                Next lNoeud
+                Next localNode
             Next elementId
 
-            Dim htNoeudsContact As New Dictionary(Of Integer, Integer)
+            Dim htContactNodes As New Dictionary(Of Integer, Integer)
             For Each element As Integer() In ctE
                 For n = 0 To element.GetUpperBound(0)
-                    htNoeudsContact(element(n)) = 0
+                    htContactNodes(element(n)) = 0
                 Next n
 
                 Dim countNodeElementActually As Integer = element.Length()
@@ -668,7 +668,7 @@ Class CcxSolverRunner
                     'Find midside nodes on the face
                     Dim mid As Integer
                     If htMidSides.TryGetValue(face, mid) Then
-                        htNoeudsContact.Item(mid) = 0
+                        htContactNodes.Item(mid) = 0
                     End If
                 Next face
             Next element
@@ -676,7 +676,7 @@ Class CcxSolverRunner
             ' Closed states are set only for the final step alone or when there are no time steps;
             ' otherwise the result would not match every step.
             If onlyUseFinalTimeStep Or model.TimeSteps.Count = 0 Then
-                For Each nodeId As Integer In htNoeudsContact.Keys
+                For Each nodeId As Integer In htContactNodes.Keys
                     solutionContactStates.SetState(nodeId, NodeContactState.OpenClosedType.Closed)
                 Next nodeId
             Else
