@@ -1283,13 +1283,13 @@ Friend Class ElementMatrices
             For i As Integer = 1 To numNodesFace
                 position = position.Plus(nodeCoordinates(i).Times(N(i)))
             Next
-            Dim jacobianMatricus As New VectorDouble
+            Dim dxdr As New VectorDouble
             For i As Integer = 1 To numNodesFace
-                jacobianMatricus = jacobianMatricus.Plus(nodeCoordinates(i).Times(NR(i)))
+                dxdr = dxdr.Plus(nodeCoordinates(i).Times(NR(i)))
             Next
             ' |dx/dr| is the edge length per unit parameter; a straight edge of length 2 gives 2
             ' at every point.
-            detJac = jacobianMatricus.Magnitude
+            detJac = dxdr.Magnitude
             weight = weights(gaussPoint) * detJac
             ' An axisymmetric edge sweeps a circle of 2π times the interpolated X.
             If isAxi Then
