@@ -11,8 +11,8 @@ Friend Class SolutionImporter
         ' The counts are captured before frame 1 adds nodes and elements. The new-entity
         ' thresholds below therefore use the original counts, while later model.NumNodes checks
         ' include the added nodes.
-        Dim numopts As Integer = model.NumNodes
-        Dim numopte As Integer = model.NumElements
+        Dim originalNumNodes As Integer = model.NumNodes
+        Dim originalNumElements As Integer = model.NumElements
         ' This stays Nothing until the first extra element. After that, every extra element shares
         ' one "Extra_elements" component.
         Dim extraElementsComponentId As Integer? = Nothing
@@ -56,11 +56,11 @@ Friend Class SolutionImporter
                     Dim dispVectorIndex As Integer = Array.FindIndex(animfile.NodeVectorNames, Function(input) input = "Displacement")
                     For i = 0 To animfile.Nodes.Count - 1
                         Dim id = animfile.ToUserNode(i)
-                        ' Nodes up to numopts + numExcludeNodes are assumed to exist already. The
+                        ' Nodes up to originalNumNodes + numExcludeNodes are assumed to exist already. The
                         ' undeformed position is the deformed position minus the displacement. For
                         ' example, (10,0,0) minus (2,0,0) gives (8,0,0). The throw happens only if
                         ' a new node exists and there is no displacement vector.
-                        If id > numopts + numExcludeNodes Then
+                        If id > originalNumNodes + numExcludeNodes Then
                             If dispVectorIndex = -1 Then Throw New Exception("No displacement vector. It is needed to determine the undeformed node coordinates.")
                             model.AddNode(id, animfile.Nodes(i).Minus(animfile.NodeVectorValues(dispVectorIndex, i)))
                         End If
@@ -70,7 +70,7 @@ Friend Class SolutionImporter
                         ' Element ids above the original count plus NumExtraElements are created
                         ' here. Node slots are 1-based, hence enIndex + 1. Anim node indices are
                         ' mapped to user ids.
-                        If id > numopte + reinterpretations.NumExtraElements Then
+                        If id > originalNumElements + reinterpretations.NumExtraElements Then
                             AddExtraElement(model, extraElementsComponentId, id)
                             model.ElementShape(id) = ShapeType.LINE2
                             For enIndex = 0 To 1
@@ -80,7 +80,7 @@ Friend Class SolutionImporter
                     Next
                     For i = 0 To animfile.Elements2D.GetUpperBound(0)
                         Dim id = animfile.ToUserElem2D(i)
-                        If id > numopte + reinterpretations.NumExtraElements Then
+                        If id > originalNumElements + reinterpretations.NumExtraElements Then
                             AddExtraElement(model, extraElementsComponentId, id)
                             model.ElementShape(id) = ShapeType.QUAD4
                             For enIndex = 0 To 3
@@ -90,7 +90,7 @@ Friend Class SolutionImporter
                     Next
                     For i = 0 To animfile.Elements3D.GetUpperBound(0)
                         Dim id = animfile.ToUserElem3D(i)
-                        If id > numopte + reinterpretations.NumExtraElements Then
+                        If id > originalNumElements + reinterpretations.NumExtraElements Then
                             AddExtraElement(model, extraElementsComponentId, id)
                             model.ElementShape(id) = ShapeType.HEX8
                             For enIndex = 0 To 7
