@@ -1316,17 +1316,17 @@ Class NastranWriter
                 ' the 3rd, 5th, 7th... term, so every pair of groups after the first is separated
                 ' as in the MPC continuation layout. PinnedSupport and Contact produce the same
                 ' layout, starting from a separate condensed term.
-                Dim skiped As Boolean = True
+                Dim skipped As Boolean = True
                 Dim firsttime As Boolean = True
                 For Each nd In NewTerms
-                    If skiped And Not firsttime Then
+                    If skipped And Not firsttime Then
                         entry2.AddCharacterField("") 'Gi
                         entry2.AddCharacterField("") 'Ci
                     End If
                     entry2.AddIntegerField(nd.NodeId)
                     entry2.AddIntegerField(DofDir(nd.Dof))
                     entry2.AddRealField(nd.Value)
-                    skiped = Not skiped
+                    skipped = Not skipped
                     firsttime = False
                 Next
                 AddEntry(entry2)
@@ -1369,16 +1369,16 @@ Class NastranWriter
                     entry2.AddIntegerField(NodeIdToGID(mpc.CondensedTerm.NodeId)) 'G1
                     entry2.AddIntegerField(DofDir(mpc.CondensedTerm.Dof)) 'C1
                     entry2.AddRealField(mpc.CondensedTerm.Value) 'D1
-                    Dim skiped As Boolean = False
+                    Dim skipped As Boolean = False
                     For Each nd In safe
-                        If skiped Then
+                        If skipped Then
                             entry2.AddCharacterField("") 'Gi
                             entry2.AddCharacterField("") 'Ci
                         End If
                         entry2.AddIntegerField(NodeIdToGID(nd.NodeId))
                         entry2.AddIntegerField(DofDir(nd.Dof))
                         entry2.AddRealField(nd.Value)
-                        skiped = Not skiped
+                        skipped = Not skipped
                     Next
                     AddEntry(entry2)
                     Dim AllOfMpc As New List(Of NodeDofValue)()

@@ -2161,14 +2161,14 @@ Friend Class RadiossWriter
             block.Add(RealFieldAllowZero(springYZ.Z))
             AddStarterBlock(block)
 
-            Dim properyId As Integer = GetOptionId()
-            Dim name As String = Sanitize(properyId.ToString + " " + title, 100)
-            block = New StarterBlock("/PART", properyId.ToString)
+            Dim propertyId As Integer = GetOptionId()
+            Dim name As String = Sanitize(propertyId.ToString + " " + title, 100)
+            block = New StarterBlock("/PART", propertyId.ToString)
             block.Add(StrField(name, 10))
-            block.Add(IntField(properyId))
+            block.Add(IntField(propertyId))
             block.Add(IntField(0))
             AddStarterBlock(block)
-            block = New StarterBlock("/PROP/SPR_GENE", properyId.ToString)
+            block = New StarterBlock("/PROP/SPR_GENE", propertyId.ToString)
             block.Add(StrField(name, 10))
             'mass minmum of the two is reduced
             block.Add(RealFieldAllowZero(springMinLength))
@@ -2207,7 +2207,7 @@ Friend Class RadiossWriter
 
             Dim springNodeIdsCut As New List(Of Integer)
 
-            block = New StarterBlock("/SPRING", properyId.ToString)
+            block = New StarterBlock("/SPRING", propertyId.ToString)
             For Each springNid As Integer In springNodeIdsLocal
                 ' Each spring gets its own floating node at the model node's position, so every
                 ' spring has zero length.
