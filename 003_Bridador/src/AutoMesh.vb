@@ -31,7 +31,7 @@ Class AutoMesh
         Dim LocalNodeMid As Integer
     End Structure
 
-    Private Shared Function Mesh2dBoundaryListLines(ByVal model As ModelData, ByVal elemetsToMesh As List(Of Integer), ByRef HasError As Boolean) As List(Of Mesh2dSegment)
+    Private Shared Function Mesh2dBoundaryListLines(ByVal model As ModelData, ByVal elementsToMesh As List(Of Integer), ByRef HasError As Boolean) As List(Of Mesh2dSegment)
         Dim List2d As New List(Of Mesh2dSegment)
         Dim thisSegment As Mesh2dSegment
         Dim Loops As New List(Of LoopDefinition)
@@ -43,7 +43,7 @@ Class AutoMesh
         ' This stays True unless the walk below finds every end node shared by exactly two
         ' segments.
         HasError = True
-        For Each element As Integer In elemetsToMesh
+        For Each element As Integer In elementsToMesh
             Select Case model.Element(element).Shape
                 Case ShapeType.LINE2
                     thisSegment = New Mesh2dSegment
@@ -163,9 +163,9 @@ Class AutoMesh
                     ' quarter turn counterclockwise, pointing to the left of the direction of
                     ' travel.
                     Dim elementnormalX As Double = 0
-                    Dim elemetnNormalY As Double = 0
+                    Dim elementNormalY As Double = 0
                     For j As Integer = 1 To model.Element(thisSeg.elemID).Etype
-                        elemetnNormalY += B(j) * model.Element(thisSeg.elemID).GetCoordinatesNonDeformed(j, Nothing).X
+                        elementNormalY += B(j) * model.Element(thisSeg.elemID).GetCoordinatesNonDeformed(j, Nothing).X
                         elementnormalX -= B(j) * model.Element(thisSeg.elemID).GetCoordinatesNonDeformed(j, Nothing).Y
                     Next
                     Dim x As Double = (model.Mesh.X(thisSeg.Node1) + model.Mesh.X(thisSeg.Node2)) / 2
@@ -174,7 +174,7 @@ Class AutoMesh
                     ' scales with the element size. If it lands inside, the loop interior is on
                     ' the left (Orientation 1).
                     x += elementnormalX / 10000
-                    y += elemetnNormalY / 10000
+                    y += elementNormalY / 10000
                     If PointInsideLoop(model, List2d, thisSeg.LoopID, x, y) Then
                         newLoop.Orientation = 1
                     Else

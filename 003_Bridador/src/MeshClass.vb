@@ -400,10 +400,10 @@ Friend Class MeshClass
         Next
 
         'list of nodes to delete
-        Dim nodesWillBeDeletd As New List(Of Integer)
+        Dim nodesToBeDeleted As New List(Of Integer)
         If deleteNodes Then
             Dim inUse = selectionProperties.NodesInUse
-            nodesWillBeDeletd = New List(Of Integer)
+            nodesToBeDeleted = New List(Of Integer)
             For nodeId = 1 To Me._NumberOfNodes
                 'Delete nodes only if they are not in use and they are attached
                 'only to elements to be deleted
@@ -413,7 +413,7 @@ Friend Class MeshClass
                         If Not deleted(elemId) Then notAttachedToUndeletedElements = False
                     Next
                     If notAttachedToUndeletedElements Then
-                        nodesWillBeDeletd.Add(nodeId)
+                        nodesToBeDeleted.Add(nodeId)
                     End If
                 End If
             Next
@@ -427,9 +427,9 @@ Friend Class MeshClass
         Next
 
         'delete any isolated nodes (from end to avoid a pain in the butt)
-        nodesWillBeDeletd.Sort()
-        nodesWillBeDeletd.Reverse()
-        For Each nodeId In nodesWillBeDeletd
+        nodesToBeDeleted.Sort()
+        nodesToBeDeleted.Reverse()
+        For Each nodeId In nodesToBeDeleted
             DeleteNode(nodeId, namedSelections, selectionProperties, initialConditions)
         Next
 

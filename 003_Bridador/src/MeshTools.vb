@@ -107,7 +107,7 @@ Partial Class MeshTools
                     ' corner by exactly one eligible element. In a quad patch refined by 2, an
                     ' outer corner touches 1 fine quad, an edge midpoint touches 2, and the centre
                     ' touches 4.
-                    Dim sewStarElem As Integer, sewStartNode As Integer
+                    Dim sewStartElem As Integer, sewStartNode As Integer
                     For Each nodeId In startLocalNodes.Keys
                         Dim possibleUnsewCount = 0
                         For Each eid In model.Mesh.ElementsConnectedToNode(nodeId)
@@ -117,15 +117,15 @@ Partial Class MeshTools
                                         model.Element(eid).Shape = unrefineShape AndAlso
                                         unrefinedElemIds.ContainsKey(eid) Then
                                     possibleUnsewCount += 1
-                                    sewStarElem = eid
+                                    sewStartElem = eid
                                     sewStartNode = j
                                 End If
                             End If
                         Next
                         If possibleUnsewCount = 1 AndAlso
-                            (Not unrefinedNodeElementPairs.ContainsKey(sewStarElem * maxNumNodes + sewStartNode)) Then
+                            (Not unrefinedNodeElementPairs.ContainsKey(sewStartElem * maxNumNodes + sewStartNode)) Then
                             possibleStartLocalNodeList.Add(sewStartNode)
-                            possibleStartElementIdList.Add(sewStarElem)
+                            possibleStartElementIdList.Add(sewStartElem)
                             possibleStartNodeIdList.Add(nodeId)
                             ' Only one surface seed is taken per pass. Later blocks grow from the
                             ' elements it creates.
