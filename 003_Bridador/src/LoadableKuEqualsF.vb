@@ -259,8 +259,8 @@ Friend Class LoadableKuEqualsF
         _Equations.Solve(tempFolder)
     End Sub
 
-    Public Sub AddMatrix(ByVal otherMatrix As Bridador.LoadableKuEqualsF, ByVal contantMultiple As Double)
-        _Equations.AddMatrix(otherMatrix._Equations, contantMultiple)
+    Public Sub AddMatrix(ByVal otherMatrix As Bridador.LoadableKuEqualsF, ByVal constantMultiple As Double)
+        _Equations.AddMatrix(otherMatrix._Equations, constantMultiple)
     End Sub
 
     Public Sub AddMatrixTimesOtherMatrix(ByVal otherMatrix As LoadableKuEqualsF, ByVal factors As LoadableKuEqualsF)

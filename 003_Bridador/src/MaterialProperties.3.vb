@@ -475,7 +475,7 @@ Partial Friend Class MaterialProperties
             ' Every node of every element using this material must have a prescribed temperature.
             If EMType = MaterialTypeType.TempDependentEM Then
                 ' Temperature dependent electrical materials need a temperature on every node of their elements
-                Dim nodesWithPrescribdedTemp = model.SelectionProperties.NodesWithTemperatures(model, model.DisplayCache.Poses())
+                Dim nodesWithPrescribedTemp = model.SelectionProperties.NodesWithTemperatures(model, model.DisplayCache.Poses())
                 ' Find all nodes with no temperatures
                 Dim nodesWithNoTempButElemNeedsTemp As New Dictionary(Of Integer, Integer)
                 ' Scans all elements, using the flags set while building the histogram.
@@ -483,7 +483,7 @@ Partial Friend Class MaterialProperties
                     If elemsWithMaterial(j) Then
                         ' The node loop runs from 1 to Etype.
                         For e As Integer = 1 To model.Element(j).Etype
-                            If Not nodesWithPrescribdedTemp.ContainsKey(model.ElementNode(j, e)) Then
+                            If Not nodesWithPrescribedTemp.ContainsKey(model.ElementNode(j, e)) Then
                                 ' Dictionary used as a set, so a node shared by several elements
                                 ' is listed once.
                                 nodesWithNoTempButElemNeedsTemp(model.ElementNode(j, e)) = 0

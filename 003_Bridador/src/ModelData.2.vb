@@ -542,9 +542,9 @@ Partial Class ModelData
         If sharedMaterial IsNot Nothing Then 'Selection is all one material.
             Dim copiedMaterials As New ObjectDictionary(Of MaterialProperties, MaterialProperties)
             For plyId = 1 To sharedMaterial.NumberOfPlies
-                Dim origionalMat = sharedMaterial.PlyMaterial(plyId)
+                Dim originalMat = sharedMaterial.PlyMaterial(plyId)
                 ' Each ply material is mapped to itself before AddDuplicate is called.
-                If origionalMat IsNot Nothing Then copiedMaterials(origionalMat) = origionalMat
+                If originalMat IsNot Nothing Then copiedMaterials(originalMat) = originalMat
             Next
             Components.Material(newComponentId) = Materials.AddDuplicate(sharedMaterial, copiedMaterials)
         End If
