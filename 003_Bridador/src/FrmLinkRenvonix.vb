@@ -48,7 +48,7 @@ Public Class FrmLinkRenvonix
         Dim programDir = IO.Path.Combine(directory, subFolder)
         Dim registerBAT As String = IO.Path.Combine(programDir, REGISTRATION_BAT)
 
-        Dim sucess As Boolean = False
+        Dim success As Boolean = False
         Try
             Using myProcess As New Process
                 myProcess.StartInfo.WorkingDirectory = programDir
@@ -68,12 +68,12 @@ Public Class FrmLinkRenvonix
                 If (myProcess.ExitCode <> 0) Then
                     Throw New Exception("Exit code not zero.")
                 End If
-                sucess = True
+                success = True
             End Using
         Catch
             MsgBox("Error running " & registerBAT & " as administrator.")
         End Try
-        If sucess Then
+        If success Then
             ' This must be read before the setting is overwritten below.
             Dim alreadyLinked As Boolean = Not String.IsNullOrEmpty(My.Settings.RenvonixDirectory)
             My.Settings.RenvonixDirectory = directory

@@ -7,7 +7,7 @@ Imports SlimDX.Direct3D9
 ''' </summary>
 Class UIStateClass
 
-    Public Delegate Sub DelegateIntegerVectorSub(ByVal intParameter As Integer, ByVal vectorParamater As VectorDouble)
+    Public Delegate Sub DelegateIntegerVectorSub(ByVal intParameter As Integer, ByVal vectorParameter As VectorDouble)
 
     Private _MouseMode As MouseModeType
 
