@@ -183,8 +183,8 @@ Module SolverStatic
             For elemIndex = 1 To Model.NumElements
                 'Element stiffness tension only gets done later
                 If Not IsTensionOnlyOrGap(elemIndex, Model) Then
-                    Dim keTo = ElementMatrices.ElementStiffness(Model.Element(elemIndex), Model.AnalysisType, displacement, poses(elemIndex), Model.IncompatibleModeHex8) ' Adds element geometric stiffness
-                    Equations.ApplyStiffnessMatrix(keTo)
+                    Dim ke = ElementMatrices.ElementStiffness(Model.Element(elemIndex), Model.AnalysisType, displacement, poses(elemIndex), Model.IncompatibleModeHex8) ' Adds element geometric stiffness
+                    Equations.ApplyStiffnessMatrix(ke)
                     If progress.Cancelled() Then Return False
                 End If
             Next
@@ -202,8 +202,8 @@ Module SolverStatic
             ' previous iteration's gap state therefore never accumulates, and the saved array is
             ' never modified.
             If IsTensionOnlyOrGap(elemIndex, Model) Then
-                Dim keTo = ElementMatrices.ElementStiffness(Model.Element(elemIndex), Model.AnalysisType, displacement, poses(elemIndex), Model.IncompatibleModeHex8) ' Adds element geometric stiffness
-                Equations.ApplyStiffnessMatrix(keTo)
+                Dim ke = ElementMatrices.ElementStiffness(Model.Element(elemIndex), Model.AnalysisType, displacement, poses(elemIndex), Model.IncompatibleModeHex8) ' Adds element geometric stiffness
+                Equations.ApplyStiffnessMatrix(ke)
             End If
         Next
 
@@ -302,20 +302,20 @@ Module SolverStatic
             Dim currentSpcs = contactConstraints(pertIndex)
 
             'change in number contact nodes in this constraint
-            Dim currentClos = New Dictionary(Of Integer, Integer)
+            Dim currentClosedNodes = New Dictionary(Of Integer, Integer)
             For Each name In currentSpcs.ClosedContactNodes
-                currentClos(name) = 0
+                currentClosedNodes(name) = 0
             Next
             ' changeCount counts the currently closed nodes, not the changes. totalCount counts
             ' nodes that opened or closed.
-            changeCount += currentClos.Count
+            changeCount += currentClosedNodes.Count
             ' Example: previous {3, 5} and current {5, 8} give newly closed {8} and opened {3}, so
             ' totalCount grows by 2.
-            Dim newlyClosed = currentClos.Keys.Except(closedContactNodes(pertIndex).Keys).ToList
-            Dim openedNodes = closedContactNodes(pertIndex).Keys.Except(currentClos.Keys).ToList
+            Dim newlyClosed = currentClosedNodes.Keys.Except(closedContactNodes(pertIndex).Keys).ToList
+            Dim openedNodes = closedContactNodes(pertIndex).Keys.Except(currentClosedNodes.Keys).ToList
             totalCount += newlyClosed.Count + openedNodes.Count
             closedContactNodes(pertIndex).Clear()
-            For Each node In currentClos.Keys
+            For Each node In currentClosedNodes.Keys
                 closedContactNodes(pertIndex)(node) = 0
             Next
         Next
