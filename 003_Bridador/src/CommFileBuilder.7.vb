@@ -226,8 +226,8 @@ Partial Friend Class CommFileBuilder
                 nodalLoadVector.SetTimePoint(timeIndex)
                 apply(nodalLoadVector, Function(position) LoadValue(components, time, position))
             Next
-            Dim timeful = WriteShellNodalLoad(nodalLoadVector, times, loadPrefix & loadNumber, Nothing, groupPrefix & loadNumber, comment, header, headerWritten)
-            If timeful IsNot Nothing Then loads.Add(timeful)
+            Dim timeDependentLoad = WriteShellNodalLoad(nodalLoadVector, times, loadPrefix & loadNumber, Nothing, groupPrefix & loadNumber, comment, header, headerWritten)
+            If timeDependentLoad IsNot Nothing Then loads.Add(timeDependentLoad)
 
         Else
 
