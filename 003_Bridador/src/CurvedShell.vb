@@ -446,9 +446,9 @@ Friend MustInherit Class CurvedShell
           ' ContractTensorIndices, so each off-diagonal component counts twice as the full tensor
           ' transformation requires.
           Dim mapped As Integer = CommonUtilities.ContractTensorIndices(row, col)
-          Dim transfomFactor As Double = transform(tensorRow, row) * transform(tensorCol, col)
+          Dim transformFactor As Double = transform(tensorRow, row) * transform(tensorCol, col)
           For colBar = 1 To Me.DofsPerNode * Me.ThisElement.Etype
-            Bbar(voigtRowIndex, colBar) += B(mapped, colBar) * transfomFactor
+            Bbar(voigtRowIndex, colBar) += B(mapped, colBar) * transformFactor
           Next
         Next
       Next
