@@ -772,7 +772,7 @@ Partial Class MeshTools
         End If
         ' Poses are computed once and reused in every pass.
         Dim edp = model.ElementPoses(Nothing, Nothing)
-        Dim nUndisolvableBadJacobians As Integer = 0
+        Dim straightenedCount As Integer = 0
 
         Dim thisMaybeUnsolvableEs As New List(Of Integer)
         Dim lastMaybeUnsolvableEs As List(Of Integer)
@@ -790,11 +790,11 @@ Partial Class MeshTools
             Next
             For Each eid In thisMaybeUnsolvableEs
                 StraightenMidsideNodes(model, eid)
-                nUndisolvableBadJacobians += 1
+                straightenedCount += 1
             Next
         Loop While Not thisMaybeUnsolvableEs.SequenceEqual(lastMaybeUnsolvableEs)
 
-        Return nUndisolvableBadJacobians
+        Return straightenedCount
     End Function
 #End Region
 
