@@ -64,7 +64,7 @@ Friend Class InpBlockNode
         End If
 
         Dim readNode As OneNode
-        Dim coordDescartes As VectorDouble
+        Dim coordCartesian As VectorDouble
         Dim coordCustom As VectorDouble
         For Each line In coordsData
             ' Missing coordinate fields default to 0, so a line holding only an id places the
@@ -88,21 +88,21 @@ Friend Class InpBlockNode
             ' (0, 2, 5).
             Select Case coordSystem
                 Case "C"
-                    coordDescartes.X = coordCustom.X * Math.Cos(coordCustom.Y * Math.PI / 180)
-                    coordDescartes.Y = coordCustom.X * Math.Sin(coordCustom.Y * Math.PI / 180)
-                    coordDescartes.Z = coordCustom.Z
+                    coordCartesian.X = coordCustom.X * Math.Cos(coordCustom.Y * Math.PI / 180)
+                    coordCartesian.Y = coordCustom.X * Math.Sin(coordCustom.Y * Math.PI / 180)
+                    coordCartesian.Z = coordCustom.Z
                 ' SYSTEM=S reads radius, azimuth in degrees, and elevation in degrees measured
                 ' from the XY plane. For example, 1, 0, 90 gives about (0, 0, 1).
                 Case "S"
-                    coordDescartes.X = coordCustom.X * Math.Cos(coordCustom.Z * Math.PI / 180) * Math.Cos(coordCustom.Y * Math.PI / 180)
-                    coordDescartes.Y = coordCustom.X * Math.Cos(coordCustom.Z * Math.PI / 180) * Math.Sin(coordCustom.Y * Math.PI / 180)
-                    coordDescartes.Z = coordCustom.X * Math.Sin(coordCustom.Z * Math.PI / 180)
+                    coordCartesian.X = coordCustom.X * Math.Cos(coordCustom.Z * Math.PI / 180) * Math.Cos(coordCustom.Y * Math.PI / 180)
+                    coordCartesian.Y = coordCustom.X * Math.Cos(coordCustom.Z * Math.PI / 180) * Math.Sin(coordCustom.Y * Math.PI / 180)
+                    coordCartesian.Z = coordCustom.X * Math.Sin(coordCustom.Z * Math.PI / 180)
                 ' Any other SYSTEM value, including none, is taken as Cartesian.
                 Case Else
-                    coordDescartes = coordCustom
+                    coordCartesian = coordCustom
             End Select
             readNode.NodeId = ValInt(line(0))
-            readNode.Coordinates = coordDescartes
+            readNode.Coordinates = coordCartesian
             nodes.Add(readNode)
         Next line
     End Sub
