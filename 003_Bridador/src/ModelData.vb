@@ -162,12 +162,12 @@ Partial Friend Class ModelData
                             Mesh.AddElement()
                         Next
 
-                        Dim tmpts As String = xpiter.Current.GetAttribute("shape", "")
-                        If tmpts.ToLower.Trim = "quad9" Then
+                        Dim shapeName As String = xpiter.Current.GetAttribute("shape", "")
+                        If shapeName.ToLower.Trim = "quad9" Then
                             FoundQuad9 = True
                             ElementShape(eid) = ShapeType.QUAD8
                         Else
-                            ElementShape(eid) = ElementWrapper.ShapeByName(tmpts)
+                            ElementShape(eid) = ElementWrapper.ShapeByName(shapeName)
                         End If
                         Dim BreakUps As String() = Split(xpiter.Current.GetAttribute("nodes", ""), " ")
                         For i = 1 To Mesh.Element(eid).EType
