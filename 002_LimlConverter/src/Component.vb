@@ -62,9 +62,9 @@ Friend Class Component
             ' Each channel is scaled by 160/256 + 204/256 and capped at 255. For example 200 gives
             ' 125 + 159 = 284, which is capped to 255.
             Dim mainMaterialColor As Drawing.Color = Drawing.Color.FromArgb(255, _
-                CInt(Math.Min(CInt(Me._Color.R) * aSpecularColor.R \ 256 + CInt(Me._Color.R) * aDiffuseColor.R \ 256, 255)), _
-                CInt(Math.Min(CInt(Me._Color.G) * aSpecularColor.G \ 256 + CInt(Me._Color.G) * aDiffuseColor.G \ 256, 255)), _
-                CInt(Math.Min(CInt(Me._Color.B) * aSpecularColor.B \ 256 + CInt(Me._Color.B) * aDiffuseColor.B \ 256, 255)))
+                Math.Min(CInt(Me._Color.R) * aSpecularColor.R \ 256 + CInt(Me._Color.R) * aDiffuseColor.R \ 256, 255), _
+                Math.Min(CInt(Me._Color.G) * aSpecularColor.G \ 256 + CInt(Me._Color.G) * aDiffuseColor.G \ 256, 255), _
+                Math.Min(CInt(Me._Color.B) * aSpecularColor.B \ 256 + CInt(Me._Color.B) * aDiffuseColor.B \ 256, 255))
             ' This nudges the result one blue step off fuchsia so it never equals Color.Fuchsia.
             If mainMaterialColor.ToArgb = Drawing.Color.Fuchsia.ToArgb Then
                 mainMaterialColor = Drawing.Color.FromArgb(255, 255, 0, 254)

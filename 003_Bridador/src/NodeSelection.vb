@@ -248,7 +248,7 @@ Friend Class NodeSelection
             If incidentElementIds.Count >= 1 Then
                 Dim groupGeomId = model.Components.LinkedGeomId(model.Element(incidentElementIds(0)).ComponentId)
                 If groupGeomId > 0 AndAlso TypeOf CommonCode.Project.Geometry.GetByGeomId(groupGeomId) Is GeometryCad Then
-                    Dim group = DirectCast(CommonCode.Project.Geometry.GetByGeomId(groupGeomId), GeometryCad)
+                    Dim group = CommonCode.Project.Geometry.GetByGeomId(groupGeomId)
                     Dim meanSize = 0.0
                     For Each eid In incidentElementIds
                         meanSize += model.Element(eid).LinearSize

@@ -126,7 +126,7 @@ Friend Class StressLinearization
                             End If
                             stress += StressAtNode * ShapeFunctions(i)
                         Next
-                        LocalStressInGlobalAxes.Add(CDbl(stress))
+                        LocalStressInGlobalAxes.Add(stress)
                     Next
 
                     ' The six values are in the order XX, YY, ZZ, XY, YZ, ZX given by

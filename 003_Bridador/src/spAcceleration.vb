@@ -87,7 +87,7 @@ Friend Class spAcceleration
             ' result back.
             SelectionPropertyHelper.ChangeNamedSelection(tmp, namedSelections, t.cboNS)
             NamedSelection = tmp
-            ScalarValue = New LoadScalar(QuantityType.Acceleration, CType(t.LoadControls(0), ILoadComponentEditor), CType(Nothing, UnitChooserControl))
+            ScalarValue = New LoadScalar(QuantityType.Acceleration, t.LoadControls(0), CType(Nothing, UnitChooserControl))
             Return True
         Else
             Return False
