@@ -28,7 +28,7 @@ Public Module MainInterface
             Catch ex As Exception
                 If Not silent Then MsgBox("Error opening file " & FileName & Chr(13) + Chr(10) + Chr(13) + Chr(10) + ex.Message)
             End Try
-            If Not silent AndAlso (CommonCode.Project.CameFromV78File) Then
+            If Not silent AndAlso CommonCode.Project IsNot Nothing AndAlso CommonCode.Project.CameFromV78File Then
                 Dim myDialog As New frmImportv78
                 myDialog.ShowDialog()
             End If
