@@ -341,11 +341,30 @@ Partial Friend Class CommFileBuilder
             Return Nothing
         End If
 
-        Dim groupsOfNodesFunc =
+        ' Element groups carry a distributed beam force and node groups a nodal force, each on a
+        ' mesh group named prefix, load number and group number, e.g. "lforce_1_1".
+        Dim groupsFunc =
             Function() As List(Of LoadTarget)
-                Return groupsOfNodes.Cast(Of LoadTarget).ToList()
+                Dim targets As New List(Of LoadTarget)
+                For groupNumber = 1 To groupsOfElements.Count
+                    Dim groupIndex = Mesh.AddGroup(elementGroupPrefix & loadNumber & "_" & groupNumber)
+                    For Each elemId In groupsOfElements(groupNumber - 1).Ids
+                        Mesh.AddCellToGroups(elemId, groupIndex)
+                    Next
+                    targets.Add(New LoadTarget With {.Keyword = "FORCE_POUTRE", .GroupKeyword = "GROUP_MA", .GroupName = Mesh(groupIndex),
+                                                     .Factor = groupsOfElements(groupNumber - 1).Factor, .Position = groupsOfElements(groupNumber - 1).Position})
+                Next
+                For groupNumber = 1 To groupsOfNodes.Count
+                    Dim groupIndex = Mesh.AddNodeGroup(nodeGroupPrefix & loadNumber & "_" & groupNumber)
+                    For Each nodeId In groupsOfNodes(groupNumber - 1).Ids
+                        Mesh.AddNodeToGroups(nodeId, groupIndex)
+                    Next
+                    targets.Add(New LoadTarget With {.Keyword = "FORCE_NODALE", .GroupKeyword = "GROUP_NO", .GroupName = Mesh(groupIndex),
+                                                     .Factor = groupsOfNodes(groupNumber - 1).Factor, .Position = groupsOfNodes(groupNumber - 1).Position})
+                Next
+                Return targets
             End Function
-        Return WriteLoad(displayName, loadVector, groupsOfNodesFunc, {"FX", "FY", "FZ"}, loadPrefix, functionPrefix, loadNumber, header, headerWritten, sampledTimes)
+        Return WriteLoad(displayName, loadVector, groupsFunc, {"FX", "FY", "FZ"}, loadPrefix, functionPrefix, loadNumber, header, headerWritten, sampledTimes)
     End Function
 
     Private Function SampledTimePoints(components As List(Of ILoadComponent), positions As IEnumerable(Of VectorDouble)) As TimePoints

@@ -335,6 +335,39 @@ Public Class FileFormatTests
     End Sub
 
     ''' <summary>
+    ''' A 1 kN force on the two beam elements of a 1 m steel bar is written to code_aster as a
+    ''' distributed beam force on one group of both elements.
+    ''' </summary>
+    <Fact>
+    Public Sub CodeAsterBeamForceIsWrittenOnItsElements()
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.AnalysisType = AnalysisTypeType.Nonlinear3D
+        Dim mw As New Api.Application(True)
+        Dim n As Integer() = {model.AddNode(0, 0, 0), model.AddNode(0.5, 0, 0), model.AddNode(1, 0, 0)}
+        Dim beams = model.NamedSelections.AddElementSelection("beams")
+        model.NamedSelections.AddElement(model, beams, mw.new_element("line2", {n(0), n(1)}))
+        model.NamedSelections.AddElement(model, beams, mw.new_element("line2", {n(1), n(2)}))
+        Dim steel As String = mw.new_material("steel")
+        mw.set_material_type(steel, "mechanical", "isotropic")
+        mw.set_material_property(steel, "youngsmodulus", YoungsModulus)
+        mw.set_material_property(steel, "poissonratio", 0.3)
+        mw.set_material_type(steel, "geometric", "rectbar")
+        mw.set_material_property(steel, "recta", Side)
+        mw.set_material_property(steel, "rectb", Side)
+        mw.set_material(mw.components()(0), steel)
+        Dim root = model.NamedSelections.AddNodeSelection("root")
+        model.NamedSelections.AddNode(model, root, n(0))
+        model.SelectionProperties.Add(New spFixedSupport(root, model.Configurations))
+        model.SelectionProperties.Add(New spForce(beams, New VectorDouble(0, 0, -1000), model.Configurations))
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_beamforce.comm")
+
+        CodeAsterStudyFiles.Write(model, Global.Bridador.CommonCode.Project.SolutionObjects, fileName)
+
+        Assert.Contains("    FORCE_POUTRE=_F(GROUP_MA='lforce_1_1', FZ=", File.ReadAllText(fileName))
+    End Sub
+
+    ''' <summary>
     ''' A picture opened without dialogs, as a script's open() does, stays in the project and is
     ''' saved with it.
     ''' </summary>
