@@ -213,8 +213,8 @@ Partial Friend Class CommFileBuilder
 
         If selection.MatchesType(SelectionType.Elements) Then
             ' The total includes springs, 6 DOF springs and shells, which get no factor below, so
-            ' the beam and truss fractions can sum to less than 1. Beams of volume 2 and 6 alone
-            ' give factors 0.25 and 0.75.
+            ' the truss fractions can sum to less than 1. Trusses of volume 2 and 6 alone give
+            ' factors 0.25 and 0.75; a beam takes its force per length, its area over the total.
             Dim totalVolume As Double = 0
             For Each elementId In Model.NamedSelections.ElementsInSelection(Model, False, selection)
                 CheckBeamForceElement(force, elementId, True)
@@ -240,7 +240,7 @@ Partial Friend Class CommFileBuilder
                 If IsExportedTruss(element) Then
                     AddTrussLineFactor(elementId, Volume / totalVolume, factorByNode, nodeOrder, Nothing)
                 Else
-                    AddFactor(factorByElement, elementOrder, elementId, Volume / totalVolume)
+                    AddFactor(factorByElement, elementOrder, elementId, material.CalcProp(MaterialProp.CrossSection, False) / totalVolume)
                 End If
             Next
 

@@ -364,7 +364,8 @@ Public Class FileFormatTests
 
         CodeAsterStudyFiles.Write(model, Global.Bridador.CommonCode.Project.SolutionObjects, fileName)
 
-        Assert.Contains("    FORCE_POUTRE=_F(GROUP_MA='lforce_1_1', FZ=", File.ReadAllText(fileName))
+        ' 1 kN over the 1 m of beam is 1000 N per metre on each element.
+        Assert.Contains("    FORCE_POUTRE=_F(GROUP_MA='lforce_1_1', FZ=-1000),", File.ReadAllText(fileName))
     End Sub
 
     ''' <summary>
