@@ -764,8 +764,12 @@ Friend Class InpModel
                     Case ShapeType.WEDGE15
                         etype = InpElementType.C3D15
                     Case ShapeType.HEX8
-                        ' HEX8 always maps to C3D8I in these analyses, whatever flags are passed.
-                        etype = InpElementType.C3D8I
+                        ' HEX8 maps to C3D8I with incompatible modes on and to C3D8 otherwise.
+                        If incompatibleModeHex8 Then
+                            etype = InpElementType.C3D8I
+                        Else
+                            etype = InpElementType.C3D8
+                        End If
                     Case ShapeType.MaxShape
                         etype = InpElementType.C3D20
                 End Select

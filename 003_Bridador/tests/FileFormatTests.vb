@@ -269,6 +269,19 @@ Public Class FileFormatTests
     End Sub
 
     ''' <summary>
+    ''' A hex8 in a 3D static analysis is written to CalculiX as the incompatible-mode type only
+    ''' while the model's incompatible-mode option is on.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculixHex8TypeFollowsTheIncompatibleModeOption()
+        Dim inp As New InpModel
+        For Each incompatible In {True, False}
+            Dim type = inp.ChooseElementType(AnalysisTypeType.Static3D, ShapeType.HEX8, False, False, False, False, False, False, False, False, incompatible)
+            Assert.Equal(If(incompatible, "C3D8I", "C3D8"), type.ToString())
+        Next
+    End Sub
+
+    ''' <summary>
     ''' One 1 m × 0.1 m quad8 steel shell, 2 mm thick, in a new project for code_aster (nonlinear
     ''' 3D); returns its .comm text after the properties are added by addProperties.
     ''' </summary>
