@@ -534,10 +534,9 @@ Class NastranSolverRunner
                     End If
                 End If
 
-                ' The zeroing is gated by ReactionForceMag. The contributions below also require
-                ' ReactionMomentMag not to be excluded, so excluding only that one leaves all
-                ' moments at 0.
-                If (reader.SpcMoments IsNot Nothing Or reader.MpcMoments IsNot Nothing) And Not Reinterpretations.ExcludeMacros.Contains(FieldVariableType.ReactionForceMag) Then
+                ' Moments are zeroed and then summed as the forces above, gated by
+                ' ReactionMomentMag.
+                If (reader.SpcMoments IsNot Nothing Or reader.MpcMoments IsNot Nothing) And Not Reinterpretations.ExcludeMacros.Contains(FieldVariableType.ReactionMomentMag) Then
                     For n As Integer = 1 To SolvingModel.NumNodes
                         SolvingModel.FieldVariables.NodeValue(FieldVariableType.ReactionMomentX, n) = 0.0
                         SolvingModel.FieldVariables.NodeValue(FieldVariableType.ReactionMomentY, n) = 0.0
