@@ -642,9 +642,9 @@ Class CcxSolverRunner
                 Next n
 
                 Dim countNodeElementActually As Integer = element.Length()
-                Dim faceNodeNumbers As NodePair()
+                Dim faceNodeNumbers As NodePair() = {}
                 ' Six nodes form two triangles and eight nodes two quads; each edge is checked for
-                ' a midside node.
+                ' a midside node. Other counts check none.
                 Select Case countNodeElementActually
                     Case 6
                         faceNodeNumbers = {New NodePair(element(0), element(1)),

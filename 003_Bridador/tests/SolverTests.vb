@@ -689,4 +689,31 @@ Public Class SolverTests
         Assert.False(solved)
         Assert.Contains("Error: *DISTRIBUTING can only be used with the CCX solver.", messages)
     End Sub
+
+    ''' <summary>
+    ''' A four-node contact element (node to surface) in CalculiX's .cel file, with the convergence
+    ''' record counting it, gives closed states to its nodes.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculixFourNodeContactElementClosesItsNodes()
+        Global.Bridador.CommonCode.Project = New ProjectClass
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        For i = 1 To 4
+            model.AddNode(i, 0, 0)
+        Next
+        Dim directory As String = Path.Combine(Path.GetTempPath(), "bridador_cel")
+        IO.Directory.CreateDirectory(directory)
+        File.WriteAllLines(Path.Combine(directory, "job.cel"), {"*ELEMENT,TYPE=C3D4,ELSET=contactelements_st1_in1_at1_it1", "4,11,13,12,5"})
+        File.WriteAllLines(Path.Combine(directory, "job.cvg"), {"STEP INC ATT ITER CONT.EL", "1 1 1 1 1 0 0 0 0"})
+        Dim reinterpretations As New CcxReinterpretations With {.HasElasticContact = True}
+        reinterpretations.CreateModelToSolutionNodeIdMap(Nothing, New Dictionary(Of Integer, Integer) From {{11, 1}, {13, 2}, {12, 3}, {5, 4}})
+        Dim runner As New CcxSolverRunner(New SplitContainer, New Label, New Button, Sub(sender, e) Return, "job", directory, True)
+        Dim states As New NodeContactState
+
+        GetType(CcxSolverRunner).GetMethod("GetElasticContactStates", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(runner, {model, reinterpretations, states, False, True})
+
+        For node = 1 To 4
+            Assert.Equal(NodeContactState.OpenClosedType.Closed, states.GetState(node))
+        Next
+    End Sub
 End Class
