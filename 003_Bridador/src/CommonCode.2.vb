@@ -159,8 +159,9 @@ Module CommonCode
                 CleanUpOldTempFolders()
                 CheckForAutosaves()
                 Dim ProjectInfo As ProjectClass = Nothing
-                ' In GUI mode only the first file of a wildcard match is opened.
-                If args.Count = 1 Then
+                ' In GUI mode only the first file of a wildcard match is opened. A wildcard that
+                ' matches no file starts with the default model, as a failed open does.
+                If args.Count = 1 AndAlso fileNameList.Count > 0 Then
                     ' The dialogs of the file's opening run on the main window's thread through its
                     ' handle, so the handle is made here.
                     Dim mainWindowHandle As IntPtr = frmMain.Handle

@@ -147,4 +147,30 @@ Public Class CommandLineTests
         End Using
         Assert.True(asked)
     End Sub
+
+    ''' <summary>
+    ''' The GUI start with a wildcard that matches no file opens the main window on the default
+    ''' model (titled with the version) and shows no error dialog.
+    ''' </summary>
+    <Fact>
+    Public Sub GuiStartWithUnmatchedWildcardOpensTheMainWindow()
+        Dim folder = FolderWith()
+        Dim start As New System.Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Bridador.exe") & """ *.liml") With {
+            .WorkingDirectory = folder, .UseShellExecute = False}
+        start.EnvironmentVariables("TEMP") = folder
+        Dim titles As New List(Of String)
+        Using child As System.Diagnostics.Process = System.Diagnostics.Process.Start(start)
+            Try
+                Dim waited = System.Diagnostics.Stopwatch.StartNew()
+                While Not titles.Any(Function(t) t = "Error" OrElse t.StartsWith("Bridador ")) AndAlso waited.ElapsedMilliseconds < 60000
+                    Threading.Thread.Sleep(200)
+                    titles = WindowTitles()
+                End While
+            Finally
+                child.Kill()
+            End Try
+        End Using
+        Assert.DoesNotContain("Error", titles)
+        Assert.Contains(titles, Function(t) t.StartsWith("Bridador "))
+    End Sub
 End Class
