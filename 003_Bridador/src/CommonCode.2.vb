@@ -783,12 +783,12 @@ Module CommonCode
             Using writer As Xml.XmlWriter = Xml.XmlWriter.Create(outputFileName)
                 While reader.Read()
                     ' The name is compared with the qualified name, so "results" elements are
-                    ' dropped at any depth. Skip moves past the whole subtree.
-                    If reader.NodeType = Xml.XmlNodeType.Element And reader.Name = "results" Then
+                    ' dropped at any depth. Skip moves past the whole subtree onto the next node,
+                    ' which is then handled here too rather than passed over by Read.
+                    While reader.NodeType = Xml.XmlNodeType.Element And reader.Name = "results"
                         reader.Skip()
-                    Else
-                        CommonCode.WriteShallowNode(reader, writer)
-                    End If
+                    End While
+                    CommonCode.WriteShallowNode(reader, writer)
                 End While
             End Using
         End Using

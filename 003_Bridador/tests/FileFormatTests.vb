@@ -549,4 +549,23 @@ Public Class FileFormatTests
         Assert.Equal(4, model.NumElements)
     End Sub
 
+    ''' <summary>
+    ''' Removing the results from a solved file written without indentation, with the solutions of
+    ''' two configurations, keeps both solutions under the root.
+    ''' </summary>
+    <Fact>
+    Public Sub RemoveSolutionKeepsTheSolutionsApart()
+        Dim doc = Xml.Linq.XDocument.Load(DataFile("cantilever_solved.liml"))
+        doc.Root.Add(New Xml.Linq.XElement(doc.Root.Element("solution")))
+        Dim solved As String = Path.Combine(Path.GetTempPath(), "bridador_two_solutions.liml")
+        doc.Save(solved, Xml.Linq.SaveOptions.DisableFormatting)
+        Dim cleared As String = Path.Combine(Path.GetTempPath(), "bridador_cleared.liml")
+
+        CommonCode.RemoveSolution(solved, cleared)
+
+        Dim root = Xml.Linq.XDocument.Load(cleared).Root
+        Assert.Equal(2, root.Elements("solution").Count())
+        Assert.Empty(root.Descendants("results"))
+    End Sub
+
 End Class
