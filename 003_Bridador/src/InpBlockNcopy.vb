@@ -143,10 +143,11 @@ Friend Class InpBlockNcopy
 
             For Each nodeId As Integer In model.NodeSets.GetSet(OldSetName).Items()
                 Dim nodeCoords As VectorDouble = model(nodeId)
-                ' The shift is added once, before the first rotation.
-                nodeCoords = nodeCoords.Plus(TranslationVector)
 
                 For i = 1 To Multiple
+                    ' Each pass shifts the previous copy before rotating it, so with a shift of 1
+                    ' and MULTIPLE=3 the copies sit 1, 2 and 3 away.
+                    nodeCoords = nodeCoords.Plus(TranslationVector)
                     ' Moving to the axis point A, rotating and moving back rotates about the axis
                     ' through A. Each pass rotates the previous copy, so with 30 degrees and
                     ' MULTIPLE=3 the copies sit at 30, 60 and 90 degrees.

@@ -498,6 +498,22 @@ Public Class FileFormatTests
         Assert.Equal(OrientationType.DefaultWay, model.Element(1).PerElementOrientation.OrientationWay)
     End Sub
 
+    ''' <summary>
+    ''' *NCOPY with SHIFT and MULTIPLE=2 steps each copy on by the shift from the one before: a
+    ''' square copied twice 1 up gives two hex8 layers, 2 high.
+    ''' </summary>
+    <Fact>
+    Public Sub InpNcopyStepsEachCopyByTheShift()
+        Dim fileName = TempFile("bridador_ncopy.inp",
+            "*NODE,NSET=N", "1,0,0,0", "2,1,0,0", "3,1,1,0", "4,0,1,0",
+            "*NCOPY,CHANGENUMBER=4,OLDSET=N,SHIFT,MULTIPLE=2", "0,0,1",
+            "*ELEMENT,TYPE=C3D8,ELSET=E", "1,1,2,3,4,5,6,7,8", "2,5,6,7,8,9,10,11,12")
+
+        Dim model As ModelData = New ProjectClass(fileName, True, Meters()).ModelerModel
+
+        Assert.Equal({0.0, 1.0, 2.0}, model.AllNodeIds().Select(Function(n) model.Mesh.Z(n)).Distinct().OrderBy(Function(z) z))
+    End Sub
+
     ''' A 13-node pyramid, its base fixed and 1 kN down on its apex, is written as the degenerate
     ''' 20-node hex CalculiX takes (apex on the top corners and top edges, the apex-edge mid-side
     ''' nodes on the vertical edges), and CalculiX solves it.
