@@ -282,23 +282,40 @@ Friend Class IntegrationPointsTri6
         Return ElementStressFunctions.ExtrapolateToNodes(elementShape, valuesAtIntegrationPoints, Me, natR, natS)
     End Function
     ''' <summary>
-    ''' Same scaling about the centroid as in IntegrationPointsTri3. Example: a value of 0.0916
-    ''' maps to (0.0916 - 1/3) * 2 + 1/3, about -0.150.
+    ''' Unlike IntegrationPointsTri3, the nodes keep their own natural coordinates: the six points
+    ''' are not the TRI6 nodes moved by one map, and ShapeFunctions below interpolates through the
+    ''' points themselves.
     ''' </summary>
     Private Sub FindNodeCoordinates(elementShape As ShapeType, ByRef R() As Double, ByRef S() As Double)
         Dim eType = ElementImplementation.EType(elementShape)
         ReDim R(eType)
         ReDim S(eType)
         For nodeNo = 1 To eType
-            R(nodeNo) = (ElementWrapper.Node_R(elementShape, nodeNo) - 1 / 3) * 2 + 1 / 3
-            S(nodeNo) = (ElementWrapper.Node_S(elementShape, nodeNo) - 1 / 3) * 2 + 1 / 3
+            R(nodeNo) = ElementWrapper.Node_R(elementShape, nodeNo)
+            S(nodeNo) = ElementWrapper.Node_S(elementShape, nodeNo)
         Next
     End Sub
     Function ShapeFunctions(R As Double, S As Double, T As Double) As Double() Implements IIntegrationPoints.ShapeFunctions
-        ' Seven slots: index 0 is unused and 1 to 6 hold the TRI6 shape functions. This ties
-        ' the point count to the TRI6 node count.
-        Dim shapeFn(NumPoints()) As Double
+        ' Seven slots: index 0 is unused and 1 to 6 first hold the TRI6 shape functions at (R, S).
+        ' They are then turned into the quadratics that are 1 at one integration point and 0 at
+        ' the other five, so a quadratic field is reproduced exactly. a(k, p) holds TRI6 function
+        ' k at point p, and a * result = shapeFn is solved by Gauss-Jordan elimination; no pivot
+        ' of this fixed matrix is near zero, so no rows are swapped.
+        Dim shapeFn(NumPoints()) As Double, atPoint(NumPoints()) As Double, a(NumPoints(), NumPoints()) As Double
         ElementWrapper.ShapeFunctions(R, S, T, shapeFn, ShapeType.TRI6)
+        For pointNo = 1 To NumPoints()
+            ElementWrapper.ShapeFunctions(Me.R(pointNo), Me.S(pointNo), 0, atPoint, ShapeType.TRI6)
+            For k = 1 To NumPoints() : a(k, pointNo) = atPoint(k) : Next
+        Next
+        For col = 1 To NumPoints()
+            For row = 1 To NumPoints()
+                If row = col Then Continue For
+                Dim factor = a(row, col) / a(col, col)
+                For j = col To NumPoints() : a(row, j) -= factor * a(col, j) : Next
+                shapeFn(row) -= factor * shapeFn(col)
+            Next
+        Next
+        For pointNo = 1 To NumPoints() : shapeFn(pointNo) /= a(pointNo, pointNo) : Next
         Return shapeFn
     End Function
     Function ShapeFunctionDerivativeR(R As Double, S As Double, T As Double) As Double() Implements IIntegrationPoints.ShapeFunctionDerivativeR

@@ -148,4 +148,20 @@ Public Class ModelCoreTests
         Assert.Equal(3.0, masses.Vector(1, PointLoad.PointLoadType.DisplX), 12)
     End Sub
 
+    <Fact>
+    Public Sub SixPointTriangleValuesExtrapolateToTheTri6Nodes()
+        ' A linear and a quadratic field sampled at the six points come back exactly at the nodes.
+        Dim points = IntegrationPointsTri6.GetInstance()
+        For Each field As Func(Of Double, Double, Double) In {Function(r, s) 1 + 2 * r - 3 * s, Function(r, s) 1 + 2 * r - 3 * s + 4 * r * r - 5 * r * s + 6 * s * s}
+            Dim sampled(6) As Double
+            For p = 1 To 6
+                sampled(p) = field(points.R(p), points.S(p))
+            Next
+            Dim atNodes = points.ExtrapolateToNodes(ShapeType.TRI6, sampled)
+            For n = 1 To 6
+                Assert.Equal(field(ElementWrapper.Node_R(ShapeType.TRI6, n), ElementWrapper.Node_S(ShapeType.TRI6, n)), atNodes(n), 9)
+            Next
+        Next
+    End Sub
+
 End Class
