@@ -72,10 +72,11 @@ Class PropagateShellOrientation
 		End Select
 		crossNormals = normal1.Cross(normal2)
 		crossNormals.Normalize()
-		' Parallel normals give a zero cross product, so X becomes the axis. For equal normals phi
-		' is then 0, and U is copied unchanged.
+		' Parallel normals give a zero cross product, so the start's U axis becomes the axis. For
+		' equal normals phi is then 0, and for opposite normals pi; either way U is copied
+		' unchanged and stays in the shared plane.
 		If (CommonUtilities.isNaNOrInfinity(crossNormals.X)) Or (CommonUtilities.isNaNOrInfinity(crossNormals.Y)) Or (CommonUtilities.isNaNOrInfinity(crossNormals.Z)) Or (crossNormals.Magnitude = 0) Then
-			crossNormals = VectorDouble.UnitAxis(AxisType.X)
+			crossNormals = ElementMatrices.ShellUAxis(normal1.Normalized(), startElement.PerElementOrientation, startElement.Shape, startElement.GetAllCoordinates())
 		End If
 		Dim phi As Double
 		phi = Math.Acos(normal1.Dot(normal2))

@@ -164,4 +164,21 @@ Public Class ModelCoreTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub OrientationPropagatesInThePlaneOfAFlippedNeighbour()
+        ' Two triangles in the plane x + y = 0 whose shared edge runs the same way in both, so
+        ' their normals are opposite. The neighbour's U must lie in that plane.
+        Dim project As New ProjectClass
+        Global.Bridador.CommonCode.Project = project
+        Dim model = project.ModelerModel
+        Dim p1 = model.AddNode(0, 0, 0), p2 = model.AddNode(1, -1, 0), p3 = model.AddNode(0, 0, 1), p4 = model.AddNode(1, -1, 1)
+        model.Mesh.AddElement(ShapeType.TRI3, {p1, p2, p3})
+        model.Mesh.AddElement(ShapeType.TRI3, {p2, p3, p4})
+        Call New PropagateShellOrientation().Go(model, {1, 2}, 1)
+        Dim u = model.Element(2).PerElementOrientation.VectorU
+        Assert.Equal(OrientationType.VectorU, model.Element(2).PerElementOrientation.OrientationWay)
+        Assert.Equal(0.0, u.Dot(New VectorDouble(1, 1, 0)), 9)
+        Assert.Equal(1.0, u.Magnitude, 9)
+    End Sub
+
 End Class
