@@ -21,8 +21,8 @@ Class SavedViewCollection
     End Sub
 
     ''' <summary>
-    ''' The view is already in Items when Rename collects existing names, so its own current name is
-    ''' among them.
+    ''' The view is already in Items when Rename collects existing names; Rename leaves its own
+    ''' current name out of them.
     ''' </summary>
     Private Sub Add(ByVal view As SavedView, ByVal proposedName As String)
         Items.Add(view)
@@ -73,7 +73,7 @@ Class SavedViewCollection
     Public Sub Rename(ByVal view As SavedView, ByVal candidateName As String)
         Dim existingNames As New List(Of String)
         For Each loadCase As SavedView In Me.Items
-            existingNames.Add(loadCase.Name)
+            If loadCase IsNot view Then existingNames.Add(loadCase.Name)
         Next
         view.Name = CommonUtilities.UniqueName(candidateName, AddressOf existingNames.Contains, False)
         ViewChanges.Manager = True

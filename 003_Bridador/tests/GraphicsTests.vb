@@ -167,4 +167,20 @@ Public Class GraphicsTests
             Assert.Equal(Global.Bridador.My.MyProject.Forms.frmMain.TrkEdgeAngle.Bottom + 3 * 32, clear.Top)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A merged view keeps its name while no other view has it; a second copy gets "(2)".
+    ''' </summary>
+    <Fact>
+    Public Sub MergedViewKeepsItsFreeName()
+        Dim saved As New Xml.XPath.XPathDocument(New StringReader("<views><view name=""Front""/></views>"))
+        Dim iterator = saved.CreateNavigator().Select("views")
+        iterator.MoveNext()
+        Dim incoming As New SavedViewCollection
+        incoming.ReadLimlFile(iterator)
+        Dim views As New SavedViewCollection
+        views.MergeFrom(incoming)
+        views.MergeFrom(incoming)
+        Assert.Equal({"Front", "Front(2)"}, views.ManagerTreeNodes().Select(Function(node) node.Text))
+    End Sub
 End Class
