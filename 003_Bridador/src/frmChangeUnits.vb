@@ -58,10 +58,10 @@ Public Class frmChangeUnits
             keptExample.ChangeUnits(UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True), False)
         End If
         rdoConvertValues.Text = "Convert values. Eg. " & exampleLength.ToString & " -> " & convertedExample.ToString
-        ' The unit is read from the model before any change, so it names the current length unit.
+        ' Kept coordinates are read in the chosen system, so the kept example's unit is named.
         rdoKeepValues.Text = "Keep values unchanged. Eg. " & exampleLength.ToString & " -> " & keptExample.ToString & _
             ". Node coordinates will be treated as having units of " & _
-            CommonCode.Project.ModelerModel.DefaultUnitSystem(QuantityType.Length).ToString & "."
+            keptExample.Unit.ToString & "."
     End Sub
 
     Private Sub frmChangeUnits_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load

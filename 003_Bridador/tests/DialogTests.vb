@@ -180,6 +180,21 @@ Public Class DialogTests
         Assert.Equal(4, project.ModelerModel.NumNodes)
     End Sub
 
+    ''' <summary>
+    ''' Keeping the values, node coordinates are read in the chosen system, so the keep option
+    ''' names that system's length unit (feet for FPS), not the current one.
+    ''' </summary>
+    <Fact>
+    Public Sub ChangeUnitsKeepOptionNamesTheChosenLengthUnit()
+        TetProject()
+        Using dialog As New frmChangeUnits
+            dialog.Show()
+            dialog.rdoFpsr.Checked = True
+            Dim feet = UnitClass.PredefinedSystem(PredefinedSystemType.Fps, True)(QuantityType.Length).ToString
+            Assert.EndsWith("units of " & feet & ".", dialog.rdoKeepValues.Text)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ConeFitAfterAnXAxisCylinderMovesTheNodes()
         Dim model = TetProject().ModelerModel
