@@ -70,13 +70,14 @@ Class PropagateShellOrientation
 			Case ShapeType.QUAD4, ShapeType.QUAD8
 				normal2 = nextElement.Face(FaceType.Top).NormalAtPoint(1 / 2, 1 / 2, nextElement.GetAllCoordinates())
 		End Select
+		Dim startU = ElementMatrices.ShellUAxis(normal1.Normalized(), startElement.PerElementOrientation, startElement.Shape, startElement.GetAllCoordinates())
 		crossNormals = normal1.Cross(normal2)
 		crossNormals.Normalize()
 		' Parallel normals give a zero cross product, so the start's U axis becomes the axis. For
 		' equal normals phi is then 0, and for opposite normals pi; either way U is copied
 		' unchanged and stays in the shared plane.
 		If (CommonUtilities.isNaNOrInfinity(crossNormals.X)) Or (CommonUtilities.isNaNOrInfinity(crossNormals.Y)) Or (CommonUtilities.isNaNOrInfinity(crossNormals.Z)) Or (crossNormals.Magnitude = 0) Then
-			crossNormals = ElementMatrices.ShellUAxis(normal1.Normalized(), startElement.PerElementOrientation, startElement.Shape, startElement.GetAllCoordinates())
+			crossNormals = startU
 		End If
 		Dim phi As Double
 		phi = Math.Acos(normal1.Dot(normal2))
@@ -85,7 +86,6 @@ Class PropagateShellOrientation
 		If CommonUtilities.isNaNOrInfinity(phi) Then
 			phi = 0
 		End If
-		Dim startU = ElementMatrices.ShellUAxis(normal1.Normalized(), startElement.PerElementOrientation, startElement.Shape, startElement.GetAllCoordinates())
 
 		nextElement.OrientationWay = OrientationType.VectorU
 		Dim newOrientation = startU.RotateAxisAngle(crossNormals, phi)
