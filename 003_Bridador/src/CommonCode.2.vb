@@ -115,7 +115,7 @@ Module CommonCode
                         ' OpenAFile returns Nothing on failure, so an empty project is solved
                         ' instead. testMode True suppresses the error dialog. Assigning Project
                         ' disposes the previous one.
-                        Project = If(OpenAFile(fileName, False, True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), False, True), New ProjectClass)
+                        Project = If(OpenAFile(fileName, False, True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), True, True), New ProjectClass)
                         frmMain.SolveAllConfigurations(True)
                         Console.Out.WriteLine(" done")
                     Next
@@ -143,7 +143,7 @@ Module CommonCode
                         Dim script As String = Trim(args(2))
                         For Each fileName As String In fileNameList
                             Console.Out.Write(System.IO.Path.GetFileName(fileName) & " ...")
-                            Project = If(OpenAFile(fileName, False, True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), False, True), New ProjectClass)
+                            Project = If(OpenAFile(fileName, False, True, UnitClass.PredefinedSystem(PredefinedSystemType.SI, True), True, True), New ProjectClass)
                             frmMain.RunScript(script, Nothing)
                             Console.Out.WriteLine(" done")
                         Next

@@ -15,13 +15,13 @@ Public Class CommandLineTests
             .WorkingDirectory = folder, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
         Using child As System.Diagnostics.Process = System.Diagnostics.Process.Start(start)
             Dim errors = child.StandardError.ReadToEndAsync()
-            Dim output As String = child.StandardOutput.ReadToEnd()
+            Dim output = child.StandardOutput.ReadToEndAsync()
             If Not child.WaitForExit(120000) Then
                 child.Kill()
-                Throw New TimeoutException("Bridador " & quoted & " did not end: " & output)
+                Throw New TimeoutException("Bridador " & quoted & " did not end: " & output.Result)
             End If
-            Assert.True(child.ExitCode = 0, "exit code " & child.ExitCode & vbLf & output & vbLf & errors.Result)
-            Return output
+            Assert.True(child.ExitCode = 0, "exit code " & child.ExitCode & vbLf & output.Result & vbLf & errors.Result)
+            Return output.Result
         End Using
     End Function
 
@@ -82,6 +82,10 @@ Public Class CommandLineTests
         Dim tip As Double = project.Configurations.Configurations(0).SolutionModel.FieldVariables.NodeValue(FieldVariableType.DisplacementZ, 5)
         Assert.InRange(tip, -0.00025, -0.00015)
         project.Dispose()
+
+        ' A file that fails to open shows no error window, so the unattended run goes on to its end.
+        File.WriteAllText(Path.Combine(folder, "broken.liml"), "<liml8>")
+        Assert.EndsWith("Finished", RunBridador(folder, "broken.liml", "solve").TrimEnd())
     End Sub
 
     ''' <summary>"clearsolutions" removes the stored solution and keeps the model.</summary>
