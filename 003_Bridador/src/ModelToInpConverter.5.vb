@@ -221,7 +221,7 @@ Partial Class ModelToInpConverter
                     dloadBlock = New InpBlockDload(InpBlockDload.FaceLoadKeyword.Dload, "")
                 ElseIf Not centrifItem.AngularVelocityMagnitude.DependsOnPosition Then 'Time only
                     amplitudeBlock = AmplitudeBlockFromLoadComponent(centrifItem.AngularVelocityMagnitude, "A_",
-                                                                     model.TimeStepSettings.TimePeriod, minCountMult:=2)
+                                                                     model.TimeStepSettings.TimePeriod, minCountMult:=2, squared:=True)
                     ResultingInpModel.ModelBlocks.Add(amplitudeBlock)
                     loadValue = 1.0 'This value will scale the amplitude.
                     dloadBlock = New InpBlockDload(InpBlockDload.FaceLoadKeyword.Dload, amplitudeBlock.Name)
@@ -231,8 +231,8 @@ Partial Class ModelToInpConverter
                 Dim dLoadLine As New InpDLoadLine("CENTRIF")
                 dLoadLine.ElementSetLabel = elset
                 ' CENTRIF takes the square of the angular velocity, e.g. 10 gives 100. In the
-                ' time-dependent case 1 squared stays 1, so the amplitude alone sets the
-                ' magnitude.
+                ' time-dependent case 1 squared stays 1, so the amplitude, which holds the squared
+                ' angular velocity, alone sets the magnitude.
                 dLoadLine.Magnitude = loadValue ^ 2
                 ' The rotation axis is given by two points: the origin and the unit vector of the
                 ' chosen axis.

@@ -35,13 +35,13 @@ Partial Friend Class ModelToInpConverter
 
     ''' <summary>
     ''' An *AMPLITUDE holding the component's values at its time points over the time period, so a
-    ''' load of 1.0 scaled by it gives the component's value.
+    ''' load of 1.0 scaled by it gives the component's value, or its square when squared is set.
     ''' </summary>
-    Private Function AmplitudeBlockFromLoadComponent(lc As ILoadComponent, namePrefix As String, timePeriod As Double, minCountMult As Integer) As inpBlockAmplitude
+    Private Function AmplitudeBlockFromLoadComponent(lc As ILoadComponent, namePrefix As String, timePeriod As Double, minCountMult As Integer, Optional squared As Boolean = False) As inpBlockAmplitude
         Dim times As New TimePoints(New ILoadComponent() {lc}, timePeriod, Nothing, minCountMult)
         Dim amp As New inpBlockAmplitude(namePrefix.Replace(" ", "_") & ResultingInpModel.UniqueCode())
         For Each t As Double In times.GetAsList()
-            amp.AddPair(t, lc.NativeValue(t))
+            amp.AddPair(t, If(squared, lc.NativeValue(t) ^ 2, lc.NativeValue(t)))
         Next
         Return amp
     End Function

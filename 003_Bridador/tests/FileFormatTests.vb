@@ -269,6 +269,27 @@ Public Class FileFormatTests
     End Sub
 
     ''' <summary>
+    ''' A centrifugal load whose angular velocity grows as 10·t rad/s is written to CalculiX as
+    ''' CENTRIF 1 scaled by an amplitude of the squared angular velocity: 100 at t = 1 s.
+    ''' </summary>
+    <Fact>
+    Public Sub CalculixTimeDependentCentrifugalAmplitudeIsSquared()
+        Cantilever(2)
+        Dim model = Global.Bridador.CommonCode.Project.ModelerModel
+        model.Solver = SolverType.CCX
+        model.TimeStepSettings.TimePeriodWithUnit.NativeValue = 1
+        Dim xpiter = New System.Xml.XPath.XPathDocument(New StringReader("<centrifugal><angularvelocity><z unit=""rad/s"" timeunit=""s"">10*t</z></angularvelocity></centrifugal>")).CreateNavigator().Select("centrifugal")
+        xpiter.MoveNext()
+        model.SelectionProperties.Add(New spCentrifugal(xpiter, model.Configurations))
+        Dim fileName As String = Path.Combine(Path.GetTempPath(), "bridador_centrifugal.inp")
+
+        WriteInp(fileName)
+
+        Dim lines As String() = File.ReadAllLines(fileName)
+        Assert.Contains("1,100", lines)
+    End Sub
+
+    ''' <summary>
     ''' A hex8 in a 3D static analysis is written to CalculiX as the incompatible-mode type only
     ''' while the model's incompatible-mode option is on.
     ''' </summary>
