@@ -14,7 +14,7 @@ Friend Class CadGeometryOperations : Implements IManagerNodeOperations
         Me.GeomId = geomId
     End Sub
 
-    Public Sub Activate() Implements IManagerNodeOperations.Activate
+    Public Sub Activate(controlKey As Boolean) Implements IManagerNodeOperations.Activate
     End Sub
 
     ''' <summary>

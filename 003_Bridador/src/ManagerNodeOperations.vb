@@ -9,7 +9,7 @@ Class CoupledDofOperations
         Me.Model = model
     End Sub
 
-    Public Sub Activate() Implements IManagerNodeOperations.Activate
+    Public Sub Activate(controlKey As Boolean) Implements IManagerNodeOperations.Activate
 
     End Sub
 
@@ -63,7 +63,7 @@ Class LoadCaseWithFieldValuesOperations
     ''' The load cases node is activated before the load case's own parts. The active name is
     ''' assigned last.
     ''' </summary>
-    Public Sub Activate() Implements IManagerNodeOperations.Activate
+    Public Sub Activate(controlKey As Boolean) Implements IManagerNodeOperations.Activate
         Me.Model.ActivateLoadCasesNode()
         Me.LoadCase.NodeTemperatures.Activate(PointLoad.PointLoadType.Invalid)
         Me.LoadCase.SelectionProperties.Activate(Nothing, Nothing)
@@ -104,7 +104,7 @@ Class FieldValueOperations
 
     End Function
 
-    Public Sub Activate() Implements IManagerNodeOperations.Activate
+    Public Sub Activate(controlKey As Boolean) Implements IManagerNodeOperations.Activate
         Me.FieldValues.ActiveFieldValue = Me.FieldValueId
         ' Model may be Nothing. In that case only the active field value changes.
         If Me.Model IsNot Nothing Then
@@ -142,7 +142,7 @@ Class FieldValueThingOperations
         Return menu
     End Function
 
-    Public Sub Activate() Implements IManagerNodeOperations.Activate
+    Public Sub Activate(controlKey As Boolean) Implements IManagerNodeOperations.Activate
         ' The active thing is keyed by both the field value and the thing id, so the same thing id
         ' under another field value is a different entry.
         Me.FieldValues.SetActiveThing(Me.FieldValueId, Me.ThingId)
